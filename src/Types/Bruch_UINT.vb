@@ -1,0 +1,258 @@
+#Disable Warning IDE1006 ' Do not show naming style Warning
+#Disable Warning BC42303
+#Disable Warning BC42301
+
+Namespace Types
+<System.Diagnostics.DebuggerDisplay("Bruch_UINT: {ToString}")> Public Class Bruch_UINT : Inherits Bruch
+
+    Private mv_Numerator As UInteger = New UInteger
+    Private mv_Denominator As UInteger = 1
+    Public Sub New()
+
+    End Sub
+
+    Public Sub New(ByVal value As UInteger)
+        mv_Numerator = value
+        mv_Denominator = 1
+    End Sub
+
+    Public Sub New(ByVal num As UInteger, ByVal den As UInteger)
+        mv_Numerator = num
+        mv_Denominator = den
+    End Sub
+
+    Public Sub New(ByVal num As UInteger, ByVal den As UInteger, ByVal reduce As Boolean)
+        Select Case reduce
+            Case True : Me.set_bruch(num, den)
+            Case Else
+                With Me
+                    .mv_Numerator = num
+                    .mv_Denominator = den
+                End With
+        End Select
+    End Sub
+
+    Public Sub New(ByVal whole As UInteger, ByVal num As UInteger, ByVal den As UInteger)
+        set_bruch(num, den)
+        mv_Numerator = whole * mv_Denominator + mv_Numerator
+    End Sub
+
+    Public Sub New(ByVal value As Double)
+        '1) Negative möglich?
+        value = Math.Abs(Math.Round(value, 8))
+        '2) Deklarationen
+        Dim _an As Integer = value.ToString.Length ' Converted Double Value, reconverted as String! 
+        Dim _ias As UInteger = Fix(value), _rest As Double = value - _ias ' e.x: 5.0 -> 5
+        Select Case _rest
+            Case Is = 0 : mv_Numerator = 0 : mv_Denominator = 1
+            Case Else
+                Dim _top As String = ConvVar_0_1(Mid(_rest.ToString, 3, 8), _
+                              IIf((_an - (_ias.ToString.Length + 1)) < 6, 6, (_an - (_ias.ToString.Length + 1))))
+                If _top.Length > 0 Then
+                    mv_Denominator = (Math.Pow(10, _top.Length)) - 1
+                    mv_Numerator = _top
+                Else
+                    _rest = Math.Round(_rest, _an - (_ias.ToString.Length + 1))
+                    mv_Denominator = Math.Pow(10, (Len(_rest.ToString) - 2))
+                    mv_Numerator = _rest * mv_Denominator
+                End If
+        End Select
+        Me.set_bruch(mv_Numerator, mv_Denominator)
+        Try
+            mv_Numerator = (mv_Denominator * _ias) + mv_Numerator
+        Catch e As OverflowException
+            Dim _by As UInteger = 10
+            Do
+                Try
+                    If (mv_Denominator \ _by) = False Then
+                        mv_Numerator = _ias : mv_Denominator = 1 : Return
+                    Else
+                        mv_Numerator = (mv_Numerator \ _by) + ((mv_Denominator \ _by) * _ias)
+                        mv_Denominator = (mv_Denominator \ _by) : Return
+                    End If
+                Catch e1 As OverflowException
+                    _by *= 10
+                End Try
+            Loop
+        End Try
+    End Sub
+
+
+    Private Sub set_bruch(ByVal a As UInteger, ByVal b As UInteger)
+        mv_Numerator = a
+        mv_Denominator = b
+        Dim _gcf = GCF(mv_Numerator, mv_Denominator)
+        Select Case _gcf > 1
+            Case True
+                mv_Numerator \= _gcf
+                mv_Denominator \= _gcf
+            Case Else
+        End Select
+    End Sub
+
+    Public Shared Function GCF(ByVal a As UInteger, ByVal b As UInteger) As UInteger
+        Do While b <> 0
+            Dim temp = a Mod b
+            a = b
+            b = temp
+        Loop
+
+        Return a
+    End Function
+
+    Public Overrides Function ToString(ByVal reduce As Boolean) As String ' Mit oder Ohne Kürzen.
+        Return If(reduce = False, mv_Numerator.ToString & TextResources.GetText(".") & mv_Denominator.ToString, (mv_Numerator \ GCF(mv_Numerator, mv_Denominator)).ToString & TextResources.GetText(".") & (mv_Denominator \ GCF(mv_Numerator, mv_Denominator)).ToString)
+    End Function
+    Public Overloads Overrides Function ToString() As String ' V. Objekt
+        Return mv_Numerator.ToString & TextResources.GetText(".") & mv_Denominator.ToString
+    End Function
+    Public Overrides Function ToDouble() As Double ' Wichtig!
+        Return If(mv_Denominator = False, New Double, CDbl(mv_Numerator) / mv_Denominator)
+    End Function
+    Public Overrides Function ToStringEx(Optional ByVal reduce As Boolean = False) As String
+        Dim _an, _ias, _whole, _gcf As UInteger, _rest As Double
+        Dim _s As String = TextResources.GetText("")
+        Select Case mv_Denominator
+            Case Is <> False
+                _gcf = 1
+                Select Case reduce
+                    Case True : _gcf = GCF(mv_Numerator, mv_Denominator)
+                    Case Else
+                End Select
+                _an = mv_Numerator \ _gcf
+                _ias = mv_Denominator \ _gcf
+                _rest = _an / _ias
+                _whole = Fix(Math.Abs(_rest))
+                Select Case _whole
+                    Case Is > 0 : _s = _whole.ToString
+                End Select
+                Select Case mv_Denominator
+                    Case Is <> 1
+                        _s &= TextResources.GetText("!") & (_an - (_whole * _ias)).ToString
+                        _s &= TextResources.GetText(".") & _ias.ToString
+                End Select
+                Select Case Len(_s)
+                    Case Is > New Integer
+                        Return LTrim(_s)
+                    Case Else
+                        Return TextResources.GetText("1")
+                End Select
+            Case Else
+        End Select
+        Return mv_Numerator.ToString & TextResources.GetText(".") & mv_Denominator.ToString
+    End Function
+
+
+    ''' <summary>Zähler</summary>
+    Property Numerator As UInteger
+        Get
+            Return mv_Numerator
+        End Get
+        Set(value As UInteger)
+            mv_Numerator = value
+        End Set
+    End Property
+    ''' <summary>Nenner</summary>
+    Property Denominator As UInteger
+        Get
+            Return mv_Denominator
+        End Get
+        Set(value As UInteger)
+            mv_Denominator = value
+        End Set
+    End Property
+
+    Public Overrides Function Clone() As Object
+        Return New Bruch_UINT(mv_Numerator, mv_Denominator)
+    End Function
+    Public Overrides Sub FractionReduce()
+        Dim _gcf = GCF(mv_Numerator, mv_Denominator)
+
+        mv_Numerator \= _gcf
+        mv_Denominator \= _gcf
+    End Sub
+    Public Overrides Function ReducedFraction() As Bruch
+        Select Case mv_Denominator
+            Case Is = False : Return New Bruch_UINT(Me.Numerator, mv_Denominator)
+            Case Else
+        End Select
+        Dim _gcf = GCF(mv_Numerator, mv_Denominator)
+        Return New Bruch_UINT(mv_Numerator \ _gcf, mv_Denominator \ _gcf)
+    End Function
+    Public Overrides ReadOnly Property Sign() As Integer
+        Get
+            Return Math.Sign(Me.Numerator)
+        End Get
+    End Property
+
+    Public Overrides Function IsInteger() As Boolean
+        Select Case mv_Denominator
+            Case Is = False : Return False
+            Case Else
+        End Select
+        Return If(mv_Numerator Mod mv_Denominator = 0, True, False)
+    End Function
+    Public Overrides Function toInteger() As Long
+        Select Case mv_Denominator
+            Case Is = False : Throw New InvalidCastException(TextResources.GetText(""), 1)
+            Case Else
+        End Select
+        Select Case mv_Numerator Mod mv_Denominator
+            Case Is > False : Throw New InvalidCastException(TextResources.GetText(""), 2)
+            Case Else : Return mv_Numerator \ mv_Denominator
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Konvertiert die angegebene Expression in einen Bruch_UINT Ausdruck.
+    ''' </summary>
+    ''' <returns>Bruch_UINT</returns>
+    Public Overloads Shared Narrowing Operator CType(ByVal value As Double) As Bruch_UINT
+        Select Case value
+            Case Is < New Double : Throw New InvalidCastException(TextResources.GetText(""), 3)
+            Case Else : Return New Bruch_UINT(value)
+        End Select
+    End Operator
+    ''' <summary>
+    ''' Konvertiert den angegebenen Bruch_INT Ausdruck in eine Bruch_UINT-Darstellung.
+    ''' </summary>
+    ''' <returns>Bruch_UINT</returns>
+    Public Overloads Shared Narrowing Operator CType(ByVal value As Bruch_INT) As Bruch_UINT
+        Select Case value.Sign
+            Case Is >= 0
+            Case Else : Throw New InvalidCastException(TextResources.GetText(""), 3)
+        End Select
+        Try
+            Return New Bruch_UINT(Math.Abs(value.Numerator), Math.Abs(value.Denominator))
+        Catch e As Exception
+            Throw New InvalidCastException(TextResources.GetText(""), e)
+        End Try
+    End Operator
+    ''' <summary>
+    ''' Konvertiert den angegebenen Bruch_UINT Ausdruck in eine Bruch_INT-Darstellung.
+    ''' </summary>
+    ''' <returns>Bruch_INT</returns>
+    Public Overloads Shared Narrowing Operator CType(ByVal value As Bruch_UINT) As Bruch_INT
+        Try
+            Return New Bruch_INT(value.Numerator, value.Denominator)
+        Catch e As Exception
+            Throw New InvalidCastException(TextResources.GetText(""), e)
+        End Try
+    End Operator
+    ''' <summary>
+    ''' Gibt den Bruch als String zurück.
+    ''' </summary>
+    ''' <returns>String</returns>
+    Public Overloads Shared Widening Operator CType(ByVal value As Bruch_UINT) As String
+        Return value.ToString
+    End Operator
+    ''' <summary>
+    ''' Bildet den Value xy bzw. xy.(0) Value als Double-Value ab.
+    ''' </summary>
+    ''' <returns>Double</returns>
+    Public Overloads Shared Widening Operator CType(ByVal value As Bruch_UINT) As Double
+        Return value.ToDouble
+    End Operator
+
+End Class
+End Namespace
