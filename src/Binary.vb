@@ -72,7 +72,7 @@ Public Class Binary
         End Get
         Set(ByVal value As String)
             If value = mv_oConv.ByteOrder Then Exit Property
-            Select Case value.ToUpper
+            Select Case OrderName(value)
                 Case "LITTLEENDIAN", My.Resources.ZeroLengthString
                     mv_oConv = New IConvert
                     Select Case mv_Code
@@ -90,6 +90,18 @@ Public Class Binary
             End Select
         End Set
     End Property
+
+    ''' <summary>
+    ''' Names every byte order a caller uses by "LITTLEENDIAN" or "BIGENDIAN": "II"/"Intel" and the
+    ''' IConvert's name are little-endian, "MM"/"Motorola" and the MConvert's name big-endian.
+    ''' </summary>
+    Private Shared Function OrderName(ByVal value As String) As String
+        Select Case value.ToUpper
+            Case "LITTLEENDIAN", "II", "INTEL", New IConvert().ByteOrder.ToUpper : Return "LITTLEENDIAN"
+            Case "BIGENDIAN", "MM", "MOTOROLA", New MConvert().ByteOrder.ToUpper : Return "BIGENDIAN"
+        End Select
+        Return value.ToUpper
+    End Function
 
     ''' -----------------------------------------------------------------------------
     ''' Property CharSet as BinaryCharSet = Default
@@ -111,7 +123,7 @@ Public Class Binary
                 Case BinaryCharSet.UTF8 : mv_TextConvert = System.Text.Encoding.UTF8
                 Case BinaryCharSet.UTF32 : mv_TextConvert = System.Text.Encoding.UTF32
                 Case BinaryCharSet.Unicode
-                    Select Case mv_oConv.ByteOrder
+                    Select Case OrderName(mv_oConv.ByteOrder)
                         Case "LITTLEENDIAN" : mv_TextConvert = System.Text.Encoding.Unicode
                         Case "BIGENDIAN" : mv_TextConvert = System.Text.Encoding.BigEndianUnicode
                     End Select
@@ -644,8 +656,8 @@ Public Class Binary
         ' save position
         BinPos = mv_PositionCursor
         ' if not given, use Source's ByteOrder
-        Select Case ByteOrder.ToUpper
-            Case "LITTLEENDIAN", "BIGENDIAN" : ByteOrder = ByteOrder.ToUpper
+        Select Case OrderName(ByteOrder)
+            Case "LITTLEENDIAN", "BIGENDIAN" : ByteOrder = OrderName(ByteOrder)
             Case Else : ByteOrder = Me.ByteOrder
         End Select
 
@@ -673,8 +685,8 @@ Public Class Binary
         Dim FuncName As String
 
         ' if not given, use Source's ByteOrder
-        Select Case ByteOrder.ToUpper
-            Case "LITTLEENDIAN", "BIGENDIAN" : ByteOrder = ByteOrder.ToUpper
+        Select Case OrderName(ByteOrder)
+            Case "LITTLEENDIAN", "BIGENDIAN" : ByteOrder = OrderName(ByteOrder)
             Case Else : ByteOrder = Me.ByteOrder
         End Select
 

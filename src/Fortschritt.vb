@@ -6,7 +6,7 @@ Public Class Fortschritt
         RenraRia.Dialog.Routinen.Graphics.GenerateBackgroundImageGlassBar(Me.Status, Color.LightGray)
         RenraRia.Dialog.Routinen.Graphics.GenerateBackgroundImageGlassBar(Me.lblStatus, Color.LightGray)
 
-        If adBasic.Main(Me) = True Then
+        If Verarbeitung.Main(Me) = True Then
             Me.Close()
         End If
     End Sub

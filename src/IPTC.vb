@@ -108,7 +108,7 @@ Public Class IPTC
       ' Get correct codeset from escape sequence
       If codedTags.Length > 0 Then
         Select Case codedTags(0).ValueType
-          Case IPTCValueType.Text
+          Case IPTCValueType.String
 
             ' Data contains escape sequence and hex value as nullterminated string
             parts = CType(codedTags(0).Value, Binary).getString(0, -1).Split(CChar(ChrW(&H1BS)))
@@ -163,9 +163,9 @@ Public Class IPTC
   ''' <summary>Serialized Data of all tags</summary>
   Public ReadOnly Property Data() As Binary
     Get
-      TagDelete(IPTCRecord.EnvelopeRecord, 90)
-      TagDelete(IPTCRecord.EnvelopeRecord, 0)
-      TagDelete(IPTCRecord.ApplicationRecord, 0)
+      TagDelete(IPTCRecord.Envelope, 90)
+      TagDelete(IPTCRecord.Envelope, 0)
+      TagDelete(IPTCRecord.Application, 0)
       Dim index, size As Integer
 
       ' Create output stream, set codepage if needed
@@ -182,12 +182,12 @@ Public Class IPTC
         Select Case mv_CodeSet
 
           Case BinaryCharSet.UTF8
-            TagAdd(IPTCRecord.EnvelopeRecord, 90, "")
-            TagAdd(IPTCRecord.EnvelopeRecord, 0, 4)
+            TagAdd(IPTCRecord.Envelope, 90, "")
+            TagAdd(IPTCRecord.Envelope, 0, 4)
 
           Case BinaryCharSet.Ascii
-            TagAdd(IPTCRecord.EnvelopeRecord, 90, "")
-            TagAdd(IPTCRecord.EnvelopeRecord, 0, 4)
+            TagAdd(IPTCRecord.Envelope, 90, "")
+            TagAdd(IPTCRecord.Envelope, 0, 4)
 
           Case BinaryCharSet.CodePage
             Dim escape As String = ""
@@ -208,11 +208,11 @@ Public Class IPTC
 
             ' Write escape sequence and record version
             If escape.Length > 0 Then
-              TagAdd(IPTCRecord.EnvelopeRecord, 90, escape)
-              TagAdd(IPTCRecord.EnvelopeRecord, 0, 4)
+              TagAdd(IPTCRecord.Envelope, 90, escape)
+              TagAdd(IPTCRecord.Envelope, 0, 4)
             End If
         End Select
-        TagAdd(IPTCRecord.ApplicationRecord, 0, 4)
+        TagAdd(IPTCRecord.Application, 0, 4)
 
         ' Write size of IIM data
         For index = 0 To mv_lTags - 1
@@ -367,11 +367,11 @@ Public Class IPTC
       Dim currentTag As IPTCTag = mv_IPTCTags(tagIndex)
       Select Case currentTag.ValueType
 
-        Case IPTCValueType.Text
+        Case IPTCValueType.String
 
           ' Change of value
           Select Case currentTag.Section
-            Case IPTCRecord.ApplicationRecord
+            Case IPTCRecord.Application
 
               ' Recode text value
               With currentTag.BinaryValue
@@ -426,11 +426,11 @@ Public Class IPTC
       Dim currentTag As IPTCTag = mv_IPTCTags(tagIndex)
       Select Case currentTag.ValueType
 
-        Case IPTCValueType.Text
+        Case IPTCValueType.String
 
           ' Change of value
           Select Case currentTag.Section
-            Case IPTCRecord.ApplicationRecord
+            Case IPTCRecord.Application
 
               ' Recode text value
               With currentTag.BinaryValue

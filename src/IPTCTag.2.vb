@@ -20,7 +20,7 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Envelope
 
                     Select Case CType(Me.Tag, IPTCEnvelopeTag)
-                        Case IPTCEnvelopeTag.ModelVersion
+                        Case IPTCEnvelopeTag.Version
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
@@ -39,7 +39,7 @@ Partial Public Class IPTCTag
                             Return Me.getDate()
                         Case IPTCEnvelopeTag.TimeSent
                             Return Me.getTime()
-                        Case IPTCEnvelopeTag.ARMID
+                        Case IPTCEnvelopeTag.ARMIdentifier
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
@@ -56,7 +56,7 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Application
 
                     Select Case CType(Me.Tag, IPTCApplicationTag)
-                        Case IPTCApplicationTag.RecordVersion
+                        Case IPTCApplicationTag.Version
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else
@@ -86,12 +86,12 @@ Partial Public Class IPTCTag
                             Return Me.getDate()
                         Case IPTCApplicationTag.DigitalCreationTime
                             Return Me.getTime()
-                        Case IPTCApplicationTag.ObjectDataPreviewFileFormat
+                        Case IPTCApplicationTag.ObjectPreviewFileFormat
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCApplicationTag.ObjectDataPreviewFileFormatVersion
+                        Case IPTCApplicationTag.ObjectPreviewFileVersion
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
@@ -103,32 +103,32 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.NewsPhoto
 
                     Select Case CType(Me.Tag, IPTCNewsPhotoTag)
-                        Case IPTCNewsPhotoTag.RecordVersion
+                        Case IPTCNewsPhotoTag.Version
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.PixelsPerLine
+                        Case IPTCNewsPhotoTag.ImageWidth
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.NumberOfLines
+                        Case IPTCNewsPhotoTag.ImageHeight
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.PixelSizeInScanningDirection
+                        Case IPTCNewsPhotoTag.PixelWidth
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.PixelSizePerpendicularToScanningDirection
+                        Case IPTCNewsPhotoTag.PixelHeight
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.SupplementType
+                        Case IPTCNewsPhotoTag.SupplementalType
                             If Me.mv_Value.Count > 0 Then
                                 Return Me.mv_Value.getByte(0)
                             Else : Return 0
@@ -148,17 +148,17 @@ Partial Public Class IPTCTag
                                 Return Me.mv_Value.getByte(0)
                             Else : Return 0
                             End If
-                        Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                        Case IPTCNewsPhotoTag.NumIndexEntries
                             If Me.mv_Value.Count >= 2 Then
                                 Return Me.mv_Value.getUShort(0)
                             Else : Return Nothing
                             End If
-                        Case IPTCNewsPhotoTag.NumberOfBitsPerSample
+                        Case IPTCNewsPhotoTag.BitsPerSample
                             If Me.mv_Value.Count > 0 Then
                                 Return Me.mv_Value.getByte(0)
                             Else : Return 0
                             End If
-                        Case IPTCNewsPhotoTag.SamplingStructure
+                        Case IPTCNewsPhotoTag.SampleStructure
                             If Me.mv_Value.Count > 0 Then
                                 Return Me.mv_Value.getByte(0)
                             Else : Return 0
@@ -219,7 +219,7 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Envelope
 
                     Select Case CType(Me.Tag, IPTCEnvelopeTag)
-                        Case IPTCEnvelopeTag.ModelVersion
+                        Case IPTCEnvelopeTag.Version
                             Me.setUShort(Value, 4)
                         Case IPTCEnvelopeTag.Destination
                             Me.setString(Value, 1024, Nothing, Nothing)
@@ -227,11 +227,11 @@ Partial Public Class IPTCTag
                             Me.setUShort(Value, 0)
                         Case IPTCEnvelopeTag.FileVersion
                             Me.setUShort(Value, 0)
-                        Case IPTCEnvelopeTag.Service
+                        Case IPTCEnvelopeTag.ServiceIdentifier
                             Me.setString(Value, 10, Nothing, Nothing)
-                        Case IPTCEnvelopeTag.NumEnvelope
+                        Case IPTCEnvelopeTag.EnvelopeNumber
                             Me.setString(Value, 8, strNumeric, Nothing)
-                        Case IPTCEnvelopeTag.Product_ID
+                        Case IPTCEnvelopeTag.ProductID
                             Me.setString(Value, 32, Nothing, Nothing)
                         Case IPTCEnvelopeTag.EnvelopePriority
                             Me.setString(Value, 1, strDigits, Nothing)
@@ -239,11 +239,11 @@ Partial Public Class IPTCTag
                             Me.setDate(Value)
                         Case IPTCEnvelopeTag.TimeSent
                             Me.setTime(Value)
-                        Case IPTCEnvelopeTag.CharacterSet
+                        Case IPTCEnvelopeTag.CodedCharacterSet
                             Me.setString(Value, 32, Nothing, Nothing)
-                        Case IPTCEnvelopeTag.UNO
+                        Case IPTCEnvelopeTag.UniqueObjectName
                             Me.setString(Value, 32, Nothing, Nothing)
-                        Case IPTCEnvelopeTag.ARMID
+                        Case IPTCEnvelopeTag.ARMIdentifier
                             Me.setUShort(Value, 0)
                         Case IPTCEnvelopeTag.ARMVersion
                             Me.setUShort(Value, 0)
@@ -252,10 +252,10 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.Application
 
                     Select Case CType(Me.Tag, IPTCApplicationTag)
-                        Case IPTCApplicationTag.RecordVersion
+                        Case IPTCApplicationTag.Version
                             Me.setUShort(Value, 4)
-                        Case IPTCApplicationTag.ObjectType
-                        Case IPTCApplicationTag.ObjectAttribute
+                        Case IPTCApplicationTag.ObjectTypeReference
+                        Case IPTCApplicationTag.ObjectAttributeReference
                             Me.setString(Value, -1, Nothing, Nothing)
                         Case IPTCApplicationTag.ObjectName
                             Me.setString(Value, 64, Nothing, Nothing)
@@ -319,11 +319,11 @@ Partial Public Class IPTCTag
                             Me.setString(Value, 32, Nothing, Nothing)
                         Case IPTCApplicationTag.SubLocation
                             Me.setString(Value, 32, Nothing, Nothing)
-                        Case IPTCApplicationTag.Province_State
+                        Case IPTCApplicationTag.ProvinceState
                             Me.setString(Value, 32, Nothing, Nothing)
-                        Case IPTCApplicationTag.Country_PrimaryCode
+                        Case IPTCApplicationTag.CountryPrimaryLocationCode
                             Me.setString(Value, 3, Nothing, Nothing)
-                        Case IPTCApplicationTag.Country_PrimaryLocationName
+                        Case IPTCApplicationTag.CountryPrimaryLocationName
                             Me.setString(Value, 64, Nothing, Nothing)
                         Case IPTCApplicationTag.OriginalTransmissionReference
                             Me.setString(Value, 32, Nothing, Nothing)
@@ -337,9 +337,9 @@ Partial Public Class IPTCTag
                             Me.setString(Value, 128, Nothing, Nothing)
                         Case IPTCApplicationTag.Contact
                             Me.setString(Value, 128, Nothing, Nothing)
-                        Case IPTCApplicationTag.Caption
+                        Case IPTCApplicationTag.CaptionAbstract
                             Me.setString(Value, 2000, Nothing, Nothing)
-                        Case IPTCApplicationTag.CaptionWriter
+                        Case IPTCApplicationTag.WriterEditor
                             Me.setString(Value, 32, Nothing, Nothing)
                         Case IPTCApplicationTag.RasterizedCaption
                             Me.setString(Value, 7360, Nothing, Nothing)
@@ -347,7 +347,7 @@ Partial Public Class IPTCTag
                             Me.setString(Value, 2, Nothing, Nothing)
                         Case IPTCApplicationTag.ImageOrientation
                             Me.setString(Value, 1, "", Nothing)
-                        Case IPTCApplicationTag.LanguageIndicator
+                        Case IPTCApplicationTag.LanguageIdentifier
                             Me.setString(Value, 3, Nothing, Nothing)
                         Case IPTCApplicationTag.AudioType
                             Me.setString(Value, 2, Nothing, Nothing)
@@ -359,30 +359,30 @@ Partial Public Class IPTCTag
                             Me.setString(Value, 6, strNumeric, Nothing)
                         Case IPTCApplicationTag.AudioOutcue
                             Me.setString(Value, 64, Nothing, Nothing)
-                        Case IPTCApplicationTag.ObjectDataPreviewFileFormat
+                        Case IPTCApplicationTag.ObjectPreviewFileFormat
                             Me.setUShort(Value, 0)
-                        Case IPTCApplicationTag.ObjectDataPreviewFileFormatVersion
+                        Case IPTCApplicationTag.ObjectPreviewFileVersion
                             Me.setUShort(Value, 0)
-                        Case IPTCApplicationTag.ObjectDataPreviewData
+                        Case IPTCApplicationTag.ObjectPreviewData
                             Me.setString(Value, 256000, Nothing, Nothing)
                     End Select
 
                 Case IPTCRecord.NewsPhoto
 
                     Select Case CType(Me.Tag, IPTCNewsPhotoTag)
-                        Case IPTCNewsPhotoTag.RecordVersion
+                        Case IPTCNewsPhotoTag.Version
                             Me.setUShort(Value, 0)
                         Case IPTCNewsPhotoTag.PictureNumber
                             Me.setString(Value, 16, Nothing, Nothing)
-                        Case IPTCNewsPhotoTag.PixelsPerLine
+                        Case IPTCNewsPhotoTag.ImageWidth
                             Me.setUShort(Value, 0)
-                        Case IPTCNewsPhotoTag.NumberOfLines
+                        Case IPTCNewsPhotoTag.ImageHeight
                             Me.setUShort(Value, 0)
-                        Case IPTCNewsPhotoTag.PixelSizeInScanningDirection
+                        Case IPTCNewsPhotoTag.PixelWidth
                             Me.setUShort(Value, 0)
-                        Case IPTCNewsPhotoTag.PixelSizePerpendicularToScanningDirection
+                        Case IPTCNewsPhotoTag.PixelHeight
                             Me.setUShort(Value, 0)
-                        Case IPTCNewsPhotoTag.SupplementType
+                        Case IPTCNewsPhotoTag.SupplementalType
                             Me.setUShort(Value, 0)
                         Case IPTCNewsPhotoTag.ColorRepresentation
                             Me.setUShort(Value, 0)
@@ -390,19 +390,19 @@ Partial Public Class IPTCTag
                             Me.setByte(Value, 0)
                         Case IPTCNewsPhotoTag.ColorSequence
                             Me.setByte(Value, 0)
-                        Case IPTCNewsPhotoTag.ICCInputColorProfile
+                        Case IPTCNewsPhotoTag.ICCProfile
                             Me.setString(Value, -1, Nothing, Nothing)
-                        Case IPTCNewsPhotoTag.ColorCalibrationTable
+                        Case IPTCNewsPhotoTag.ColorCalibrationMatrix
                             Me.setString(Value, -1, Nothing, Nothing)
                         Case IPTCNewsPhotoTag.LookupTable
                             Me.setString(Value, -1, Nothing, Nothing)
-                        Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                        Case IPTCNewsPhotoTag.NumIndexEntries
                             Me.setUShort(Value, 0)
                         Case IPTCNewsPhotoTag.ColorPalette
                             Me.setString(Value, -1, Nothing, Nothing)
-                        Case IPTCNewsPhotoTag.NumberOfBitsPerSample
+                        Case IPTCNewsPhotoTag.BitsPerSample
                             Me.setByte(Value, 0)
-                        Case IPTCNewsPhotoTag.SamplingStructure
+                        Case IPTCNewsPhotoTag.SampleStructure
                             Me.setByte(Value, 0)
                         Case IPTCNewsPhotoTag.ScanningDirection
                             Me.setByte(Value, 0)

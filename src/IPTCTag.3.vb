@@ -15,9 +15,9 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCEnvelopeTag.RecordVersion _
+                    Case IPTCEnvelopeTag.Version _
                        , IPTCEnvelopeTag.FileFormat _
-                       , IPTCEnvelopeTag.FileFormatVersion
+                       , IPTCEnvelopeTag.FileVersion
                         ' A UShort needs two bytes; with fewer the Select falls through to
                         ' Nothing. For example, a 1-byte RecordVersion gives Nothing here but
                         ' UShort from the shared overload.
@@ -44,7 +44,7 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCApplicationTag.RecordVersion
+                    Case IPTCApplicationTag.Version
                         If mv_Value.Count >= 2 Then Return IPTCValueType.UShort
 
                     Case IPTCApplicationTag.Urgency
@@ -90,32 +90,32 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCNewsPhotoTag.RecordVersion _
+                    Case IPTCNewsPhotoTag.Version _
                        , IPTCNewsPhotoTag.ImageWidth _
-                       , IPTCNewsPhotoTag.ImageLength _
+                       , IPTCNewsPhotoTag.ImageHeight _
                        , IPTCNewsPhotoTag.PixelWidth _
                        , IPTCNewsPhotoTag.PixelHeight
                         If mv_Value.Count >= 2 Then Return IPTCValueType.UShort
 
                     ' Byte tags also skip the length check, so an empty value is still typed Byte.
-                    Case IPTCNewsPhotoTag.SupplementType
+                    Case IPTCNewsPhotoTag.SupplementalType
                         Return IPTCValueType.Byte
 
-                    Case IPTCNewsPhotoTag.ColourRepresentation
+                    Case IPTCNewsPhotoTag.ColorRepresentation
                         If mv_Value.Count >= 2 Then Return IPTCValueType.UShort
 
-                    Case IPTCNewsPhotoTag.InterchangeColourSpace _
-                       , IPTCNewsPhotoTag.ColourSequence
+                    Case IPTCNewsPhotoTag.InterchangeColorSpace _
+                       , IPTCNewsPhotoTag.ColorSequence
                         Return IPTCValueType.Byte
 
-                    Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                    Case IPTCNewsPhotoTag.NumIndexEntries
                         If mv_Value.Count >= 2 Then Return IPTCValueType.UShort
 
                     Case IPTCNewsPhotoTag.BitsPerSample _
-                       , IPTCNewsPhotoTag.SamplingStructure _
+                       , IPTCNewsPhotoTag.SampleStructure _
                        , IPTCNewsPhotoTag.ScanningDirection _
                        , IPTCNewsPhotoTag.ImageRotation _
-                       , IPTCNewsPhotoTag.QuantisationMethod _
+                       , IPTCNewsPhotoTag.QuantizationMethod _
                        , IPTCNewsPhotoTag.ExcursionTolerance _
                        , IPTCNewsPhotoTag.BitsPerComponent
                         Return IPTCValueType.Byte
@@ -153,9 +153,9 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCEnvelopeTag.RecordVersion _
+                    Case IPTCEnvelopeTag.Version _
                        , IPTCEnvelopeTag.FileFormat _
-                       , IPTCEnvelopeTag.FileFormatVersion
+                       , IPTCEnvelopeTag.FileVersion
                         Return IPTCValueType.UShort
 
                     Case IPTCEnvelopeTag.DateSent
@@ -174,7 +174,7 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCApplicationTag.RecordVersion
+                    Case IPTCApplicationTag.Version
                         Return IPTCValueType.UShort
 
                     Case IPTCApplicationTag.Urgency
@@ -216,31 +216,31 @@ Partial Public Class IPTCTag
 
                 Select Case tmp
 
-                    Case IPTCNewsPhotoTag.RecordVersion _
+                    Case IPTCNewsPhotoTag.Version _
                        , IPTCNewsPhotoTag.ImageWidth _
-                       , IPTCNewsPhotoTag.ImageLength _
+                       , IPTCNewsPhotoTag.ImageHeight _
                        , IPTCNewsPhotoTag.PixelWidth _
                        , IPTCNewsPhotoTag.PixelHeight
                         Return IPTCValueType.UShort
 
-                    Case IPTCNewsPhotoTag.SupplementType
+                    Case IPTCNewsPhotoTag.SupplementalType
                         Return IPTCValueType.Byte
 
-                    Case IPTCNewsPhotoTag.ColourRepresentation
+                    Case IPTCNewsPhotoTag.ColorRepresentation
                         Return IPTCValueType.UShort
 
-                    Case IPTCNewsPhotoTag.InterchangeColourSpace _
-                       , IPTCNewsPhotoTag.ColourSequence
+                    Case IPTCNewsPhotoTag.InterchangeColorSpace _
+                       , IPTCNewsPhotoTag.ColorSequence
                         Return IPTCValueType.Byte
 
-                    Case IPTCNewsPhotoTag.NumberOfIndexEntries
+                    Case IPTCNewsPhotoTag.NumIndexEntries
                         Return IPTCValueType.UShort
 
                     Case IPTCNewsPhotoTag.BitsPerSample _
-                       , IPTCNewsPhotoTag.SamplingStructure _
+                       , IPTCNewsPhotoTag.SampleStructure _
                        , IPTCNewsPhotoTag.ScanningDirection _
                        , IPTCNewsPhotoTag.ImageRotation _
-                       , IPTCNewsPhotoTag.QuantisationMethod _
+                       , IPTCNewsPhotoTag.QuantizationMethod _
                        , IPTCNewsPhotoTag.ExcursionTolerance _
                        , IPTCNewsPhotoTag.BitsPerComponent
                         Return IPTCValueType.Byte
@@ -276,14 +276,14 @@ Partial Public Class IPTCTag
                 ' Tag stays a Byte and is compared with the enum members directly, unlike
                 ' ValueType, which converts it first.
                 Select Case Tag
-                    Case IPTCEnvelopeTag.RecordVersion
+                    Case IPTCEnvelopeTag.Version
                         Return True
 
                     Case IPTCEnvelopeTag.Destination
                         Return False
 
                     Case IPTCEnvelopeTag.FileFormat _
-                       , IPTCEnvelopeTag.FileFormatVersion _
+                       , IPTCEnvelopeTag.FileVersion _
                        , IPTCEnvelopeTag.ServiceIdentifier _
                        , IPTCEnvelopeTag.EnvelopeNumber
                         Return True
@@ -295,7 +295,7 @@ Partial Public Class IPTCTag
                        , IPTCEnvelopeTag.DateSent _
                        , IPTCEnvelopeTag.TimeSent _
                        , IPTCEnvelopeTag.CodedCharacterSet _
-                       , IPTCEnvelopeTag.UNO _
+                       , IPTCEnvelopeTag.UniqueObjectName _
                        , IPTCEnvelopeTag.ARMIdentifier _
                        , IPTCEnvelopeTag.ARMVersion
                         Return True
@@ -303,7 +303,7 @@ Partial Public Class IPTCTag
 
             Case IPTCRecord.Application
                 Select Case Tag
-                    Case IPTCApplicationTag.RecordVersion _
+                    Case IPTCApplicationTag.Version _
                        , IPTCApplicationTag.ObjectTypeReference _
                        , IPTCApplicationTag.ObjectName _
                        , IPTCApplicationTag.EditStatus _
@@ -327,14 +327,14 @@ Partial Public Class IPTCTag
                        , IPTCApplicationTag.City _
                        , IPTCApplicationTag.SubLocation _
                        , IPTCApplicationTag.ProvinceState _
-                       , IPTCApplicationTag.CountryCode _
-                       , IPTCApplicationTag.CountryName _
+                       , IPTCApplicationTag.CountryPrimaryLocationCode _
+                       , IPTCApplicationTag.CountryPrimaryLocationName _
                        , IPTCApplicationTag.OriginalTransmissionReference _
                        , IPTCApplicationTag.Headline _
                        , IPTCApplicationTag.Credit _
                        , IPTCApplicationTag.Source _
                        , IPTCApplicationTag.CopyrightNotice _
-                       , IPTCApplicationTag.Caption _
+                       , IPTCApplicationTag.CaptionAbstract _
                        , IPTCApplicationTag.RasterizedCaption _
                        , IPTCApplicationTag.ImageType _
                        , IPTCApplicationTag.ImageOrientation _
@@ -351,7 +351,7 @@ Partial Public Class IPTCTag
 
                     Case IPTCApplicationTag.ObjectAttributeReference _
                        , IPTCApplicationTag.SubjectReference _
-                       , IPTCApplicationTag.SupplementalCategory _
+                       , IPTCApplicationTag.SupplementalCategories _
                        , IPTCApplicationTag.Keywords _
                        , IPTCApplicationTag.ContentLocationCode _
                        , IPTCApplicationTag.ContentLocationName _

@@ -77,7 +77,7 @@ tryArg:
       'de:Steuerzeichen auswerten
       'en:Evaluate control characters
       '----------------------
-      If Left(aFiles(lCount), 1) = "." Then
+      If Left(aFiles(lCount), 1) = "-" OrElse Left(aFiles(lCount), 1) = "+" Then
         Select Case aFiles(lCount).ToLower
           Case "-bin"
             gAction = pAction.ExportBin
@@ -170,7 +170,7 @@ tryArg:
         End If
         _Fortschritt.lblStatus.Text = My.Computer.FileSystem.GetName(aFiles(lCount))
         _Fortschritt.Refresh()
-        dStart = Timer
+        dStart = DateAndTime.Timer
         Select Case gAction
           Case pAction.ExportBin
             ExportBin(aFiles(lCount))
@@ -196,7 +196,7 @@ tryArg:
             '---------------------
             DeleteMakerNotes(aFiles(lCount))
         End Select
-        dEnd = Timer
+        dEnd = DateAndTime.Timer
         _Fortschritt.txtStatus.AppendText(Chr(160) + "! " + Math.Round(dEnd - dStart, 4).ToString + "Sekunden")
         _Fortschritt.txtStatus.Refresh()
         _Fortschritt.ProgressBar.PerformStep()
@@ -212,7 +212,7 @@ tryArg:
         Dim strName As String
         Dim lIndex As Integer = 0
         Dim oDir As ReadOnlyCollection(Of String)
-        oDir = My.Computer.FileSystem.GetFiles(aFiles(lCount), SearchOption.SearchTopLevelOnly, "*.jpg",
+        oDir = My.Computer.FileSystem.GetFiles(aFiles(lCount), FileIO.SearchOption.SearchTopLevelOnly, "*.jpg",
                                                                "*.jpe",
                                                                "*.jpeg",
                                                                "*.png",
@@ -228,21 +228,7 @@ tryArg:
                                                                         "*.kdc",
                                                                         "*.mrw",
                                                                         "*.gif",
-                                                                        "*.bmp",
-                                                                        "/ĪɨͦѢ",
-                                                                        "",
-                                                                        "/ĪɱͣѶ",
-                                                                        "/Īɱ͵г",
-                                                                        "",
-                                                                        "/Īɮͧѧ",
-                                                                        "",
-                                                                        "/ĪȰͤѳ",
-                                                                        "/Īɥͤѧ",
-                                                                        "/ĪɮͭѲ",
-                                                                        "/Īɧ͡ѳ",
-                                                                        "",
-                                                                        "/ĪɳͬѲ",
-                                                                        "")
+                                                                        "*.bmp")
         If bStatus Then
           lStart = 0
           _Fortschritt.ProgressBar.Maximum = oDir.Count
@@ -255,7 +241,7 @@ tryArg:
           _Fortschritt.lblStatus.Text = My.Computer.FileSystem.GetName(strName)
           _Fortschritt.lblStatus.Refresh()
           _Fortschritt.Status.Refresh()
-          dStart = Timer
+          dStart = DateAndTime.Timer
           Select Case gAction
             Case pAction.ExportBin
               ExportBin(strName)
@@ -281,7 +267,7 @@ tryArg:
               '---------------------
               DeleteMakerNotes(strName)
           End Select
-          dEnd = Timer
+          dEnd = DateAndTime.Timer
           _Fortschritt.txtStatus.AppendText(Chr(160) + "! " + Math.Round(dEnd - dStart, 4).ToString + "Sekunden")
           _Fortschritt.txtStatus.Update()
           _Fortschritt.ProgressBar.PerformStep()
@@ -354,7 +340,7 @@ tryArg:
   ''-------------------------------
   Private Sub DeleteMakerNotes(ByVal Bild As String)
     Static S As String = ""
-    Select Case (Path.GetExtension(Bild)).ToLower
+    Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ŷɪͬ", ".tif", "*Ůɲͮ", "*ũɲͲ", ".jpeg"
         Using objBild As New RenraRia.Picture.Picture(Bild, False)
           Select Case objBild.ImageType
@@ -402,7 +388,7 @@ tryArg:
   End Sub
   Private Sub DeleteES(ByVal Bild As String)
     Static S As String = ""
-    Select Case (Path.GetExtension(Bild)).ToLower
+    Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ũɲͲ", "*Ůɲͮ", ".jpeg"
         Dim bin As Binary
         bin = New Binary(Nothing, "OŌ", "", BinaryCharSet.Default, -1)
@@ -624,7 +610,7 @@ tryArg:
     Dim x As Integer
     If tmp IsNot Nothing Then
       Select Case tmp.ValueType
-        Case RenraRia.Types.TiffDataType.BYTE
+        Case RenraRia.Picture.TIFF_IFDType.BYTE
           Dim val() As Byte
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -636,7 +622,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.SBYTE
+        Case RenraRia.Picture.TIFF_IFDType.SBYTE
           Dim val() As SByte
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -648,7 +634,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.SHORT
+        Case RenraRia.Picture.TIFF_IFDType.SHORT
           Dim val() As UInt16
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -660,7 +646,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.SSHORT
+        Case RenraRia.Picture.TIFF_IFDType.SSHORT
           Dim val() As Int16
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -672,7 +658,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.LONG
+        Case RenraRia.Picture.TIFF_IFDType.LONG
           Dim val() As UInt32
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -684,7 +670,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.SLONG
+        Case RenraRia.Picture.TIFF_IFDType.SLONG
           Dim val() As Int32
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -696,7 +682,7 @@ tryArg:
             lng += val(x) / mult
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.RATIONAL
+        Case RenraRia.Picture.TIFF_IFDType.RATIONAL
           Dim val() As RenraRia.Types.Bruch_UINT
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -710,7 +696,7 @@ tryArg:
             End If
             mult *= 60
           Next
-        Case RenraRia.Types.TiffDataType.SRATIONAL
+        Case RenraRia.Picture.TIFF_IFDType.SRATIONAL
           Dim val() As RenraRia.Types.Bruch_INT
           If tmp.Length = 1 Then
             ReDim val(0)
@@ -744,7 +730,7 @@ tryArg:
   '-------------------------------
   Private Sub BildDatenExtrahieren(ByVal Bild As String)
     Static S As String = ""
-    Select Case (Path.GetExtension(Bild)).ToLower
+    Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", ".jpeg", "*ũɲͲ", "nŲɮ"
         Dim bin As Binary
         bin = New Binary(Nothing, "OŌ", "", BinaryCharSet.Default, -1)
@@ -870,7 +856,7 @@ tryArg:
         End Try
         obj.IDNumber = 42
         bin = obj.Data()
-        Bild = Path.ChangeExtension(Bild, ".tif")
+        Bild = IO.Path.ChangeExtension(Bild, ".tif")
 
         If bin.WriteFile(Bild) = True Then
           Try
@@ -892,7 +878,7 @@ tryArg:
   Private Sub ImportMeta(ByVal Bild As String)
     Static S As String = ""
     Dim Datei, ext As String
-    ext = Path.GetExtension(Bild)
+    ext = IO.Path.GetExtension(Bild)
     Datei = Left(Bild, Bild.Length - ext.Length)
     Select Case ext.ToLower
       Case ".jpg", "*ŷɪͬ", "*Ůɲͮ", "*ũɲͲ", ".jpeg"

@@ -20,7 +20,7 @@ Public Module Symbol
         If File.Exists(DirSpec) Then
             Return ExtractIcon(form.Handle.ToInt32, DirSpec, -1)
         Else
-            Throw New Path.PathException("", ErrCode.FileNotFound, "", DirSpec)
+            Throw New Path.PathException("", Path.PathException.ErrCode.FileNotFound, "", DirSpec)
         End If
     End Function
 
@@ -39,7 +39,7 @@ Public Module Symbol
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw New Path.PathException(ex.Message, ex, ErrCode.InnerException, "", DirSpec)
+            Throw New Path.PathException(ex.Message, ex, Path.PathException.ErrCode.InnerException, "", DirSpec)
         End Try
     End Function
 #End Region

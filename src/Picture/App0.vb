@@ -66,7 +66,7 @@ Public Class App0
 
 #Region "Methoden"
   Public Function Data() As Binary
-    Dim r As New Binary
+    Dim r As New Binary(Nothing, mv_oConvertM.ByteOrder)
     r.Resize(Length)
     Select Case ExtensionCode
       Case Is = 0
@@ -116,4 +116,28 @@ Public Class App0
   End Function
 #End Region
 End Class
+
+''' <summary>
+''' Identifiers of the JFIF APP0 segment and of its extension segment.
+''' </summary>
+Public Module App0Names
+  Public Const JPEG_Name_APP0 As String = "JFIF"
+  Public Const JPEG_Name_APP0_Extension As String = "JFXX"
+End Module
+
+''' <summary>
+''' Byte-order names that Binary.ByteOrder accepts.
+''' </summary>
+Public Class ByteOrderEnum
+  Public Const bigEndian As String = "BigEndian"
+End Class
+
+''' <summary>
+''' The JFIF density-unit byte.
+''' </summary>
+Public Enum App0_DensityUnits As Byte
+  Neu1 = 0
+  DPI = 1
+  DPCM = 2
+End Enum
 End Namespace

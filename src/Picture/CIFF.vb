@@ -661,7 +661,7 @@ Partial Public Class CIFF
             ' Exif IFD initialisieren
             Dim ExifIFD_7Index As IFDTag
             Dim Subifd As New IFD(mv_Tiff, ExifIFD, NoTrans(""))
-            ExifIFD_7Index = ExifIFD.TagAdd(ExifTag.MakerNote, Nothing, TIFF_IFDType.UNDEFINED)
+            ExifIFD_7Index = ExifIFD.TagAdd(ExifTag.MakerNotes, Nothing, TIFF_IFDType.UNDEFINED)
             ExifIFD_7Index.InternValue = New MakerNotes(mv_Tiff, ExifIFD,
                                                         Nothing, Nothing, Subifd,
                                                         NoTrans(""), MakerNoteManufaktor.Canon)
@@ -918,7 +918,7 @@ Partial Public Class CIFF
 
             Ifd0 = CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
             Ifd0.TagAdd(ExifTag.RelatedImageWidth, Width(), TIFF_IFDType.SHORT)
-            Ifd0.TagAdd(ExifTag.RelatedImageLength, Height(), TIFF_IFDType.SHORT)
+            Ifd0.TagAdd(ExifTag.RelatedImageHeight, Height(), TIFF_IFDType.SHORT)
             Ifd0 = Nothing
             ExifIFD = Nothing
             Return mv_Tiff

@@ -365,6 +365,11 @@ Public Enum ExifTag As UShort
   MPYawAngle = &HB20B
   MPPitchAngle = &HB20C
   MPRollAngle = &HB20D
+  ''' <summary>
+  ''' LONG in the MP attribute IFD, written beside MPIndividualNum; it takes the tag number of
+  ''' MPBaseViewpointNum.
+  ''' </summary>
+  MPFType = &HB204
 #End Region
 #Region "DNG"
   PrintIM = &HC4A5
@@ -454,6 +459,15 @@ Public Enum ExifTag As UShort
 #Region "Windows Padding"
   MSPadding = &HEA1C
   MSOffsetMakerNotes = &HEA1D
+#End Region
+#Region "Panasonic RAW IFD0"
+  ''' <summary>
+  ''' Sensor borders in IFD0 of Panasonic RW2 files; their numbers mean other fields in other IFDs.
+  ''' </summary>
+  SensorTopBorder = &H4
+  SensorLeftBorder = &H5
+  SensorBottomBorder = &H6
+  SensorRightBorder = &H7
 #End Region
 #End Region
   ''' <summary>

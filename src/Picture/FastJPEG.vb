@@ -66,29 +66,29 @@ Namespace Picture
 					End If
 				End If
 				
-				Dim marker As Picture.JPEG_Marker = CType(mv_IOFile.ReadByte(), Picture.JPEG_Marker)
+				Dim marker As Global.RenraRia.Picture.JPEG_Marker = CType(mv_IOFile.ReadByte(), Global.RenraRia.Picture.JPEG_Marker)
 				Select Case marker
-					Case Picture.JPEG_Marker.SOI
+					Case Global.RenraRia.Picture.JPEG_Marker.SOI
 						mv_Markers.Add(New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()})
-					Case Picture.JPEG_Marker.EOI
+					Case Global.RenraRia.Picture.JPEG_Marker.EOI
 						mv_Markers.Add(New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()})
 						Exit Do
-					Case Picture.JPEG_Marker.APP0, _
-							Picture.JPEG_Marker.APP1, _
-							Picture.JPEG_Marker.APP2, _
-							Picture.JPEG_Marker.APP3, _
-							Picture.JPEG_Marker.APP4, _
-							Picture.JPEG_Marker.APP5, _
-							Picture.JPEG_Marker.APP6, _
-							Picture.JPEG_Marker.APP7, _
-							Picture.JPEG_Marker.APP8, _
-							Picture.JPEG_Marker.APP9, _
-							Picture.JPEG_Marker.APP10, _
-							Picture.JPEG_Marker.APP11, _
-							Picture.JPEG_Marker.APP12, _
-							Picture.JPEG_Marker.APP13, _
-							Picture.JPEG_Marker.APP14, _
-							Picture.JPEG_Marker.APP15
+					Case Global.RenraRia.Picture.JPEG_Marker.APP0, _
+							Global.RenraRia.Picture.JPEG_Marker.APP1, _
+							Global.RenraRia.Picture.JPEG_Marker.APP2, _
+							Global.RenraRia.Picture.JPEG_Marker.APP3, _
+							Global.RenraRia.Picture.JPEG_Marker.APP4, _
+							Global.RenraRia.Picture.JPEG_Marker.APP5, _
+							Global.RenraRia.Picture.JPEG_Marker.APP6, _
+							Global.RenraRia.Picture.JPEG_Marker.APP7, _
+							Global.RenraRia.Picture.JPEG_Marker.APP8, _
+							Global.RenraRia.Picture.JPEG_Marker.APP9, _
+							Global.RenraRia.Picture.JPEG_Marker.APP10, _
+							Global.RenraRia.Picture.JPEG_Marker.APP11, _
+							Global.RenraRia.Picture.JPEG_Marker.APP12, _
+							Global.RenraRia.Picture.JPEG_Marker.APP13, _
+							Global.RenraRia.Picture.JPEG_Marker.APP14, _
+							Global.RenraRia.Picture.JPEG_Marker.APP15
 						
 						Dim hash As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
@@ -109,7 +109,7 @@ Namespace Picture
 						End If
 						
 						Select Case hash.Marker
-							Case Picture.JPEG_Marker.APP0
+							Case Global.RenraRia.Picture.JPEG_Marker.APP0
 								Select Case hash.APPName
 									Case "NŅɋ͇"
 										mv_JFIFIndex = mv_Markers.Count()
@@ -126,7 +126,7 @@ Namespace Picture
 												Buffer = Nothing
 										End Select
 								End Select
-							Case Picture.JPEG_Marker.APP1
+							Case Global.RenraRia.Picture.JPEG_Marker.APP1
 								Select Case hash.APPName.ToLower()
 									Case "aŻɫͧ"
 										mv_ExifIndex = mv_Markers.Count
@@ -148,12 +148,12 @@ Namespace Picture
 									Case ""
 										mv_XMPIndex = mv_Markers.Count
 								End Select
-							Case Picture.JPEG_Marker.APP2
+							Case Global.RenraRia.Picture.JPEG_Marker.APP2
 								Select Case hash.APPName.ToLower
 									Case ""
 										mv_ICCIndex.Add(mv_Markers.Count())
 								End Select
-							Case Picture.JPEG_Marker.APP13
+							Case Global.RenraRia.Picture.JPEG_Marker.APP13
 								Select Case hash.APPName.ToLower
 									Case ""
 										mv_IPTCIndex = mv_Markers.Count()
@@ -161,20 +161,20 @@ Namespace Picture
 						End Select
 						mv_IOFile.Seek(next_entry, System.IO.SeekOrigin.Begin)
 						mv_Markers.Add(hash)
-					Case Picture.JPEG_Marker.SOF0, _
-							Picture.JPEG_Marker.SOF1, _
-							Picture.JPEG_Marker.SOF2, _
-							Picture.JPEG_Marker.SOF3, _
-							Picture.JPEG_Marker.SOF5, _
-							Picture.JPEG_Marker.SOF6, _
-							Picture.JPEG_Marker.SOF7, _
-							Picture.JPEG_Marker.SOF8, _
-							Picture.JPEG_Marker.SOF9, _
-							Picture.JPEG_Marker.SOF10, _
-							Picture.JPEG_Marker.SOF11, _
-							Picture.JPEG_Marker.SOF13, _
-							Picture.JPEG_Marker.SOF14, _
-							Picture.JPEG_Marker.SOF15
+					Case Global.RenraRia.Picture.JPEG_Marker.SOF0, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF1, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF2, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF3, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF5, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF6, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF7, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF8, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF9, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF10, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF11, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF13, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF14, _
+							Global.RenraRia.Picture.JPEG_Marker.SOF15
 						
 						Dim h As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
@@ -193,7 +193,7 @@ Namespace Picture
 						
 						mv_IOFile.Seek(next_entry, System.IO.SeekOrigin.Begin)
 						mv_Markers.Add(h)
-					Case Picture.JPEG_Marker.SOS
+					Case Global.RenraRia.Picture.JPEG_Marker.SOS
 						Dim h As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
 						h.Length = conv.getUShort(bytJPEG, 0)
@@ -451,7 +451,7 @@ Namespace Picture
 		
 		Public Property DPI() As RenraRia.Picture.DPI Implements MetaPicture.DPI
 			Get
-				Dim result As New Picture.DPI()
+				Dim result As New Global.RenraRia.Picture.DPI()
 				If mv_JFIFIndex > -1 Then
 					Dim header(13) As Byte
 					mv_IOFile.Position = mv_Markers(mv_JFIFIndex).EntryPoint + 2
@@ -459,14 +459,14 @@ Namespace Picture
 					Dim bin As New Binary(header, "OŌ", "", BinaryCharSet.Default, -1)
 					Dim oApp0 As New App0(bin)
 					Select Case oApp0.Units
-						Case Picture.App0_DensityUnits.Neu1
-							result.Unit = Picture.DPIUnit.Unit
-						Case Picture.App0_DensityUnits.DPI
-							result.Unit = Picture.DPIUnit.DPI
-						Case Picture.App0_DensityUnits.DPCM
-							result.Unit = Picture.DPIUnit.DPCM
+						Case Global.RenraRia.Picture.App0_DensityUnits.Neu1
+							result.Unit = Global.RenraRia.Picture.DPIUnit.Unit
+						Case Global.RenraRia.Picture.App0_DensityUnits.DPI
+							result.Unit = Global.RenraRia.Picture.DPIUnit.DPI
+						Case Global.RenraRia.Picture.App0_DensityUnits.DPCM
+							result.Unit = Global.RenraRia.Picture.DPIUnit.DPCM
 						Case Else
-							result.Unit = Picture.DPIUnit.Unknown
+							result.Unit = Global.RenraRia.Picture.DPIUnit.Unknown
 					End Select
 					result.XResolution = New Bruch_INT(CInt(oApp0.XResolution))
 					result.YResolution = New Bruch_INT(CInt(oApp0.YResolution))
@@ -477,7 +477,7 @@ Namespace Picture
 				End If
 				Return Nothing
 			End Get
-			Set(value As Picture.DPI)
+			Set(value As Global.RenraRia.Picture.DPI)
 			End Set
 		End Property
 		

@@ -198,29 +198,29 @@ Public Class FastTIFF
                                     Return t.TagValue(CType(&H1001, ExifTag))
                                 Else
                                     t = Nothing
-                                    Dim _x As UInt16() = .Value(ExifTag.MakerNote, False, 0)(0).TagValue(CType(&H12, ExifTag))
+                                    Dim _x As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
                                     Return CType(_x(2), Integer)
                                 End If
                             End With
                         Catch ex As NullReferenceException
-                            Return mv_Root.TagValue(ExifTag.Width)
+                            Return mv_Root.TagValue(ExifTag.ImageWidth)
                         End Try
 
                     Case ak.gw("GŌɆ"), ak.gw("NŇɇ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.Width), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.ImageWidth), Integer)
                         Catch
                             Return 0
                         End Try
                     Case ak.gw("MŇɇ"), ak.gw("MŐɖ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Width), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageWidth), Integer)
                         Catch
                             Return 0
                         End Try
                     Case ak.gw("PŐȳ"), ak.gw("FŐɇ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.Width), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.ImageWidth), Integer)
                         Catch
                             Return 0
                         End Try
@@ -234,7 +234,7 @@ Public Class FastTIFF
                                     Case 0
                                         ' sonst ist der ErW vorhanden
                                     Case Else  ' selbst DPPP 4.13 macht das nicht mehr; hier liegt die SubIFD-Info wahrscheinlich richtig
-                                        Return CType(i.TagValue(ExifTag.Width), Integer)
+                                        Return CType(i.TagValue(ExifTag.ImageWidth), Integer)
                                 End Select
                             End With
                         Catch
@@ -248,7 +248,7 @@ Public Class FastTIFF
                         End Try
                     Case ak.gw("PŐɖ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Width), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageWidth), Integer)
                         Catch
                             Return 0
                         End Try
@@ -265,11 +265,11 @@ Public Class FastTIFF
                         End Try
                     Case ak.gw("GŁɓ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Width), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageWidth), Integer)
                         Catch ex As Exception
                         End Try
                 End Select
-                Return CType(mv_Root.TagValue(ExifTag.Width), Integer)
+                Return CType(mv_Root.TagValue(ExifTag.ImageWidth), Integer)
             Catch
                 Return 0
             End Try
@@ -301,29 +301,29 @@ Public Class FastTIFF
                                     Return CType(t.TagValue(CType(&H1002, ExifTag)), Integer)
                                 Else
                                     t = Nothing
-                                    Dim _x As UInt16() = .Value(ExifTag.MakerNote, False, 0)(0).TagValue(CType(&H12, ExifTag))
+                                    Dim _x As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
                                     Return CType(_x(3), Integer)
                                 End If
                             End With
                         Catch ex As NullReferenceException
-                            Return CType(mv_Root.TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.TagValue(ExifTag.ImageLength), Integer)
                         End Try
 
                     Case ak.gw("GŌɆ"), ak.gw("NŇɇ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.ImageLength), Integer)
                         Catch
                             Return 0
                         End Try
                     Case ak.gw("MŇɇ"), ak.gw("MŐɖ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageLength), Integer)
                         Catch
                             Return 0
                         End Try
                     Case ak.gw("PŐȳ"), ak.gw("FŐɇ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(0).TagValue(ExifTag.ImageLength), Integer)
                         Catch
                             Return 0
                         End Try
@@ -336,7 +336,7 @@ Public Class FastTIFF
                                     Case 0
                                         ' sonst ist der ErW vorhanden
                                     Case Else  ' selbst DPPP 4.13 macht das nicht mehr; hier liegt die SubIFD-Info wahrscheinlich richtig
-                                        Return CType(.TagValue(ExifTag.Height), Integer)
+                                        Return CType(.TagValue(ExifTag.ImageLength), Integer)
                                 End Select
                             End With
                         Catch
@@ -350,7 +350,7 @@ Public Class FastTIFF
                         End Try
                     Case ak.gw("PŐɖ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageLength), Integer)
                         Catch
                             Return 0
                         End Try
@@ -367,11 +367,11 @@ Public Class FastTIFF
                         End Try
                     Case ak.gw("GŁɓ")
                         Try
-                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.Height), Integer)
+                            Return CType(mv_Root.Value(ExifTag.SubIFDs)(1).TagValue(ExifTag.ImageLength), Integer)
                         Catch ex As Exception
                         End Try
                 End Select
-                Return CType(mv_Root.TagValue(ExifTag.Height), Integer)
+                Return CType(mv_Root.TagValue(ExifTag.ImageLength), Integer)
             Catch
                 Return 0
             End Try
@@ -384,7 +384,7 @@ Public Class FastTIFF
         Select Case mv_IDName
             Case ak.gw("QŃɖ")
                 Try
-                    Return DirectCast(mv_Root.TagValue(ExifTag.ImageHeight), UShort)
+                    Return DirectCast(mv_Root.TagValue(ExifTag.ImageLength), UShort)
                 Catch ex As Exception
                     Return 0
                 End Try
@@ -545,4 +545,14 @@ Public Class FastTIFF
     End Function
 
 End Class
+
+''' <summary>
+''' Item(i) on a byte array, as the maker-note readers above call it.
+''' </summary>
+Friend Module ByteArrayItem
+    <Runtime.CompilerServices.Extension()> _
+    Friend Function Item(ByVal bytes() As Byte, ByVal index As Integer) As Byte
+        Return bytes(index)
+    End Function
+End Module
 End Namespace

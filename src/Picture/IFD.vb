@@ -141,7 +141,7 @@ Namespace Picture
         mv_Tags(index).ValueType = CType(reader.ReadSHORT(position), TIFF_IFDType) : position += 2UI
         valueCount = reader.ReadLONG(position) : position += 4UI : valueOffset = reader.ReadLONG(position)
         If valueCount <= reader.Size Then
-          If mv_Tags(index).ValueType <= TIFF_IFDType.IFD Then
+          If mv_Tags(index).ValueType <= TIFF_IFDType.SUBIFD Then
             Dim handled As Boolean = False, readDirect As Boolean = False
             If Not mv_IsMakerNotes Then
               Select Case mv_Tags(index).Tag
@@ -156,22 +156,22 @@ Namespace Picture
                     mv_Tags(index).InternValue = New IFD(Root, Me, reader, valueOffset + baseOffset, readSubIfds, ak.gw(""), Nothing, Nothing, Nothing, 0)
                   End If
                   handled = True
-                Case ExifTag.ExifIFD
+                Case ExifTag.ExifIFDPointer
                   If Left(mv_Name, 4) = ak.gw("TŢɥͤ") Then
                     mv_Tags(index).InternValue = New IFD(Root, Me, reader, valueOffset, readSubIfds, ak.gw(""), Nothing, Nothing, Nothing, 0)
                     handled = True
                   Else
                     readDirect = True
                   End If
-                Case ExifTag.InteropIFD
+                Case ExifTag.InteroperabilityIFDPointer
                   If mv_Name <> ak.gw("") Then
                     mv_Tags(index).InternValue = New IFD(Root, Me, reader, valueOffset, readSubIfds, ak.gw(""), Nothing, Nothing, Nothing, 0)
                     handled = True
                   End If
-                Case ExifTag.GPSifd
+                Case ExifTag.GPSInfoIFDPointer
                   mv_Tags(index).InternValue = New IFD(Root, Me, reader, valueOffset, readSubIfds, ak.gw(""), Nothing, Nothing, Nothing, 0)
                   handled = True
-                Case ExifTag.MakerNote
+                Case ExifTag.MakerNotes
                   If mv_Name = ak.gw("") Then
                     hasMakerNotes = True : makerNotesCount = valueCount : makerNotesIndex = CUInt(index)
                     If valueCount > 4 Then
@@ -230,7 +230,7 @@ Namespace Picture
             End If
           End If
           Select Case mv_Tags(index).ValueType
-            Case TIFF_IFDType.IFD : mv_Tags(index).InternValue = New IFD(Root, Me, reader, CUInt(valueOffset + baseOffset), True, ak.gw(""), Nothing, Nothing, Nothing, 0)
+            Case TIFF_IFDType.SUBIFD : mv_Tags(index).InternValue = New IFD(Root, Me, reader, CUInt(valueOffset + baseOffset), True, ak.gw(""), Nothing, Nothing, Nothing, 0)
           End Select
         Else
           rootTiff.Error.Raise(&H80040008, ak.gw("MŅɆ̩") + mv_Name + ak.gw("/īɐ͢ѥԩ") + CStr(CUInt(mv_Tags(index).Tag)) + ak.gw(""), Me.GetType.Name + ak.gw("?ľɍͧѶ"), valueCount) : mv_Tags(index).DirtyTag = True
@@ -807,7 +807,7 @@ Namespace Picture
 
     Public Function Rotate(ByVal degrees As JPEG.RotateDegrees) As Boolean
       Select Case degrees
-        Case JPEG.RotateDegrees.none : Return False
+        Case JPEG.RotateDegrees.Rotate_0 : Return False
       End Select
       Dim rotated As Boolean = False
       If mv_Strips.Length > 0 Then
@@ -834,7 +834,7 @@ Namespace Picture
               Dim height As Integer = CInt(Tag(ExifTag.ImageLength).Value)
               Dim lineBytes As Integer = width * bytesPerPixel ' Bytes per line
               Select Case degrees
-                Case JPEG.RotateDegrees.plus
+                Case JPEG.RotateDegrees.Rotate_90
                   Dim target() As Byte = New Byte(source.GetUpperBound(0)) {}
                   Dim newWidth As Integer = height, newHeight As Integer = width, newLineBytes As Integer = newWidth * bytesPerPixel, sourcePos As Integer = 0, targetPos As Integer = 0
                   For row As Integer = 0 To height - 1
@@ -846,7 +846,7 @@ Namespace Picture
                   Next
                   Tag(ExifTag.ImageWidth).Value = newWidth : Tag(ExifTag.ImageLength).Value = newHeight
                   SetStrips(target, newHeight) : source = Nothing : target = Nothing
-                Case JPEG.RotateDegrees.minus
+                Case JPEG.RotateDegrees.Rotate_270
                   Dim target() As Byte = New Byte(source.GetUpperBound(0)) {}
                   Dim newWidth As Integer = height, newHeight As Integer = width, newLineBytes As Integer = newWidth * bytesPerPixel, sourcePos As Integer = 0, targetPos As Integer = 0
                   For row As Integer = 0 To height - 1

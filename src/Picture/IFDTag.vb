@@ -84,7 +84,7 @@ Partial Public Class IFDTag
                 Try
                     Return CUInt(Value)
                 Catch ex As InvalidCastException
-                    If TypeOf Value Is Binary AndAlso Tag = ExifTag.CurrentIptcNaaData Then Return Value
+                    If TypeOf Value Is Binary AndAlso Tag = ExifTag.IPTCNAA Then Return Value
                 End Try
             Case TIFF_IFDType.RATIONAL
                 If TypeOf Value Is Bruch_UINT Then Return Value
@@ -465,21 +465,21 @@ Partial Public Class IFDTag
     Public Shared Function TiffValueType(ByVal TagNr As ExifTag) As TIFF_IFDType
         Select Case TagNr
             Case ExifTag.VersionID : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.InteropIndex : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.InteropVersion : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.InterOperabilityIndex : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.InterOperabilityVersion : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.NewSubfileType : Return TIFF_IFDType.LONG
             Case ExifTag.SubfileType : Return TIFF_IFDType.SHORT
             Case ExifTag.ImageWidth : Return TIFF_IFDType.LONG
-            Case ExifTag.ImageHeight : Return TIFF_IFDType.LONG
+            Case ExifTag.ImageLength : Return TIFF_IFDType.LONG
             Case ExifTag.BitsPerSample : Return TIFF_IFDType.SHORT
-            Case ExifTag.CompressionType : Return TIFF_IFDType.SHORT
-            Case ExifTag.Photometric : Return TIFF_IFDType.SHORT
+            Case ExifTag.Compression : Return TIFF_IFDType.SHORT
+            Case ExifTag.PhotometricInterpretation : Return TIFF_IFDType.SHORT
             Case ExifTag.Thresholding : Return TIFF_IFDType.SHORT
             Case ExifTag.CellWidth : Return TIFF_IFDType.SHORT
             Case ExifTag.CellLength : Return TIFF_IFDType.SHORT
             Case ExifTag.FillOrder : Return TIFF_IFDType.SHORT
             Case ExifTag.DocumentName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.ASCIIDescription : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.ImageDescription : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.Make : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.Model : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.StripOffsets : Return TIFF_IFDType.LONG
@@ -517,12 +517,12 @@ Partial Public Class IFDTag
             Case ExifTag.TileLength : Return TIFF_IFDType.LONG
             Case ExifTag.TileOffsets : Return TIFF_IFDType.LONG
             Case ExifTag.TileByteCounts : Return TIFF_IFDType.SHORT
-            Case ExifTag.SubIFD : Return TIFF_IFDType.LONG
+            Case ExifTag.SubIFDS : Return TIFF_IFDType.LONG
             Case ExifTag.InkSet : Return TIFF_IFDType.SHORT
             Case ExifTag.InkNames : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.NumberOfInks : Return TIFF_IFDType.SHORT
             Case ExifTag.DotRange : Return TIFF_IFDType.LONG
-            Case ExifTag.TIFFTargetPrinter : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.TargetPrinter : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.ExtraSamples : Return TIFF_IFDType.SHORT
             Case ExifTag.SampleFormat : Return TIFF_IFDType.SHORT
             Case ExifTag.SMinSampleValue : Return TIFF_IFDType.UNDEFINED
@@ -532,53 +532,53 @@ Partial Public Class IFDTag
             Case ExifTag.Indexed : Return TIFF_IFDType.SHORT
             Case ExifTag.OPIProxy : Return TIFF_IFDType.SHORT
             Case ExifTag.JPEGProc : Return TIFF_IFDType.SHORT
-            Case ExifTag.JPEGInterFormat : Return TIFF_IFDType.LONG
-            Case ExifTag.JPEGInterLength : Return TIFF_IFDType.LONG
+            Case ExifTag.JPEGInterchangeFormat : Return TIFF_IFDType.LONG
+            Case ExifTag.JPEGInterchangeFormatLength : Return TIFF_IFDType.LONG
             Case ExifTag.JPEGRestartInterval : Return TIFF_IFDType.SHORT
             Case ExifTag.JPEGLossLessPredictors : Return TIFF_IFDType.SHORT
-            Case ExifTag.JPEGPointTransform : Return TIFF_IFDType.SHORT
+            Case ExifTag.JPEGPointTransforms : Return TIFF_IFDType.SHORT
             Case ExifTag.JPEGQTables : Return TIFF_IFDType.LONG
-            Case ExifTag.JPEGDCTable : Return TIFF_IFDType.LONG
-            Case ExifTag.JPEGACTable : Return TIFF_IFDType.LONG
+            Case ExifTag.JPEGDCTables : Return TIFF_IFDType.LONG
+            Case ExifTag.JPEGACTables : Return TIFF_IFDType.LONG
             Case ExifTag.YCbCrCoefficients : Return TIFF_IFDType.RATIONAL
             Case ExifTag.YCbCrSubSampling : Return TIFF_IFDType.SHORT
             Case ExifTag.YCbCrPositioning : Return TIFF_IFDType.SHORT
-            Case ExifTag.REFBlackWhite : Return TIFF_IFDType.LONG
-            Case ExifTag.XMLPacket : Return TIFF_IFDType.BYTE
+            Case ExifTag.ReferenceBlackWhite : Return TIFF_IFDType.LONG
+            Case ExifTag.XMP : Return TIFF_IFDType.BYTE
             Case ExifTag.RelatedImageFileFormat : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.RelatedImageWidth : Return TIFF_IFDType.SHORT
             Case ExifTag.RelatedImageHeight : Return TIFF_IFDType.SHORT
             Case ExifTag.Rating : Return TIFF_IFDType.SHORT
             Case ExifTag.RatingPercent : Return TIFF_IFDType.SHORT
-            Case ExifTag.ThumbnailData : Return TIFF_IFDType.BYTE
-            Case ExifTag.ThumbnailCompression : Return TIFF_IFDType.SHORT
-            Case ExifTag.ThumbnailResolutionX : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.ThumbnailResolutionY : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.ThumbnailResolutionUnit : Return TIFF_IFDType.SHORT
-            Case ExifTag.InteropIndex0 : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.InteropVersion0 : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.MSThumbnail : Return TIFF_IFDType.BYTE
+            Case ExifTag.MSThumbnailCompression : Return TIFF_IFDType.SHORT
+            Case ExifTag.MSThumbnailXResolution : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.MSThumbnailYResolution : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.MSResolutionUnit : Return TIFF_IFDType.SHORT
+            Case ExifTag.MSInterOperabilityIndex : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.MSInterOperabilityVersion : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.ImageID : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.Copyright : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.ExposureTime : Return TIFF_IFDType.RATIONAL
             Case ExifTag.FNumber : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.CurrentIptcNaaData : Return TIFF_IFDType.LONG
-            Case ExifTag.MiscTagsOffset : Return TIFF_IFDType.LONG
+            Case ExifTag.IPTCNAA : Return TIFF_IFDType.LONG
+            Case ExifTag.IPTCNAA2 : Return TIFF_IFDType.LONG
             Case ExifTag.PhotoshopSettings : Return TIFF_IFDType.BYTE
-            Case ExifTag.Ifd_Exif : Return TIFF_IFDType.LONG
+            Case ExifTag.ExifIFDPointer : Return TIFF_IFDType.LONG
             Case ExifTag.ICCProfile : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.ExposureProgram : Return TIFF_IFDType.SHORT
             Case ExifTag.SpectralSensitivity : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.Ifd_GPS : Return TIFF_IFDType.LONG
+            Case ExifTag.GPSInfoIFDPointer : Return TIFF_IFDType.LONG
             Case ExifTag.ISOSpeedRatings : Return TIFF_IFDType.SHORT
-            Case ExifTag.OptoElectricCOF : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.OECF : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.TimeZoneOffset : Return TIFF_IFDType.SSHORT
             Case ExifTag.SensitivityType : Return TIFF_IFDType.SHORT
             Case ExifTag.StandardOutputSensitivity : Return TIFF_IFDType.LONG
             Case ExifTag.RecommendedExposureIndex : Return TIFF_IFDType.LONG
             Case ExifTag.ISOSpeed : Return TIFF_IFDType.LONG
-            Case ExifTag.ISOSpeedLatitude : Return TIFF_IFDType.LONG
-            Case ExifTag.ISOSpeedLatitude0 : Return TIFF_IFDType.LONG
-            Case ExifTag._ExifVersion : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.ISOSpeedLatitudeyyy : Return TIFF_IFDType.LONG
+            Case ExifTag.ISOSpeedLatitudezzz : Return TIFF_IFDType.LONG
+            Case ExifTag.ExifVersion : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.DateTimeOriginal : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.DateTimeDigitized : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.ComponentsConfiguration : Return TIFF_IFDType.UNDEFINED
@@ -597,24 +597,24 @@ Partial Public Class IFDTag
             Case ExifTag.SecurityClassification : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.ImageHistory : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.SubjectArea : Return TIFF_IFDType.SHORT
-            Case ExifTag.MakerNote : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.MakerNotes : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.UserComment : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.SubSecTime : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.SubSecTimeOriginal : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.SubSecTimeDigitized : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.UnknownXPTitle : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.UnknownXPComment : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.UnknownXPAuthor : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.UnknownXPKeywords : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.UnknownXPSubject : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag._FlashpixVersion : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.XPTitle : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.XPComment : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.XPAuthor : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.XPKeyWord : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.XPTheme : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.FlashPixVersion : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.ColorSpace : Return TIFF_IFDType.SHORT
             Case ExifTag.PixelXDimension : Return TIFF_IFDType.LONG
             Case ExifTag.PixelYDimension : Return TIFF_IFDType.LONG
             Case ExifTag.RelatedSoundFile : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.InteroperabilityIFD : Return TIFF_IFDType.LONG
-            Case ExifTag.FlashEnergy0 : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.SpatialFrequencyResponse0 : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.InteroperabilityIFDPointer : Return TIFF_IFDType.LONG
+            Case ExifTag.FlashEnergy2 : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.SpatialFrequencyResponse : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.FocalPlaneXResolution : Return TIFF_IFDType.RATIONAL
             Case ExifTag.FocalPlaneYResolution : Return TIFF_IFDType.RATIONAL
             Case ExifTag.FocalPlaneResolutionUnit : Return TIFF_IFDType.SHORT
@@ -645,119 +645,119 @@ Partial Public Class IFDTag
             Case ExifTag.LensSerialNumber : Return TIFF_IFDType.ASCIIZ
             Case ExifTag.Gamma : Return TIFF_IFDType.RATIONAL
             Case ExifTag.MPFVersion : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.NumberOfImages : Return TIFF_IFDType.LONG
-            Case ExifTag.MPEntry : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.ImageUIDList : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.TotalFrames : Return TIFF_IFDType.LONG
+            Case ExifTag.MPFNumberOfImages : Return TIFF_IFDType.LONG
+            Case ExifTag.MPFEntry : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.MPFImageUIDList : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.MPFTotalFrames : Return TIFF_IFDType.LONG
             Case ExifTag.MPIndividualNum : Return TIFF_IFDType.LONG
-            Case ExifTag.PanOrientation : Return TIFF_IFDType.LONG
-            Case ExifTag.PanOverlapH : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.PanOverlapV : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.BaseViewpointNum : Return TIFF_IFDType.LONG
-            Case ExifTag.ConvergenceAngle : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.BaselineLength : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.VerticalDivergence : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.AxisDistanceX : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.AxisDistanceY : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.AxisDistanceZ : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.YawAngle : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.PitchAngle : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.RollAngle : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPPanOrientation : Return TIFF_IFDType.LONG
+            Case ExifTag.MPPanOverlap_H : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.MPPanOverlap_V : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.MPBaseViewpointNum : Return TIFF_IFDType.LONG
+            Case ExifTag.MPConvergenceAngle : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPBaselineLength : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPVerticalDivergence : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPAxisDistance_X : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPAxisDistance_Y : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPAxisDistance_Z : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPYawAngle : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPPitchAngle : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.MPRollAngle : Return TIFF_IFDType.SRATIONAL
             Case ExifTag.PrintIM : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.Padding : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.OffsetSchema : Return TIFF_IFDType.SLONG
-            Case ExifTag.CFAPattern0 : Return TIFF_IFDType.BYTE
-            Case ExifTag.CFARepeatPatternDim : Return TIFF_IFDType.SHORT
-            Case ExifTag.ExposureIndex0 : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.FocalPlaneResolutionUnit0 : Return TIFF_IFDType.SHORT
-            Case ExifTag.FocalPlaneXResolution0 : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.FocalPlaneYResolution0 : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.SensingMethod0 : Return TIFF_IFDType.SHORT
-            Case ExifTag.TIFFEPStandardID : Return TIFF_IFDType.BYTE
+            Case ExifTag.MSPadding : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.MSOffsetMakerNotes : Return TIFF_IFDType.SLONG
+            Case ExifTag.TIFF_EPCFAPattern : Return TIFF_IFDType.BYTE
+            Case ExifTag.TIFF_EPCFARepeatPatternDim : Return TIFF_IFDType.SHORT
+            Case ExifTag.TIFF_EPExposureIndex : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.TIFF_EPFocalPlaneResolutionUnit : Return TIFF_IFDType.SHORT
+            Case ExifTag.TIFF_EPFocalPlaneXResolution : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.TIFF_EPFocalPlaneYResolution : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.TIFF_EPSensingMethod : Return TIFF_IFDType.SHORT
+            Case ExifTag.TIFF_EPStandardID : Return TIFF_IFDType.BYTE
             Case ExifTag.BatteryLevel : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.SelfTimeModeInterval : Return TIFF_IFDType.SHORT
+            Case ExifTag.SelfTimerMode : Return TIFF_IFDType.SHORT
             Case ExifTag.ImageNumber : Return TIFF_IFDType.LONG
             Case ExifTag.Noise : Return TIFF_IFDType.Unknown
             Case ExifTag.Interlace : Return TIFF_IFDType.Unknown
             Case ExifTag.SpatialFrequencyResponse : Return TIFF_IFDType.Unknown
             Case ExifTag.DNGVersion : Return TIFF_IFDType.BYTE
             Case ExifTag.DNGBackwardVersion : Return TIFF_IFDType.BYTE
-            Case ExifTag.UniqueCameraModel : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.LocalizedCameraModel : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.CFAPlaneColor : Return TIFF_IFDType.BYTE
-            Case ExifTag.CFALayout : Return TIFF_IFDType.SHORT
-            Case ExifTag.LinearizationTable : Return TIFF_IFDType.SHORT
-            Case ExifTag.BlackLevelRepeatDim : Return TIFF_IFDType.SHORT
-            Case ExifTag.BlackLevel : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.BlackLevelDeltaH : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.BlackLevelDeltaV : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.WhiteLevel : Return TIFF_IFDType.LONG
-            Case ExifTag.DefaultScale : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.DefaultCropOrigin : Return TIFF_IFDType.LONG
-            Case ExifTag.DefaultCropSize : Return TIFF_IFDType.LONG
-            Case ExifTag.ColorMatrix1 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.ColorMatrix2 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.CameraCalibration1 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.CameraCalibration2 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.ReductionMatrix1 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.ReductionMatrix2 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.AnalogBalance : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.AsShotNeutral : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.AsShotWhiteXY : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.BaselineExposure : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.BaselineNoise : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.BaselineSharpness : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.BayerGreenSplit : Return TIFF_IFDType.LONG
-            Case ExifTag.LinearResponseLimit : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.CameraSerialNumber : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.LensInfo : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.ChromaBlurRadius : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.AntiAliasStrength : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.ShadowScale : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGUniqueCameraModel : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGLocalizedCameraModel : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGCFAPlaneColor : Return TIFF_IFDType.BYTE
+            Case ExifTag.DNGCFALayout : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGLinearizationTable : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGBlackLevelRepeatDim : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGBlackLevel : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGBlackLevelDeltaH : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGBlackLevelDeltaV : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGWhiteLevel : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGDefaultScale : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGDefaultCropOrigin : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGDefaultCropSize : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGColorMatrix1 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGColorMatrix2 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGCameraCalibration1 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGCameraCalibration2 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGReductionMatrix1 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGReductionMatrix2 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGAnalogBalance : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGAsShotNeutral : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGAsShotWhiteXY : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGBaselineExposure : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGBaselineNoise : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGBaselineSharpness : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGBayerGreenSplit : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGLinearResponseLimit : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGCameraSerialNumber : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGLensInfo : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGChromaBlurRadius : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGAntiAliasStrength : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGShadowScale : Return TIFF_IFDType.RATIONAL
             Case ExifTag.DNGPrivateData : Return TIFF_IFDType.BYTE
-            Case ExifTag.MakerNoteSafety : Return TIFF_IFDType.SHORT
-            Case ExifTag.CalibrationIlluminant1 : Return TIFF_IFDType.SHORT
-            Case ExifTag.CalibrationIlluminant2 : Return TIFF_IFDType.SHORT
-            Case ExifTag.BestQualityScale : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.RawDataUniqueID : Return TIFF_IFDType.BYTE
-            Case ExifTag.OriginalRawFileName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.OriginalRawFileData : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.ActiveArea : Return TIFF_IFDType.LONG
-            Case ExifTag.MaskedAreas : Return TIFF_IFDType.LONG
-            Case ExifTag.AsShotICCProfile : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.AsShotPreProfileMatrix : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.CurrentICCProfile : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.CurrentPreProfileMatrix : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.ColorimetricReference : Return TIFF_IFDType.SHORT
-            Case ExifTag.CameraCalibrationSignature : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.ProfileCalibrationSignature : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.ExtraCameraProfiles : Return TIFF_IFDType.LONG
-            Case ExifTag.AsShotProfileName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.NoiseReductionApplied : Return TIFF_IFDType.RATIONAL
-            Case ExifTag.ProfileName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.ProfileHueSatMapDims : Return TIFF_IFDType.LONG
-            Case ExifTag.ProfileHueSatMapData1 : Return TIFF_IFDType.FLOAT
-            Case ExifTag.ProfileHueSatMapData2 : Return TIFF_IFDType.FLOAT
-            Case ExifTag.ProfileToneCurve : Return TIFF_IFDType.FLOAT
-            Case ExifTag.ProfileEmbedPolicy : Return TIFF_IFDType.LONG
-            Case ExifTag.ProfileCopyright : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.ForwardMatrix1 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.ForwardMatrix2 : Return TIFF_IFDType.SRATIONAL
-            Case ExifTag.PreviewApplicationName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.PreviewApplicationVersion : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.PreviewSettingsName : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.PreviewSettingsDigest : Return TIFF_IFDType.BYTE
-            Case ExifTag.PreviewColorSpace : Return TIFF_IFDType.LONG
-            Case ExifTag.PreviewDateTime : Return TIFF_IFDType.ASCIIZ
-            Case ExifTag.RawImageDigest : Return TIFF_IFDType.BYTE
-            Case ExifTag.OriginalRawFileDigest : Return TIFF_IFDType.BYTE
-            Case ExifTag.SubTileBlockSize : Return TIFF_IFDType.LONG
-            Case ExifTag.RowInterleaveFactor : Return TIFF_IFDType.LONG
-            Case ExifTag.ProfileLookTableDims : Return TIFF_IFDType.LONG
-            Case ExifTag.ProfileLookTableData : Return TIFF_IFDType.FLOAT
-            Case ExifTag.OpcodeList1 : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.OpcodeList2 : Return TIFF_IFDType.UNDEFINED
-            Case ExifTag.NoiseProfile : Return TIFF_IFDType.DOUBLE
+            Case ExifTag.DNGMakerNoteSafety : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGCalibrationIlluminant1 : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGCalibrationIlluminant2 : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGBestQualityScale : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGRawDataUniqueID : Return TIFF_IFDType.BYTE
+            Case ExifTag.DNGOriginalRawFileName : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGOriginalRawFileData : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGActiveArea : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGMaskedAreas : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGAsShotICCProfile : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGAsShotPreProfileMatrix : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGCurrentICCProfile : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGCurrentPreProfileMatrix : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGColorimetricReference : Return TIFF_IFDType.SHORT
+            Case ExifTag.DNGCameraCalibrationSignature : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGProfileCalibrationSignature : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGExtraCameraProfiles : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGAsShotProfileName : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGNoiseReductionApplied : Return TIFF_IFDType.RATIONAL
+            Case ExifTag.DNGProfileName : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGProfileHueSatMapDims : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGProfileHueSatMapData1 : Return TIFF_IFDType.FLOAT
+            Case ExifTag.DNGProfileHueSatMapData2 : Return TIFF_IFDType.FLOAT
+            Case ExifTag.DNGProfileToneCurve : Return TIFF_IFDType.FLOAT
+            Case ExifTag.DNGProfileEmbedPolicy : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGProfileCopyright : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGForwardMatrix1 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGForwardMatrix2 : Return TIFF_IFDType.SRATIONAL
+            Case ExifTag.DNGPreviewApplicationName : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGPreviewApplicationVersion : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGPreviewSettingsName : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGPreviewSettingsDigest : Return TIFF_IFDType.BYTE
+            Case ExifTag.DNGPreviewColorSpace : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGPreviewDateTime : Return TIFF_IFDType.ASCIIZ
+            Case ExifTag.DNGRawImageDigest : Return TIFF_IFDType.BYTE
+            Case ExifTag.DNGOriginalRawFileDigest : Return TIFF_IFDType.BYTE
+            Case ExifTag.DNGSubTileBlockSize : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGRowInterleaveFactor : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGProfileLookTableDims : Return TIFF_IFDType.LONG
+            Case ExifTag.DNGProfileLookTableData : Return TIFF_IFDType.FLOAT
+            Case ExifTag.DNGOpcodeList1 : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGOpcodeList2 : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGNoiseProfile : Return TIFF_IFDType.DOUBLE
             Case Else : Return TIFF_IFDType.Unknown
         End Select
     End Function
@@ -801,21 +801,21 @@ Partial Public Class IFDTag
     Public Shared Function ParentIFD(ByVal TagNr As ExifTag) As IFDPos
         Select Case TagNr
             Case ExifTag.VersionID : Return IFDPos.Unknown
-            Case ExifTag.InteropIndex : Return IFDPos.IOPIFD
-            Case ExifTag.InteropVersion : Return IFDPos.IOPIFD
+            Case ExifTag.InterOperabilityIndex : Return IFDPos.IOPIFD
+            Case ExifTag.InterOperabilityVersion : Return IFDPos.IOPIFD
             Case ExifTag.NewSubfileType : Return IFDPos.Page
             Case ExifTag.SubfileType : Return IFDPos.Page
             Case ExifTag.ImageWidth : Return IFDPos.Page
-            Case ExifTag.ImageHeight : Return IFDPos.Page
+            Case ExifTag.ImageLength : Return IFDPos.Page
             Case ExifTag.BitsPerSample : Return IFDPos.Page
-            Case ExifTag.CompressionType : Return IFDPos.Page
-            Case ExifTag.Photometric : Return IFDPos.Page
+            Case ExifTag.Compression : Return IFDPos.Page
+            Case ExifTag.PhotometricInterpretation : Return IFDPos.Page
             Case ExifTag.Thresholding : Return IFDPos.Page
             Case ExifTag.CellWidth : Return IFDPos.Page
             Case ExifTag.CellLength : Return IFDPos.Page
             Case ExifTag.FillOrder : Return IFDPos.Page
             Case ExifTag.DocumentName : Return IFDPos.Page
-            Case ExifTag.ASCIIDescription : Return IFDPos.Page
+            Case ExifTag.ImageDescription : Return IFDPos.Page
             Case ExifTag.Make : Return IFDPos.Page
             Case ExifTag.Model : Return IFDPos.Page
             Case ExifTag.StripOffsets : Return IFDPos.Page
@@ -853,12 +853,12 @@ Partial Public Class IFDTag
             Case ExifTag.TileLength : Return IFDPos.Page
             Case ExifTag.TileOffsets : Return IFDPos.Page
             Case ExifTag.TileByteCounts : Return IFDPos.Page
-            Case ExifTag.SubIFD : Return IFDPos.Page
+            Case ExifTag.SubIFDS : Return IFDPos.Page
             Case ExifTag.InkSet : Return IFDPos.Page
             Case ExifTag.InkNames : Return IFDPos.Page
             Case ExifTag.NumberOfInks : Return IFDPos.Page
             Case ExifTag.DotRange : Return IFDPos.Page
-            Case ExifTag.TIFFTargetPrinter : Return IFDPos.Page
+            Case ExifTag.TargetPrinter : Return IFDPos.Page
             Case ExifTag.ExtraSamples : Return IFDPos.Page
             Case ExifTag.SampleFormat : Return IFDPos.Page
             Case ExifTag.SMinSampleValue : Return IFDPos.Page
@@ -868,53 +868,53 @@ Partial Public Class IFDTag
             Case ExifTag.Indexed : Return IFDPos.Page
             Case ExifTag.OPIProxy : Return IFDPos.Page
             Case ExifTag.JPEGProc : Return IFDPos.Page
-            Case ExifTag.JPEGInterFormat : Return IFDPos.Page
-            Case ExifTag.JPEGInterLength : Return IFDPos.Page
+            Case ExifTag.JPEGInterchangeFormat : Return IFDPos.Page
+            Case ExifTag.JPEGInterchangeFormatLength : Return IFDPos.Page
             Case ExifTag.JPEGRestartInterval : Return IFDPos.Page
             Case ExifTag.JPEGLossLessPredictors : Return IFDPos.Page
-            Case ExifTag.JPEGPointTransform : Return IFDPos.Page
+            Case ExifTag.JPEGPointTransforms : Return IFDPos.Page
             Case ExifTag.JPEGQTables : Return IFDPos.Page
-            Case ExifTag.JPEGDCTable : Return IFDPos.Page
-            Case ExifTag.JPEGACTable : Return IFDPos.Page
+            Case ExifTag.JPEGDCTables : Return IFDPos.Page
+            Case ExifTag.JPEGACTables : Return IFDPos.Page
             Case ExifTag.YCbCrCoefficients : Return IFDPos.Page
             Case ExifTag.YCbCrSubSampling : Return IFDPos.Page
             Case ExifTag.YCbCrPositioning : Return IFDPos.Page
-            Case ExifTag.REFBlackWhite : Return IFDPos.Page
-            Case ExifTag.XMLPacket : Return IFDPos.Page
+            Case ExifTag.ReferenceBlackWhite : Return IFDPos.Page
+            Case ExifTag.XMP : Return IFDPos.Page
             Case ExifTag.RelatedImageFileFormat : Return IFDPos.Page
             Case ExifTag.RelatedImageWidth : Return IFDPos.Page
             Case ExifTag.RelatedImageHeight : Return IFDPos.Page
             Case ExifTag.Rating : Return IFDPos.Page
             Case ExifTag.RatingPercent : Return IFDPos.Page
-            Case ExifTag.ThumbnailData : Return IFDPos.Page0
-            Case ExifTag.ThumbnailCompression : Return IFDPos.Page0
-            Case ExifTag.ThumbnailResolutionX : Return IFDPos.Page0
-            Case ExifTag.ThumbnailResolutionY : Return IFDPos.Page0
-            Case ExifTag.ThumbnailResolutionUnit : Return IFDPos.Page0
-            Case ExifTag.InteropIndex0 : Return IFDPos.Page
-            Case ExifTag.InteropVersion0 : Return IFDPos.Page0
+            Case ExifTag.MSThumbnail : Return IFDPos.Page0
+            Case ExifTag.MSThumbnailCompression : Return IFDPos.Page0
+            Case ExifTag.MSThumbnailXResolution : Return IFDPos.Page0
+            Case ExifTag.MSThumbnailYResolution : Return IFDPos.Page0
+            Case ExifTag.MSResolutionUnit : Return IFDPos.Page0
+            Case ExifTag.MSInterOperabilityIndex : Return IFDPos.Page
+            Case ExifTag.MSInterOperabilityVersion : Return IFDPos.Page0
             Case ExifTag.ImageID : Return IFDPos.Page
             Case ExifTag.Copyright : Return IFDPos.Page
             Case ExifTag.ExposureTime : Return IFDPos.ExifIFD
             Case ExifTag.FNumber : Return IFDPos.ExifIFD
-            Case ExifTag.CurrentIptcNaaData : Return IFDPos.Page0
-            Case ExifTag.MiscTagsOffset : Return IFDPos.Page0
+            Case ExifTag.IPTCNAA : Return IFDPos.Page0
+            Case ExifTag.IPTCNAA2 : Return IFDPos.Page0
             Case ExifTag.PhotoshopSettings : Return IFDPos.Page0
-            Case ExifTag.Ifd_Exif : Return IFDPos.Page0
+            Case ExifTag.ExifIFDPointer : Return IFDPos.Page0
             Case ExifTag.ICCProfile : Return IFDPos.Page
             Case ExifTag.ExposureProgram : Return IFDPos.ExifIFD
             Case ExifTag.SpectralSensitivity : Return IFDPos.ExifIFD
-            Case ExifTag.Ifd_GPS : Return IFDPos.Page0
+            Case ExifTag.GPSInfoIFDPointer : Return IFDPos.Page0
             Case ExifTag.ISOSpeedRatings : Return IFDPos.ExifIFD
-            Case ExifTag.OptoElectricCOF : Return IFDPos.ExifIFD
+            Case ExifTag.OECF : Return IFDPos.ExifIFD
             Case ExifTag.TimeZoneOffset : Return IFDPos.ExifIFD
             Case ExifTag.SensitivityType : Return IFDPos.ExifIFD
             Case ExifTag.StandardOutputSensitivity : Return IFDPos.ExifIFD
             Case ExifTag.RecommendedExposureIndex : Return IFDPos.ExifIFD
             Case ExifTag.ISOSpeed : Return IFDPos.ExifIFD
-            Case ExifTag.ISOSpeedLatitude : Return IFDPos.ExifIFD
-            Case ExifTag.ISOSpeedLatitude0 : Return IFDPos.ExifIFD
-            Case ExifTag._ExifVersion : Return IFDPos.ExifIFD
+            Case ExifTag.ISOSpeedLatitudeyyy : Return IFDPos.ExifIFD
+            Case ExifTag.ISOSpeedLatitudezzz : Return IFDPos.ExifIFD
+            Case ExifTag.ExifVersion : Return IFDPos.ExifIFD
             Case ExifTag.DateTimeOriginal : Return IFDPos.ExifIFD
             Case ExifTag.DateTimeDigitized : Return IFDPos.ExifIFD
             Case ExifTag.ComponentsConfiguration : Return IFDPos.ExifIFD
@@ -933,24 +933,24 @@ Partial Public Class IFDTag
             Case ExifTag.SecurityClassification : Return IFDPos.ExifIFD
             Case ExifTag.ImageHistory : Return IFDPos.ExifIFD
             Case ExifTag.SubjectArea : Return IFDPos.ExifIFD
-            Case ExifTag.MakerNote : Return IFDPos.ExifIFD
+            Case ExifTag.MakerNotes : Return IFDPos.ExifIFD
             Case ExifTag.UserComment : Return IFDPos.ExifIFD
             Case ExifTag.SubSecTime : Return IFDPos.ExifIFD
             Case ExifTag.SubSecTimeOriginal : Return IFDPos.ExifIFD
             Case ExifTag.SubSecTimeDigitized : Return IFDPos.ExifIFD
-            Case ExifTag.UnknownXPTitle : Return IFDPos.Page0
-            Case ExifTag.UnknownXPComment : Return IFDPos.Page0
-            Case ExifTag.UnknownXPAuthor : Return IFDPos.Page0
-            Case ExifTag.UnknownXPKeywords : Return IFDPos.Page0
-            Case ExifTag.UnknownXPSubject : Return IFDPos.Page0
-            Case ExifTag._FlashpixVersion : Return IFDPos.ExifIFD
+            Case ExifTag.XPTitle : Return IFDPos.Page0
+            Case ExifTag.XPComment : Return IFDPos.Page0
+            Case ExifTag.XPAuthor : Return IFDPos.Page0
+            Case ExifTag.XPKeyWord : Return IFDPos.Page0
+            Case ExifTag.XPTheme : Return IFDPos.Page0
+            Case ExifTag.FlashPixVersion : Return IFDPos.ExifIFD
             Case ExifTag.ColorSpace : Return IFDPos.ExifIFD
             Case ExifTag.PixelXDimension : Return IFDPos.ExifIFD
             Case ExifTag.PixelYDimension : Return IFDPos.ExifIFD
             Case ExifTag.RelatedSoundFile : Return IFDPos.ExifIFD
-            Case ExifTag.InteroperabilityIFD : Return IFDPos.ExifIFD
-            Case ExifTag.FlashEnergy0 : Return IFDPos.ExifIFD
-            Case ExifTag.SpatialFrequencyResponse0 : Return IFDPos.ExifIFD
+            Case ExifTag.InteroperabilityIFDPointer : Return IFDPos.ExifIFD
+            Case ExifTag.FlashEnergy2 : Return IFDPos.ExifIFD
+            Case ExifTag.SpatialFrequencyResponse : Return IFDPos.ExifIFD
             Case ExifTag.FocalPlaneXResolution : Return IFDPos.ExifIFD
             Case ExifTag.FocalPlaneYResolution : Return IFDPos.ExifIFD
             Case ExifTag.FocalPlaneResolutionUnit : Return IFDPos.ExifIFD
@@ -981,100 +981,100 @@ Partial Public Class IFDTag
             Case ExifTag.LensSerialNumber : Return IFDPos.ExifIFD
             Case ExifTag.Gamma : Return IFDPos.ExifIFD
             Case ExifTag.PrintIM : Return IFDPos.Page0
-            Case ExifTag.Padding : Return IFDPos.Unknown
-            Case ExifTag.OffsetSchema : Return IFDPos.ExifIFD
-            Case ExifTag.CFAPattern0 : Return IFDPos.Page0
-            Case ExifTag.CFARepeatPatternDim : Return IFDPos.Page0
-            Case ExifTag.ExposureIndex0 : Return IFDPos.Page0
-            Case ExifTag.FocalPlaneResolutionUnit0 : Return IFDPos.Page0
-            Case ExifTag.FocalPlaneXResolution0 : Return IFDPos.Page0
-            Case ExifTag.FocalPlaneYResolution0 : Return IFDPos.Page0
-            Case ExifTag.SensingMethod0 : Return IFDPos.Page0
-            Case ExifTag.TIFFEPStandardID : Return IFDPos.Page0
+            Case ExifTag.MSPadding : Return IFDPos.Unknown
+            Case ExifTag.MSOffsetMakerNotes : Return IFDPos.ExifIFD
+            Case ExifTag.TIFF_EPCFAPattern : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPCFARepeatPatternDim : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPExposureIndex : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPFocalPlaneResolutionUnit : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPFocalPlaneXResolution : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPFocalPlaneYResolution : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPSensingMethod : Return IFDPos.Page0
+            Case ExifTag.TIFF_EPStandardID : Return IFDPos.Page0
             Case ExifTag.BatteryLevel : Return IFDPos.Page0
-            Case ExifTag.SelfTimeModeInterval : Return IFDPos.ExifIFD
+            Case ExifTag.SelfTimerMode : Return IFDPos.ExifIFD
             Case ExifTag.ImageNumber : Return IFDPos.ExifIFD
             Case ExifTag.Noise : Return IFDPos.Unknown
             Case ExifTag.Interlace : Return IFDPos.Unknown
             Case ExifTag.SpatialFrequencyResponse : Return IFDPos.Page0
             Case ExifTag.DNGVersion : Return IFDPos.Page0
             Case ExifTag.DNGBackwardVersion : Return IFDPos.Page0
-            Case ExifTag.UniqueCameraModel : Return IFDPos.Page0
-            Case ExifTag.LocalizedCameraModel : Return IFDPos.Page0
-            Case ExifTag.CFAPlaneColor : Return IFDPos.Unknown
-            Case ExifTag.CFALayout : Return IFDPos.Unknown
-            Case ExifTag.LinearizationTable : Return IFDPos.Unknown
-            Case ExifTag.BlackLevelRepeatDim : Return IFDPos.Unknown
-            Case ExifTag.BlackLevel : Return IFDPos.Unknown
-            Case ExifTag.BlackLevelDeltaH : Return IFDPos.Unknown
-            Case ExifTag.BlackLevelDeltaV : Return IFDPos.Unknown
-            Case ExifTag.WhiteLevel : Return IFDPos.Unknown
-            Case ExifTag.DefaultScale : Return IFDPos.Unknown
-            Case ExifTag.DefaultCropOrigin : Return IFDPos.Unknown
-            Case ExifTag.DefaultCropSize : Return IFDPos.Unknown
-            Case ExifTag.ColorMatrix1 : Return IFDPos.Page0
-            Case ExifTag.ColorMatrix2 : Return IFDPos.Page0
-            Case ExifTag.CameraCalibration1 : Return IFDPos.Page0
-            Case ExifTag.CameraCalibration2 : Return IFDPos.Page0
-            Case ExifTag.ReductionMatrix1 : Return IFDPos.Page0
-            Case ExifTag.ReductionMatrix2 : Return IFDPos.Page0
-            Case ExifTag.AnalogBalance : Return IFDPos.Page0
-            Case ExifTag.AsShotNeutral : Return IFDPos.Page0
-            Case ExifTag.AsShotWhiteXY : Return IFDPos.Page0
-            Case ExifTag.BaselineExposure : Return IFDPos.Page0
-            Case ExifTag.BaselineNoise : Return IFDPos.Page0
-            Case ExifTag.BaselineSharpness : Return IFDPos.Page0
-            Case ExifTag.BayerGreenSplit : Return IFDPos.Unknown
-            Case ExifTag.LinearResponseLimit : Return IFDPos.Page0
-            Case ExifTag.CameraSerialNumber : Return IFDPos.Page0
-            Case ExifTag.LensInfo : Return IFDPos.Page0
-            Case ExifTag.ChromaBlurRadius : Return IFDPos.Unknown
-            Case ExifTag.AntiAliasStrength : Return IFDPos.Unknown
-            Case ExifTag.ShadowScale : Return IFDPos.Page0
+            Case ExifTag.DNGUniqueCameraModel : Return IFDPos.Page0
+            Case ExifTag.DNGLocalizedCameraModel : Return IFDPos.Page0
+            Case ExifTag.DNGCFAPlaneColor : Return IFDPos.Unknown
+            Case ExifTag.DNGCFALayout : Return IFDPos.Unknown
+            Case ExifTag.DNGLinearizationTable : Return IFDPos.Unknown
+            Case ExifTag.DNGBlackLevelRepeatDim : Return IFDPos.Unknown
+            Case ExifTag.DNGBlackLevel : Return IFDPos.Unknown
+            Case ExifTag.DNGBlackLevelDeltaH : Return IFDPos.Unknown
+            Case ExifTag.DNGBlackLevelDeltaV : Return IFDPos.Unknown
+            Case ExifTag.DNGWhiteLevel : Return IFDPos.Unknown
+            Case ExifTag.DNGDefaultScale : Return IFDPos.Unknown
+            Case ExifTag.DNGDefaultCropOrigin : Return IFDPos.Unknown
+            Case ExifTag.DNGDefaultCropSize : Return IFDPos.Unknown
+            Case ExifTag.DNGColorMatrix1 : Return IFDPos.Page0
+            Case ExifTag.DNGColorMatrix2 : Return IFDPos.Page0
+            Case ExifTag.DNGCameraCalibration1 : Return IFDPos.Page0
+            Case ExifTag.DNGCameraCalibration2 : Return IFDPos.Page0
+            Case ExifTag.DNGReductionMatrix1 : Return IFDPos.Page0
+            Case ExifTag.DNGReductionMatrix2 : Return IFDPos.Page0
+            Case ExifTag.DNGAnalogBalance : Return IFDPos.Page0
+            Case ExifTag.DNGAsShotNeutral : Return IFDPos.Page0
+            Case ExifTag.DNGAsShotWhiteXY : Return IFDPos.Page0
+            Case ExifTag.DNGBaselineExposure : Return IFDPos.Page0
+            Case ExifTag.DNGBaselineNoise : Return IFDPos.Page0
+            Case ExifTag.DNGBaselineSharpness : Return IFDPos.Page0
+            Case ExifTag.DNGBayerGreenSplit : Return IFDPos.Unknown
+            Case ExifTag.DNGLinearResponseLimit : Return IFDPos.Page0
+            Case ExifTag.DNGCameraSerialNumber : Return IFDPos.Page0
+            Case ExifTag.DNGLensInfo : Return IFDPos.Page0
+            Case ExifTag.DNGChromaBlurRadius : Return IFDPos.Unknown
+            Case ExifTag.DNGAntiAliasStrength : Return IFDPos.Unknown
+            Case ExifTag.DNGShadowScale : Return IFDPos.Page0
             Case ExifTag.DNGPrivateData : Return IFDPos.Unknown
-            Case ExifTag.MakerNoteSafety : Return IFDPos.Page0
-            Case ExifTag.CalibrationIlluminant1 : Return IFDPos.Page0
-            Case ExifTag.CalibrationIlluminant2 : Return IFDPos.Page0
-            Case ExifTag.BestQualityScale : Return IFDPos.Unknown
-            Case ExifTag.RawDataUniqueID : Return IFDPos.Page0
-            Case ExifTag.OriginalRawFileName : Return IFDPos.Page0
-            Case ExifTag.OriginalRawFileData : Return IFDPos.Page0
-            Case ExifTag.ActiveArea : Return IFDPos.Unknown
-            Case ExifTag.MaskedAreas : Return IFDPos.Unknown
-            Case ExifTag.AsShotICCProfile : Return IFDPos.Page0
-            Case ExifTag.AsShotPreProfileMatrix : Return IFDPos.Page0
-            Case ExifTag.CurrentICCProfile : Return IFDPos.Page0
-            Case ExifTag.CurrentPreProfileMatrix : Return IFDPos.Page0
-            Case ExifTag.ColorimetricReference : Return IFDPos.Page0
-            Case ExifTag.CameraCalibrationSignature : Return IFDPos.Page0
-            Case ExifTag.ProfileCalibrationSignature : Return IFDPos.Page0
-            Case ExifTag.ExtraCameraProfiles : Return IFDPos.Page0
-            Case ExifTag.AsShotProfileName : Return IFDPos.Page0
-            Case ExifTag.NoiseReductionApplied : Return IFDPos.Unknown
-            Case ExifTag.ProfileName : Return IFDPos.Page0
-            Case ExifTag.ProfileHueSatMapDims : Return IFDPos.Page0
-            Case ExifTag.ProfileHueSatMapData1 : Return IFDPos.Page0
-            Case ExifTag.ProfileHueSatMapData2 : Return IFDPos.Page0
-            Case ExifTag.ProfileToneCurve : Return IFDPos.Page0
-            Case ExifTag.ProfileEmbedPolicy : Return IFDPos.Page0
-            Case ExifTag.ProfileCopyright : Return IFDPos.Page0
-            Case ExifTag.ForwardMatrix1 : Return IFDPos.Page0
-            Case ExifTag.ForwardMatrix2 : Return IFDPos.Page0
-            Case ExifTag.PreviewApplicationName : Return IFDPos.Page0
-            Case ExifTag.PreviewApplicationVersion : Return IFDPos.Page0
-            Case ExifTag.PreviewSettingsName : Return IFDPos.Page0
-            Case ExifTag.PreviewSettingsDigest : Return IFDPos.Page0
-            Case ExifTag.PreviewColorSpace : Return IFDPos.Page0
-            Case ExifTag.PreviewDateTime : Return IFDPos.Page0
-            Case ExifTag.RawImageDigest : Return IFDPos.Page0
-            Case ExifTag.OriginalRawFileDigest : Return IFDPos.Page0
-            Case ExifTag.SubTileBlockSize : Return IFDPos.Page0
-            Case ExifTag.RowInterleaveFactor : Return IFDPos.Page0
-            Case ExifTag.ProfileLookTableDims : Return IFDPos.Page0
-            Case ExifTag.ProfileLookTableData : Return IFDPos.Page0
-            Case ExifTag.OpcodeList1 : Return IFDPos.Unknown
-            Case ExifTag.OpcodeList2 : Return IFDPos.Unknown
-            Case ExifTag.NoiseProfile : Return IFDPos.Unknown
+            Case ExifTag.DNGMakerNoteSafety : Return IFDPos.Page0
+            Case ExifTag.DNGCalibrationIlluminant1 : Return IFDPos.Page0
+            Case ExifTag.DNGCalibrationIlluminant2 : Return IFDPos.Page0
+            Case ExifTag.DNGBestQualityScale : Return IFDPos.Unknown
+            Case ExifTag.DNGRawDataUniqueID : Return IFDPos.Page0
+            Case ExifTag.DNGOriginalRawFileName : Return IFDPos.Page0
+            Case ExifTag.DNGOriginalRawFileData : Return IFDPos.Page0
+            Case ExifTag.DNGActiveArea : Return IFDPos.Unknown
+            Case ExifTag.DNGMaskedAreas : Return IFDPos.Unknown
+            Case ExifTag.DNGAsShotICCProfile : Return IFDPos.Page0
+            Case ExifTag.DNGAsShotPreProfileMatrix : Return IFDPos.Page0
+            Case ExifTag.DNGCurrentICCProfile : Return IFDPos.Page0
+            Case ExifTag.DNGCurrentPreProfileMatrix : Return IFDPos.Page0
+            Case ExifTag.DNGColorimetricReference : Return IFDPos.Page0
+            Case ExifTag.DNGCameraCalibrationSignature : Return IFDPos.Page0
+            Case ExifTag.DNGProfileCalibrationSignature : Return IFDPos.Page0
+            Case ExifTag.DNGExtraCameraProfiles : Return IFDPos.Page0
+            Case ExifTag.DNGAsShotProfileName : Return IFDPos.Page0
+            Case ExifTag.DNGNoiseReductionApplied : Return IFDPos.Unknown
+            Case ExifTag.DNGProfileName : Return IFDPos.Page0
+            Case ExifTag.DNGProfileHueSatMapDims : Return IFDPos.Page0
+            Case ExifTag.DNGProfileHueSatMapData1 : Return IFDPos.Page0
+            Case ExifTag.DNGProfileHueSatMapData2 : Return IFDPos.Page0
+            Case ExifTag.DNGProfileToneCurve : Return IFDPos.Page0
+            Case ExifTag.DNGProfileEmbedPolicy : Return IFDPos.Page0
+            Case ExifTag.DNGProfileCopyright : Return IFDPos.Page0
+            Case ExifTag.DNGForwardMatrix1 : Return IFDPos.Page0
+            Case ExifTag.DNGForwardMatrix2 : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewApplicationName : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewApplicationVersion : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewSettingsName : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewSettingsDigest : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewColorSpace : Return IFDPos.Page0
+            Case ExifTag.DNGPreviewDateTime : Return IFDPos.Page0
+            Case ExifTag.DNGRawImageDigest : Return IFDPos.Page0
+            Case ExifTag.DNGOriginalRawFileDigest : Return IFDPos.Page0
+            Case ExifTag.DNGSubTileBlockSize : Return IFDPos.Page0
+            Case ExifTag.DNGRowInterleaveFactor : Return IFDPos.Page0
+            Case ExifTag.DNGProfileLookTableDims : Return IFDPos.Page0
+            Case ExifTag.DNGProfileLookTableData : Return IFDPos.Page0
+            Case ExifTag.DNGOpcodeList1 : Return IFDPos.Unknown
+            Case ExifTag.DNGOpcodeList2 : Return IFDPos.Unknown
+            Case ExifTag.DNGNoiseProfile : Return IFDPos.Unknown
             Case Else : Return IFDPos.Unknown
         End Select
     End Function
@@ -1085,6 +1085,11 @@ Partial Public Class IFDTag
         tmp.ValueType = ValueType
         tmp.Value = mv_Value
         Return tmp
+    End Function
+
+    ''' <summary>Name (IDName) of the Tiff the tag belongs to.</summary>
+    Private Function TiffName() As String
+        Return Root.IDName
     End Function
 End Class
 End Namespace

@@ -1197,8 +1197,8 @@ Namespace Picture
 			End With
 			With MPOPropertyIFD()
 				.TagAdd(ExifTag.MPIndividualNum, 1, TIFF_IFDType.LONG)
-				.TagAdd(ExifTag.PanOrientation, offx, TIFF_IFDType.SRATIONAL)
-				.TagAdd(ExifTag.PanOverlap_H, offset.Clone, TIFF_IFDType.SRATIONAL)
+				.TagAdd(ExifTag.MPPanOrientation, offx, TIFF_IFDType.SRATIONAL)
+				.TagAdd(ExifTag.MPPanOverlap_H, offset.Clone, TIFF_IFDType.SRATIONAL)
 			End With
 
 			_MPOJPEGs.Add(image)
@@ -1218,8 +1218,8 @@ Namespace Picture
 
 			ifd.TagAdd(ExifTag.MPFType, MPOEntries().Count, TIFF_IFDType.LONG)
 			ifd.TagAdd(ExifTag.MPIndividualNum, 1, TIFF_IFDType.LONG)
-			ifd.TagAdd(ExifTag.PanOrientation, offy, TIFF_IFDType.SRATIONAL)
-			ifd.TagAdd(ExifTag.PanOverlap_H, offset, TIFF_IFDType.RATIONAL)
+			ifd.TagAdd(ExifTag.MPPanOrientation, offy, TIFF_IFDType.SRATIONAL)
+			ifd.TagAdd(ExifTag.MPPanOverlap_H, offset, TIFF_IFDType.RATIONAL)
 			ifd = Nothing
 
 			Me.WriteMPEntries() 'Create the MPF tags

@@ -1,11 +1,12 @@
 Namespace Picture
 ''' <summary>
-''' Values are the byte that follows the &amp;HFF prefix. DATA and Empty share 0, the stuffed byte
-''' in FF 00.
+''' Values are the byte that follows the &amp;HFF prefix. DATA, Empty and None share 0, the stuffed
+''' byte in FF 00.
 ''' </summary>
 Public Enum JPEG_Marker As Byte
   DATA = &H0
   Empty = &H0
+  None = &H0
   TEM = &H1
   SOF0 = &HC0
   SOF1 = &HC1

@@ -91,7 +91,7 @@ Namespace Picture
     End Sub
     '------------------------------------------------------------------------------------
     Public Function GetChunks( _
-                  ByVal ReturnTyp As Type) As Object
+                  ByVal ReturnTyp As System.Type) As Object
       If ReturnTyp Is GetType(String()) Then
         Dim Names() As String
         ReDim Names(Me._Chunks.Count - 1)
@@ -109,7 +109,7 @@ Namespace Picture
     End Function
     '------------------------------------------------------------------------------------
     Public Function GetChunks( _
-                  ByVal ReturnTyp As Type, _
+                  ByVal ReturnTyp As System.Type, _
                   ByVal ParamArray ChunkName() As String) As Object
       Dim X As Integer = ChunkName.Length
       Do While X <> 0
@@ -136,7 +136,7 @@ Namespace Picture
     End Function
     '------------------------------------------------------------------------------------
     Public Function GetChunks( _
-                  ByVal ReturnTyp As Type, _
+                  ByVal ReturnTyp As System.Type, _
                   ByVal Start As Integer, _
                   ByVal [End] As Integer) As Object
       If ReturnTyp Is GetType(String()) Then

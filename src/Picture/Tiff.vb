@@ -17,7 +17,7 @@ Namespace Picture
 		''' </summary>
 		Public Event IsChanged()
 
-		Public [Error] As RenraRia.util.ErrorContainer = New ErrorContainer("Tiff")
+		Public [Error] As RenraRia.ErrorContainer = New ErrorContainer("Tiff")
 
 		Public Enum Type As Integer
 			Unknown = 0
@@ -256,7 +256,7 @@ Namespace Picture
 			End If
 
 			Select Case _Type
-				Case IFDPos.Undefined
+				Case IFDPos.Unknown
 					Return Nothing
 				Case IFDPos.ExifIFD
 					Dim tmptag As IFDTag = mv_IFD.Tag(ExifTag.ExifIFDPointer)
@@ -265,7 +265,7 @@ Namespace Picture
 					Else
 						Return TryCast(tmptag.Value, IFD)
 					End If
-				Case IFDPos.InteroperabilitySubIFD
+				Case IFDPos.IOPIFD
 					Dim tmptag As IFDTag = mv_IFD.Tag(ExifTag.ExifIFDPointer)
 					If tmptag Is Nothing Then
 						Return Nothing
@@ -451,7 +451,7 @@ Namespace Picture
 						' Store an ASCII user comment with its character code prefix
 						tmptag = exif_ifd.Tag(ExifTag.UserComment)
 						If tmptag IsNot Nothing Then
-							If tmptag.ValueType = TIFF_IFDType.ASCII Then
+							If tmptag.ValueType = TIFF_IFDType.ASCIIZ Then
 								Dim comment As String = CStr(tmptag.Value)
 								If Left(comment, 8).TrimEnd(New Char() {Chr(0), " "c}).ToUpper = "Dŗɀ͋ш" Then
 									comment = Mid(comment, 9)
@@ -459,7 +459,7 @@ Namespace Picture
 
 								exif_ifd.TagDelete(ExifTag.UserComment)
 								If String.IsNullOrEmpty(comment) = False Then
-									exif_ifd.TagAdd(ExifTag.UserComment, Encoding.Default.GetBytes("Dŗɀ͋ш" & StrDup(3, Chr(0)) & comment), TIFF_IFDType.UNDEFINED)
+									exif_ifd.TagAdd(ExifTag.UserComment, System.Text.Encoding.Default.GetBytes("Dŗɀ͋ш" & StrDup(3, Chr(0)) & comment), TIFF_IFDType.UNDEFINED)
 								End If
 							End If
 						End If
@@ -716,7 +716,7 @@ Namespace Picture
 
 			' 1. If the IFD passed in already contains a thumbnail, then do nothing
 			Select Case _as
-				Case JPEG.ThumbCreate.Exif_Thumb
+				Case JPEG.ThumbCreate.IfNotExist
 					Dim currently As IFD = mv_IFD
 					Do While currently IsNot Nothing
 						If currently.ThumbNailExists = False Then
@@ -771,9 +771,9 @@ make_thumb:
 				Dim j As JPEG
 				If big.Width > &HA0 OrElse big.Height > &HA0 Then
 					' Resize image
-					j = New JPEG(GetFastResizedImage(big, &HA0), 75, SubSampling.YCbCr4x4)
+					j = New JPEG(GetFastResizedImage(big, &HA0), 75, SubSampling.Sampling_4_4_4)
 				Else
-					j = New JPEG(big, 75, SubSampling.YCbCr4x4)
+					j = New JPEG(big, 75, SubSampling.Sampling_4_4_4)
 				End If
 
 				big.Dispose()
@@ -1506,7 +1506,7 @@ make_tiff:
 					If TypeOf thumbData Is Binary Then
 						Dim thumb As New JPEG(thumbData)
 						If thumb.Width() > 160 OrElse thumb.Height() > 160 Then
-							thumb = New JPEG(thumb.GetThumbFromPicture(), 75, SubSampling.YCbCr4x4)
+							thumb = New JPEG(thumb.GetThumbFromPicture(), 75, SubSampling.Sampling_4_4_4)
 						End If
 
 						thumbData = Nothing
@@ -1575,7 +1575,7 @@ make_tiff:
 						small = CType(bmp.GetThumbnailImage(CInt(160 * aspect), 160, callb, emptyptr), Bitmap)
 					End If
 
-					Dim thm As New JPEG(small, 75, SubSampling.YCbCr4x4)
+					Dim thm As New JPEG(small, 75, SubSampling.Sampling_4_4_4)
 					thm.ConvertToThumbnail()
 					thm.ExifImport(Me)
 
@@ -1592,7 +1592,7 @@ make_tiff:
 							thmPage.TagAdd(296, 2)
 						Case "Nōɒ"
 							If mv_IFD.TagExists(ExifTag.XMP) Then
-								SmallFillExifFromXMP(thmPage.Root, Encoding.UTF8.GetString(CType(mv_IFD.Tag(ExifTag.XMP).Value, Byte())))
+								SmallFillExifFromXMP(thmPage.Root, System.Text.Encoding.UTF8.GetString(CType(mv_IFD.Tag(ExifTag.XMP).Value, Byte())))
 							End If
 						Case "Eńɇ"
 							thmPage.TagDelete(46275)
@@ -1646,7 +1646,7 @@ make_tiff:
 						Catch
 						End Try
 
-						epThumb = New JPEG(reducedImage, 75, SubSampling.YCbCr4x4)
+						epThumb = New JPEG(reducedImage, 75, SubSampling.Sampling_4_4_4)
 					End If
 
 					epThumb.ConvertToThumbnail()

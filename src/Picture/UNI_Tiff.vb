@@ -3,7 +3,7 @@ Public Interface UNI_Tiff
     ''' <summary>
     ''' Returns UNI_Tiff itself, so EXIF data is read through this same interface.
     ''' </summary>
-    Function ExifObject() As Picture.UNI_Tiff
+    Function ExifObject() As Global.RenraRia.Picture.UNI_Tiff
     Function IPTCExists() As Boolean
     Function IPTCObject() As Binary
     Function ExifExists() As Boolean

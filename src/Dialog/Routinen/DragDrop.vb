@@ -57,7 +57,7 @@ Public Class DragDrop
          For lvIndex = 0 To lvFiles.Length - 1
             If Not File.Exists(lvFiles(lvIndex)) Then Continue For
 
-            Dim lvExtension = Path.GetExtension(lvFiles(lvIndex)).ToLower
+            Dim lvExtension = IO.Path.GetExtension(lvFiles(lvIndex)).ToLower
 
             Select Case lvExtension
                Case ".lnk"

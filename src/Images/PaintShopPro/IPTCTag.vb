@@ -2,12 +2,9 @@ Imports System.Text
 Imports RenraRia.Types
 Imports System.Drawing.Imaging
 
-Namespace Images.PaintShopPro
 #Region " IPTCTag "
 
 Partial Public Class IPTCTag
-
-    Private mv_Value As Binary
 
 #Region " Class Interface "
 
@@ -15,7 +12,7 @@ Partial Public Class IPTCTag
     ''' Eleven or more bytes yield four fields read from offsets 0, 2, 4 and 6; bytes after offset 8
     ''' are not read.
     ''' </summary>
-    Private Function GetTimeValue() As UTCDateTime
+    Private Function getTime() As UTCDateTime
         Select Case mv_Value.Count
             Case Is >= 11
                 Try
@@ -47,7 +44,7 @@ Partial Public Class IPTCTag
         End Select
     End Function
 
-    Private Function GetDateValue() As Date
+    Private Function getDate() As Date
         Try
             ' The first eight bytes are read as a four-digit year, a two-digit month and a
             ' two-digit day. DateSerial carries out-of-range parts over, so month 13 becomes
@@ -63,7 +60,29 @@ Partial Public Class IPTCTag
         End Try
     End Function
 
-    Private Sub SetUShortValue(ByVal p_Value As Object, Optional ByVal p_Default As UInt16 = 0)
+    ''' <summary>
+    ''' Stores a time as IIM text "HHMMSS+HHMM": from a UTCDateTime, a Date (local offset), text or a Binary.
+    ''' </summary>
+    Private Sub setTime(ByVal p_Value As Object)
+        If TypeOf p_Value Is Date Then
+            p_Value = CDate(p_Value).ToString("HHmmsszzz", Globalization.CultureInfo.InvariantCulture).Replace(":", "")
+        ElseIf TypeOf p_Value Is UTCDateTime Then
+            p_Value = p_Value.ToString
+        End If
+        setString(p_Value, 11, Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Stores a date as IIM text "CCYYMMDD": from a Date, text a Date can be read from, other text or a Binary.
+    ''' </summary>
+    Private Sub setDate(ByVal p_Value As Object)
+        If TypeOf p_Value Is Date OrElse (TypeOf p_Value Is String AndAlso IsDate(p_Value)) Then
+            p_Value = CDate(p_Value).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+        End If
+        setString(p_Value, 8, Nothing, Nothing)
+    End Sub
+
+    Private Sub setUShort(ByVal p_Value As Object, Optional ByVal p_Default As UInt16 = 0)
         ' Sizing first means every path below writes into exactly two bytes.
         mv_Value.Resize(2)
         If TypeOf p_Value Is Binary Then
@@ -84,7 +103,7 @@ Partial Public Class IPTCTag
         mv_Value.setUShort(0, p_Default)
     End Sub
 
-    Private Sub SetByteValue(ByVal p_Value As Object, Optional ByVal p_Default As Byte = 0)
+    Private Sub setByte(ByVal p_Value As Object, Optional ByVal p_Default As Byte = 0)
         mv_Value.Resize(1)
         If TypeOf p_Value Is Binary Then
             ' Binary value
@@ -103,7 +122,7 @@ Partial Public Class IPTCTag
         mv_Value.setByte(0, p_Default)
     End Sub
 
-    Private Sub SetStringValue( _
+    Private Sub setString( _
         ByVal p_Value As Object, _
         Optional ByVal p_MaxLength As Integer = -1, _
         Optional ByVal p_LeftTrim As String = Nothing, _
@@ -194,4 +213,3 @@ Partial Public Class IPTCTag
 End Class
 
 #End Region
-End Namespace

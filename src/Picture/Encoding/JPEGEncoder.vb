@@ -1202,8 +1202,8 @@ Namespace Picture.Encoding
             End Function
 
             ''' <summary>
-            ''' SOI and EOI are added only when missing. DQT, every SOF type from SOF_Start to
-            ''' SOF_End, DHT and SOS are deleted and replaced, so the file is described as baseline
+            ''' SOI and EOI are added only when missing. DQT, every SOF type from SOF0 to
+            ''' SOF15, DHT and SOS are deleted and replaced, so the file is described as baseline
             ''' with this encoder's tables whatever it held before.
             ''' </summary>
             Public Shared Sub WriteJpegMarker(ByVal jpegFile As JPEG, ByVal jpg As JPEGCodingData, Optional ByVal IsThumbnail As Boolean = False)
@@ -1230,7 +1230,7 @@ Namespace Picture.Encoding
                 jpegFile.MarkerAdd(DQTMarker(jpg))
 
                 'Replaces The Start Of Frame With Image Width And Height
-                jpegFile.MarkerDelete(JPEG_Marker.SOF_Start, JPEG_Marker.SOF_End, -1)
+                jpegFile.MarkerDelete(JPEG_Marker.SOF0, JPEG_Marker.SOF15, -1)
 
                 With jpg
                     jpegFile.MarkerAdd(SOF0Marker(.Size.Width, .Size.Height))

@@ -35,7 +35,7 @@ Public Class Style
       Return DirectCast(lvMethodInfoGet.Invoke(Control, New Object() {ControlStyles}), Boolean)
    End Function
 
-   Public Shared Sub SetComboHeight(ByVal Combobox As ComboBox, ByVal Height As Integer)
+   Public Shared Sub SetComboHeight(ByVal Combobox As System.Windows.Forms.ComboBox, ByVal Height As Integer)
       SendMessage(Combobox.Handle, Messages.SetItemHeight, New IntPtr(-1), New IntPtr(Height))
    End Sub
 
