@@ -73,7 +73,7 @@ Public Class ComboBox
                     .SelectedIndex = lngIndex2
                 ElseIf lngIndex1 > lngIndex2 Then
                     ' Es war ein höherer Eintrag als der selectierte
-                    .SelectedIndex = .SelectedIndex - 1
+                    .SelectedIndex = lngIndex1 - 1
                 Else
                     ' Es war ein niedrigerer
                 End If

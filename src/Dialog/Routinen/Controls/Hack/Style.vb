@@ -19,8 +19,8 @@ Public Class Style
       _MethodInfoSet.Invoke(_Control, New Object() {ControlStyles, enabled})
    End Sub
 
-   Public Function GetStyle(ByVal ControlStyles As ControlStyles, ByVal enabled As Boolean) As ControlStyles
-      Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {ControlStyles}), ControlStyles)
+   Public Function GetStyle(ByVal ControlStyles As ControlStyles, ByVal enabled As Boolean) As Boolean
+      Return DirectCast(_MethodInfoGet.Invoke(_Control, New Object() {ControlStyles}), Boolean)
    End Function
 
    Public Shared Sub SetStyle(ByVal Control As Control, ByVal ControlStyles As ControlStyles, ByVal enabled As Boolean)
