@@ -113,13 +113,11 @@ Namespace Picture.Encoding
         End Sub
 
         ''' <summary>
-        ''' Quality is used directly as the scale factor, without QualityScaling, unlike the
-        ''' overload that takes Quality before the writer. The whole file, SOI through EOI, goes to
-        ''' binWriter.
+        ''' The whole file, SOI through EOI, goes to binWriter.
         ''' </summary>
         Public Shared Sub EncodeImage(ByVal Image As Image, ByVal binWriter As BinaryWriter, ByVal Quality As Single, Optional ByVal IsThumbnail As Boolean = False)
             Using jpg As New JPEGCodingData(Image)
-                jpg.Encode(Quality, binWriter, IsThumbnail)
+                jpg.Encode(QualityScaling(Quality), binWriter, IsThumbnail)
             End Using
         End Sub
 
@@ -479,6 +477,9 @@ Namespace Picture.Encoding
                     Next X
                 Next Y
 
+                ' The bits left in the last byte are filled with 1 bits.
+                If HuffBytePos < 7 Then Output_Bits(New BitString With {.length = CByte(HuffBytePos + 1), .value = CUShort(BitMask(HuffBytePos + 1) - 1)}, binWriter)
+
                 ' EOI marker.
                 binWriter.Write(CByte(&HFF))
                 binWriter.Write(CByte(&HD9))
@@ -511,6 +512,9 @@ Namespace Picture.Encoding
                                 Encode_DU(FDCT_Quantize(Cr_Data, FDCT_CbCr_Quantization_Table), DC_Cr, Cb_DC_Huffman_Table, Cb_AC_Huffman_Table, binWriter)
                             Next X
                         Next Y
+
+                        ' The bits left in the last byte are filled with 1 bits.
+                        If HuffBytePos < 7 Then Output_Bits(New BitString With {.length = CByte(HuffBytePos + 1), .value = CUShort(BitMask(HuffBytePos + 1) - 1)}, binWriter)
 
                         ' Pushes everything written so far into ms before ms.ToArray reads it.
                         binWriter.Flush()
@@ -1032,7 +1036,7 @@ Namespace Picture.Encoding
             ''' writes 0 at those places.
             ''' </summary>
             Public Shared Function App0Marker() As JPEGMarker
-                Dim ms = New Binary(Nothing, "", ChrW(&H4A) + ChrW(&H46) + ChrW(&H49) + ChrW(&H46), BinaryCharSet.Default, -1)
+                Dim ms = New Binary(Nothing, "BigEndian", ChrW(&H4A) + ChrW(&H46) + ChrW(&H49) + ChrW(&H46), BinaryCharSet.Default, -1)
 
                 ms.Resize(14)
 
@@ -1055,7 +1059,7 @@ Namespace Picture.Encoding
             ''' offset 0.
             ''' </summary>
             Public Shared Function SOF0Marker(ByVal Width As Integer, ByVal Height As Integer) As JPEGMarker
-                Dim ms = New Binary(Nothing, "", "", BinaryCharSet.Default, -1)
+                Dim ms = New Binary(Nothing, "BigEndian", "", BinaryCharSet.Default, -1)
 
                 ms.Resize(15)
 
