@@ -32,7 +32,7 @@ Public Class IPTC
       Dim newTag As IPTCTag
       Dim escapeText As String = ""
       Dim parts() As String
-      stream.ByteOrder = "II"
+      stream.ByteOrder = "MM"
       Do While index < stream.Count
 
         ' IIM Directory tag
@@ -73,7 +73,7 @@ Public Class IPTC
             Else
 
               ' Empty data
-              newTag.BinaryValue = New Binary(Nothing, "II", "", BinaryCharSet.Default, -1)
+              newTag.BinaryValue = New Binary(Nothing, "MM", "", BinaryCharSet.Default, -1)
             End If
 
             ' go to next record
@@ -102,13 +102,13 @@ Public Class IPTC
       Loop
 
       ' Get coded character set tag, overwrite sequences if set outside
-      codedTags = Tag(IPTCEnvelopeTag.CodedCharacterSet.ToString)
+      codedTags = Tag(IPTCRecord.Envelope, IPTCEnvelopeTag.CodedCharacterSet)
       If newSequences IsNot Nothing Then mv_Sequences = newSequences
 
       ' Get correct codeset from escape sequence
       If codedTags.Length > 0 Then
         Select Case codedTags(0).ValueType
-          Case IPTCValueType.String
+          Case IPTCValueType.Binary
 
             ' Data contains escape sequence and hex value as nullterminated string
             parts = CType(codedTags(0).Value, Binary).getString(0, -1).Split(CChar(ChrW(&H1BS)))
@@ -169,7 +169,7 @@ Public Class IPTC
       Dim index, size As Integer
 
       ' Create output stream, set codepage if needed
-      Dim result As New Binary(Nothing, "II", "IPTC", mv_CodeSet, -1)
+      Dim result As New Binary(Nothing, "MM", "IPTC", mv_CodeSet, -1)
       Select Case mv_CodeSet
         Case BinaryCharSet.CodePage
           result.CodePageNumber = mv_CodePage

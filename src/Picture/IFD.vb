@@ -230,7 +230,7 @@ Namespace Picture
             End If
           End If
           Select Case mv_Tags(index).ValueType
-            Case TIFF_IFDType.SUBIFD : mv_Tags(index).InternValue = New IFD(Root, Me, reader, CUInt(valueOffset + baseOffset), True, ak.gw(""), Nothing, Nothing, Nothing, 0)
+            Case TIFF_IFDType.SUBIFD : mv_Tags(index).InternValue = New IFD(Root, Me, reader, CUInt(valueOffset + baseOffset), True, ak.gw(""), Nothing, Nothing, Nothing, baseOffset)
           End Select
         Else
           rootTiff.Error.Raise(&H80040008, ak.gw("MŅɆ̩") + mv_Name + ak.gw("/īɐ͢ѥԩ") + CStr(CUInt(mv_Tags(index).Tag)) + ak.gw(""), Me.GetType.Name + ak.gw("?ľɍͧѶ"), valueCount) : mv_Tags(index).DirtyTag = True

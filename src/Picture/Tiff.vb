@@ -124,7 +124,7 @@ Namespace Picture
 				[Error].Add(t.Error)
 				Exit Sub
 			Else
-				mv_ByteOrder = t.ByteOrder
+				ByteOrder = t.ByteOrder
 				mv_TiffStart = t.IFDStart
 			End If
 
@@ -156,7 +156,6 @@ Namespace Picture
 
 			mv_bAbsoluteAddress = bAbsoluteAddress
 			mv_IDName = IDName
-			mv_IDNumber = IDNumber
 			IsMakerNotes = True
 
 			mv_ByteOrder = input.ReadSTRING(At, 2)
@@ -168,10 +167,11 @@ Namespace Picture
 			End Select
 
 			Dim Save As String = input.ByteOrder
-			input.ByteOrder = (Save)
+			input.ByteOrder = (mv_ByteOrder)
 			Try
+				mv_IDNumber = input.ReadSHORT(At + 2UI)
 				mv_TiffStart = input.ReadLONG(At + 4UI)
-				mv_IFD = New IFD(Me, Me, input, At + mv_TiffStart, bAbsoluteAddress, "")
+				mv_IFD = New IFD(Me, Me, input, At + mv_TiffStart, bAbsoluteAddress, "", Nothing, Nothing, Nothing, If(bAbsoluteAddress, 0, CInt(At)))
 			Finally
 				input.ByteOrder = (Save)
 			End Try
@@ -320,7 +320,7 @@ Namespace Picture
 		''' <summary>
 		''' Gets/Sets the ByteOrder of the TIFF Image. This describes whether the format is Big-Endian (Motorola/Sun/PowerPC) or Little-Endian (Intel)
 		''' </summary>
-		''' <value>Either "II" = Intel Little-Endian (default), or "MM" = Motorola Big-Endian. "?" swaps the current order.</value>
+		''' <value>Either "II" = Intel Little-Endian (default), or "MM" = Motorola Big-Endian. "?" swaps the current order. The names of the converters (IConvert, MConvert), as TiffStruct reports them, set "II" or "MM".</value>
 		Public Property ByteOrder() As String Implements UNI_Tiff.ByteOrder
 
 			Get
@@ -330,9 +330,9 @@ Namespace Picture
 			Set(ByVal Value As String)
 				Value = Value.ToUpper
 				Select Case Value
-					Case "II"
+					Case "II", New IConvert().ByteOrder.ToUpper
 						mv_ByteOrder = "II"
-					Case "MM"
+					Case "MM", New MConvert().ByteOrder.ToUpper
 						mv_ByteOrder = "MM"
 					Case "?"
 						If mv_ByteOrder = "II" Then
@@ -412,10 +412,8 @@ Namespace Picture
 
 			result.Resize(CUInt(DataLength())) ' You are supposed get length before writing data
 			' Write TIFX header
-			If mv_ByteOrder = "MM" Then
-				result.WriteSTRING(0, mv_ByteOrder) ' Motorola
-				result.ByteOrder = (mv_ByteOrder)
-			End If
+			result.WriteSTRING(0, mv_ByteOrder) ' "II" Intel or "MM" Motorola
+			result.ByteOrder = (mv_ByteOrder)
 			result.WriteSHORT(2, mv_IDNumber) ' 42 for Tiff, 85 for your format
 			result.WriteLONG(4, data_at)
 

@@ -127,7 +127,7 @@ Public Class TiffStruct
                 Me.Error.Raise(3, mv_IDName & "#įȡ" & ErrString(3), Me.GetType.Name & "/" & mv_aFunctions(mv_FunctionNr), mv_Tiff.getUShort(2))
                 'Wenn das Tiff-Flag falsch gesetzt ist, wird ein IDNumber-Fehler ausgelöst (Exception)
                 'Trotzdem die Daten ins neue Format konvertieren
-                mv_Tiff.ByteOrder = New String(ChrW(Asc(mv_Tiff.ByteOrder) Xor 4), 2)
+                mv_Tiff.ByteOrder = New String(ChrW(Asc(mv_Tiff.getString(0, 2)) Xor 4), 2)
                 uiNumber = mv_Tiff.getUShort(2)
                 If uiNumber <> mv_IDNumber Then
                     Me.Error.Raise(2, String.Format(ErrString(2), mv_IDName), Me.GetType.Name & "/" & mv_aFunctions(mv_FunctionNr), mv_Tiff.getUShort(2))
