@@ -63,7 +63,7 @@ Public Class CiffIccTests
         Assert.Equal(thumb, c.ThumbNail().toArray())
     End Sub
 
-    <Fact(Skip:="waits for MakerNotes and the JPEG parser (issue 3)")>
+    <Fact>
     Public Sub CiffBuildsExifAndTheThmOfACrw()
         Dim thumb As Byte() = Nothing
         Dim c As CIFF = Crw(thumb)
