@@ -54,20 +54,9 @@ Public MustInherit Class Bruch : Implements ICloneable
                 Loop
                 If Math.Abs(d) > Long.MaxValue Then Return False
                 num = CLng(Decimal.Round(d))
-                Dim g As Long = GCF(Math.Abs(num), den)
-                If g > 1 Then num \= g : den \= g
                 Return True
         End Select
         Return False
-    End Function
-
-    Private Shared Function GCF(ByVal a As Long, ByVal b As Long) As Long
-        Do While b <> 0
-            Dim temp = a Mod b
-            a = b
-            b = temp
-        Loop
-        Return If(a = 0, 1, a)
     End Function
 
     ''' <summary>
