@@ -189,8 +189,8 @@ Namespace Picture
 						If .DependentImage2EntryNo = index Then .DependentImage2EntryNo = 0
 					End With
 				Next
-				_MPOJPEGs.RemoveAt(index - 1)
-				_MPEntries.RemoveAt(index - 1)
+				_MPOJPEGs.RemoveAt(index)
+				_MPEntries.RemoveAt(index)
 				buffer = New Binary(Nothing, _MPF.ByteOrder, "", BinaryCharSet.Default, -1)
 				buffer.Resize(_MPEntries.Count * 16)
 				offset = 0
@@ -486,6 +486,8 @@ Namespace Picture
 						result.setByteArrayByCursor(bytes, -1)
 				End Select
 			Next
+			'DataLength zählt die MPF-Struktur zur Kennung hinzu
+			If _MPOMarker IsNot Nothing Then _MPOMarker.Data.Resize(cMPOID.Length)
 
 			For i = 1 To _MPOJPEGs.Count - 1
 				With _MPEntries(i)
