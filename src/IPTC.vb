@@ -367,7 +367,7 @@ Public Class IPTC
       Dim currentTag As IPTCTag = mv_IPTCTags(tagIndex)
       Select Case currentTag.ValueType
 
-        Case IPTCValueType.String
+        Case IPTCValueType.Binary
 
           ' Change of value
           Select Case currentTag.Section
@@ -426,7 +426,7 @@ Public Class IPTC
       Dim currentTag As IPTCTag = mv_IPTCTags(tagIndex)
       Select Case currentTag.ValueType
 
-        Case IPTCValueType.String
+        Case IPTCValueType.Binary
 
           ' Change of value
           Select Case currentTag.Section
