@@ -1896,9 +1896,9 @@ make_tiff:
 
 							Case TIFF_IFDType.SHORT, TIFF_IFDType.SSHORT
 								Try
-									res.XResolution = New Bruch_UINT(CUInt(t.Value))
+									res.YResolution = New Bruch_UINT(CUInt(t.Value))
 								Catch
-									res.XResolution = New Bruch_UINT(CType(Math.Abs(CInt(t.Value)), UInt32))
+									res.YResolution = New Bruch_UINT(CType(Math.Abs(CInt(t.Value)), UInt32))
 								End Try
 
 							Case TIFF_IFDType.LONG, TIFF_IFDType.SBYTE, TIFF_IFDType.UNDEFINED, TIFF_IFDType.SLONG

@@ -56,6 +56,16 @@ Public Class TiffTests
         Assert.Equal({&HFF, &HD8}, data.Skip(preview).Take(2).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub DpiReadsShortResolutionsIntoTheirOwnAxes()
+        Dim s As New MemoryStream(), w As New BinaryWriter(s)
+        w.Write({&H49, &H49, 42, 0, 8, 0, 0, 0})
+        w.Write(2S) : Entry(w, &H11A, 3, 1, 96) : Entry(w, &H11B, 3, 1, 72) : w.Write(0)
+        Dim d As DPI = New Tiff(New Binary(s.ToArray(), "II")).DPI
+        Assert.Equal(96.0, d.XResolution.ToDouble())
+        Assert.Equal(72.0, d.YResolution.ToDouble())
+    End Sub
+
     Private Shared Sub Entry(w As BinaryWriter, tag As Integer, type As Integer, count As Integer, value As Integer)
         w.Write(CUShort(tag)) : w.Write(CUShort(type)) : w.Write(count) : w.Write(value)
     End Sub
