@@ -28,7 +28,7 @@ Public Class Binary
         If Not String.IsNullOrEmpty(ByteOrder) Then Me.ByteOrder = ByteOrder
         Select Case CharSet
             Case BinaryCharSet.CodePage
-                If CodePage >= 0 Then CodePageNumber = CodePage
+                If CodePage >= 0 Then CodePageNumber = CodePage Else Me.CharSet = CharSet
             Case Else
                 Me.CharSet = CharSet
         End Select
@@ -1074,7 +1074,7 @@ Public Class Binary
                 Case -1 : Length = mv_TextConvert.GetByteCount(Value)
                 Case Is > mv_TextConvert.GetByteCount(Value) : Length = mv_TextConvert.GetByteCount(Value)
             End Select
-            mv_TextConvert.GetBytes(Value, 0, Value.Length, mv_Array, Start)
+            Array.Copy(mv_TextConvert.GetBytes(Value), 0, mv_Array, Start, Length)
             Return True
         Catch ex As Exception
             [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString _

@@ -92,10 +92,12 @@
         RaiseEvent OnError(ThrowErr)
         RaiseEvent OnResize()
         If RunErrHandler(ThrowErr) Then
-            ReDim Preserve mv_aError(mv_lError)
-            ThrowErr.Raise()
-            mv_aError(mv_lError) = ThrowErr
-            mv_lError += 1
+            SyncLock mv_ThreadSync
+                ReDim Preserve mv_aError(mv_lError)
+                ThrowErr.Raise()
+                mv_aError(mv_lError) = ThrowErr
+                mv_lError += 1
+            End SyncLock
         End If
     End Sub
 
@@ -104,10 +106,12 @@
     ''' OnError.
     ''' </summary>
     Public Sub Raise(ByRef Err As ErrorSingle)
-        ReDim Preserve mv_aError(mv_lError)
-        Err.Raise(Err)
-        mv_aError(mv_lError) = Err
-        mv_lError += 1
+        SyncLock mv_ThreadSync
+            ReDim Preserve mv_aError(mv_lError)
+            Err.Raise(Err)
+            mv_aError(mv_lError) = Err
+            mv_lError += 1
+        End SyncLock
         RaiseEvent OnResize()
         RaiseEvent OnError(Err)
     End Sub

@@ -90,14 +90,14 @@ Public Class ErrorSingle
         If Not bFull Then
             Return Number.ToString & " - " & Description.ToString
         ElseIf bFull = True Then
-            Return Number.ToString & " - " & Description.ToString & " - " & Creator.ToString & " - " & Cause.ToString
+            Return Number.ToString & " - " & Description.ToString & " - " & Creator.ToString & " - " & If(Cause, "").ToString
         Else
             Return Nothing
         End If
     End Function
 
     Public Function ToStringHex() As String
-        Return Number.ToString("X") & " - " & Description.ToString & " - " & Creator.ToString & " - " & Cause.ToString
+        Return Number.ToString("X") & " - " & Description.ToString & " - " & Creator.ToString & " - " & If(Cause, "").ToString
     End Function
 #End Region
 

@@ -42,9 +42,9 @@ Public Class IConvert
     End Function
 
     Public Function setUShort(ByVal Source() As Byte, ByVal Offset As Integer, ByVal Value As UShort) As Boolean Implements Convert.setUShort
-        ' The loop body runs at most once and returns True. When Offset is beyond the loop bound,
-        ' nothing is written and False is returned.
-        For i As Integer = Offset To Source.Length
+        ' The body runs only when both bytes fit in Source; otherwise nothing is written and the
+        ' result is False.
+        For i As Integer = Offset + 1 To Source.Length - 1
             Source(Offset) = CByte(Value And &HFF)
             Source(Offset + 1) = CByte((Value >> 8) And &HFF)
             Return 1
@@ -52,7 +52,7 @@ Public Class IConvert
     End Function
 
     Public Function setShort(ByVal Source() As Byte, ByVal Offset As Integer, ByVal Value As Short) As Boolean Implements Convert.setShort
-        For i As Integer = Offset To Source.Length
+        For i As Integer = Offset + 1 To Source.Length - 1
             Select Case Math.Sign(Value) + 1
                 ' Negative values are written as two's complement by hand. For example, -2 becomes
                 ' Abs(-1) = 1, and inverting the bytes gives FE FF. Adding 1 first keeps -32768 in

@@ -38,9 +38,9 @@ Public Class MConvert
     End Function
 
     Public Function setUShort(ByVal Source() As Byte, ByVal Offset As Integer, ByVal Value As UShort) As Boolean Implements Convert.setUShort
-        ' The loop body runs at most once and returns True. When Offset is beyond the loop bound,
-        ' nothing is written and False is returned.
-        For i As Integer = Offset To Source.Length
+        ' The body runs only when both bytes fit in Source; otherwise nothing is written and the
+        ' result is False.
+        For i As Integer = Offset + 1 To Source.Length - 1
             Source(Offset) = CByte((Value >> 8) And &HFF)
             Source(Offset + 1) = CByte(Value And &HFF)
             Return 1

@@ -130,7 +130,7 @@ Public Module Path
                                     Case "pfdir"
                                         FolderPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles)
                                     Case "ffdir"
-                                        aPlaceHolderNew = RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "CurrentVersion", "")
+                                        aPlaceHolderNew = RegValue("SOFTWARE\Mozilla\Mozilla Firefox\" & RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "CurrentVersion", "") & "\Main", "Install Directory", "")
                                         If String.IsNullOrEmpty(aPlaceHolderNew) Then Throw New PathException("FF-Dir not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
                                         FolderPath = aPlaceHolderNew
                                     Case "ffdatadir"
@@ -155,20 +155,22 @@ Public Module Path
 
     Public Function FFPath() As String
         FFPath = RegValue("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\firefox.exe", "", "")
+        FFPath = Left(FFPath, Math.Max(0, InStrRev(FFPath, "\", , CompareMethod.Text) - 1))
         If String.IsNullOrEmpty(FFPath) Then
             FFPath = RegValue("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\App Paths\firefox.exe", "", "")
+            FFPath = Left(FFPath, Math.Max(0, InStrRev(FFPath, "\", , CompareMethod.Text) - 1))
             If String.IsNullOrEmpty(FFPath) Then
                 FFPath = RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "Install Directory", "")
                 If String.IsNullOrEmpty(FFPath) Then
                     FFPath = RegValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\Mozilla Firefox", "UninstallString", "")
                     If Not String.IsNullOrEmpty(FFPath) Then
-                        FFPath = Left(FFPath, InStr(1, FFPath, "\", CompareMethod.Text) - 2)
+                        FFPath = Left(FFPath, Math.Max(0, InStrRev(FFPath, "\", , CompareMethod.Text) - 1))
                     Else
                         FFPath = RegValue("SOFTWARE\Wow6432Node\Mozilla\Mozilla Firefox", "Install Directory", "")
                         If String.IsNullOrEmpty(FFPath) Then
                             FFPath = RegValue("WOW6432Node\Microsoft\Windows\CurrentVersion\App Paths\firefox.exe", "", "")
                             If Not String.IsNullOrEmpty(FFPath) Then
-                                FFPath = Left(FFPath, InStr(1, FFPath, "\", CompareMethod.Text) - 2)
+                                FFPath = Left(FFPath, Math.Max(0, InStrRev(FFPath, "\", , CompareMethod.Text) - 1))
                             End If
                         End If
                     End If
@@ -188,7 +190,7 @@ Public Module Path
 
     Private Function RegValue(ByVal KeyPath As String, ByVal KeyName As String, ByVal DefaultValue As String) As String
         Try
-            Return My.Computer.Registry.GetValue(KeyPath, KeyName, DefaultValue).ToString()
+            Return My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\" & KeyPath, KeyName, DefaultValue).ToString()
         Catch ex As Exception
             Return Nothing
         End Try
@@ -374,7 +376,7 @@ Public Module Path
         End Select
         If Not Path.Contains(":\") Then
             If Path.Substring(0, 1) = "\" Then
-                Path = My.Computer.FileSystem.GetDriveInfo(Path).Name & Path.Substring(1)
+                Path = My.Computer.FileSystem.GetDriveInfo(Environment.CurrentDirectory).Name & Path.Substring(1)
             Else
                 If String.IsNullOrEmpty(Base) Then Base = Environment.GetFolderPath(System.Environment.SpecialFolder.MyDocuments)
                 Path = System.IO.Path.Combine(Base.TrimEnd("\"c, " "c), Path)

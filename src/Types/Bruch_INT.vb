@@ -136,13 +136,13 @@ Namespace Types
                 _an = mv_Numerator \ _gcf
                 _ias = mv_Denominator \ _gcf
                 _rest = _an / _ias
-                _whole = Fix(Math.Abs(_rest))
+                _whole = Fix(_rest)
                 Select Case _whole
-                    Case Is > 0 : _s = _whole.ToString
+                    Case Is <> 0 : _s = _whole.ToString
                 End Select
-                Select Case mv_Denominator
+                Select Case _ias
                     Case Is <> 1
-                        _s &= TextResources.GetText("!") & (_an - (_whole * _ias)).ToString
+                        _s &= TextResources.GetText("!") & If(_whole = 0, _an, Math.Abs(_an - (_whole * _ias))).ToString
                         _s &= TextResources.GetText(".") & _ias.ToString
                 End Select
                 Select Case Len(_s)
@@ -211,7 +211,7 @@ Namespace Types
             Case Else
         End Select
         Select Case mv_Numerator Mod mv_Denominator
-            Case Is > 0 : Throw New InvalidCastException(TextResources.GetText(""), 2)
+            Case Is <> 0 : Throw New InvalidCastException(TextResources.GetText(""), 2)
             Case Else : Return mv_Numerator \ mv_Denominator
         End Select
     End Function

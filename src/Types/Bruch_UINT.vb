@@ -126,7 +126,7 @@ Namespace Types
                 Select Case _whole
                     Case Is > 0 : _s = _whole.ToString
                 End Select
-                Select Case mv_Denominator
+                Select Case _ias
                     Case Is <> 1
                         _s &= TextResources.GetText("!") & (_an - (_whole * _ias)).ToString
                         _s &= TextResources.GetText(".") & _ias.ToString

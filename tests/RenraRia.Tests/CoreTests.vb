@@ -114,4 +114,58 @@ Public Class CoreTests
         Dim ex = Assert.Throws(Of RenraRia.Path.PathException)(Function() RenraRia.Path.GetTemporaryFileName(IO.Path.Combine(dir, "missing")))
         Assert.Equal(RenraRia.Path.PathException.ErrCode.FolderNotFound, ex.ErrorCode)
     End Sub
+
+    <Fact>
+    Public Sub BinaryWritesStayInsideTheFieldAndTheArray()
+        Dim bin As New Binary(New Byte(3) {})
+        Assert.True(bin.setString(0, "ABCD", 2))
+        Assert.Equal(New Byte() {65, 66, 0, 0}, bin.getByteArray(0, -1))
+        ' a 16-bit value at the last byte does not fit and is refused
+        Assert.False(bin.setUShort(3, 1US))
+        Assert.False(bin.setShort(3, 1S))
+        Assert.False(New Binary(New Byte(1) {}, "MM").setUShort(1, 1US))
+        ' a code page charset without its number takes the default table (Latin-1)
+        Assert.Equal(New Byte() {&H41, &HE9}, New Binary("Aé", , , BinaryCharSet.CodePage).getByteArray(0, -1))
+    End Sub
+
+    <Fact>
+    Public Sub SignedFractionsPrintAsMixedNumbersAndConvertOnlyWhenWhole()
+        Assert.Equal("-3!1.2", New Bruch_INT(-7, 2).ToStringEx())
+        Assert.Equal("2", New Bruch_INT(4, 2).ToStringEx(True))
+        Assert.Throws(Of InvalidCastException)(Function() New Bruch_INT(-3, 2).toInteger())
+    End Sub
+
+    <Fact>
+    Public Sub ErrorTextsWithoutCause()
+        Assert.Equal("10 - d - c - ", New ErrorSingle(10, "d", "c").ToString(True))
+        Assert.Equal("A - d - c - ", New ErrorSingle(10, "d", "c").ToStringHex())
+    End Sub
+
+    <Fact>
+    Public Sub NormPathPutsARootedPathOnTheCurrentDrive()
+        Assert.Equal(IO.Path.GetFullPath(IO.Path.GetPathRoot(Environment.CurrentDirectory) & "foo"), RenraRia.Path.NormPath("\foo"))
+    End Sub
+
+    <Fact>
+    Public Sub PathFindsTheBrowserFolderInTheMachineRegistry()
+        ' Mono keeps the registry in files; elsewhere the test would change the real one
+        If Type.GetType("Mono.Runtime") Is Nothing Then Return
+        Dim sep As Char = IO.Path.DirectorySeparatorChar
+        Dim hklm As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
+        Dim keys As String() = {"WOW6432Node\Microsoft\Windows\CurrentVersion\App Paths\firefox.exe", "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\Mozilla Firefox",
+                                "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\firefox.exe", "SOFTWARE\Mozilla\Mozilla Firefox"}
+        Try
+            hklm.CreateSubKey(keys(0)).SetValue("", "D:\Apps\ff\firefox.exe")
+            Assert.Equal("D:\Apps\ff", RenraRia.Path.FFPath())
+            hklm.CreateSubKey(keys(1)).SetValue("UninstallString", "C:\ff\uninstall\helper.exe")
+            Assert.Equal("C:\ff\uninstall", RenraRia.Path.FFPath())
+            hklm.CreateSubKey(keys(2)).SetValue("", "C:\ff\firefox.exe")
+            Assert.Equal("C:\ff" & sep & "x", RenraRia.Path.Normalize("%ff%" & sep & "x"))
+            hklm.CreateSubKey(keys(3)).SetValue("CurrentVersion", "9.0 (x64 en-US)")
+            hklm.CreateSubKey(keys(3) & "\9.0 (x64 en-US)\Main").SetValue("Install Directory", "C:\ff9")
+            Assert.Equal("C:\ff9" & sep & "x", RenraRia.Path.Normalize("%ffdir%" & sep & "x"))
+        Finally
+            For Each k As String In keys : hklm.DeleteSubKeyTree(k, False) : Next
+        End Try
+    End Sub
 End Class
