@@ -713,7 +713,7 @@ Partial Public Class CIFF
                     Case 1
                         ExifIFD.TagAdd(ExifTag.ColorSpace, 1, CType(0, TIFF_IFDType))
                     Case 2
-                        ExifIFD.TagAdd(ExifTag.ColorSpace, 2, CType(0, TIFF_IFDType))
+                        ExifIFD.TagAdd(ExifTag.ColorSpace, &HFFFF, CType(0, TIFF_IFDType))
                         CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD).Tag(ExifTag.InterOperabilityIndex).Value = NoTrans("R98")
                 End Select
             Else

@@ -453,7 +453,7 @@ Public Enum ExifTag As UShort
   DNGProfileLookTableData = &HC726
   DNGOpcodeList1 = &HC740
   DNGOpcodeList2 = &HC741
-  DNGOpcodeList3 = &HC741
+  DNGOpcodeList3 = &HC742
   DNGNoiseProfile = &HC761
 #End Region
 #Region "Windows Padding"

@@ -459,6 +459,7 @@ Public Class FastTIFF
     End Sub
     Public Property DPI() As DPI Implements MetaPicture.DPI
         Get
+            If Not mv_Init Then Return Nothing
             Dim d As New DPI
 
             ' ## DPI ##
@@ -515,11 +516,11 @@ Public Class FastTIFF
                             unit -= 1
                         End If
                         Select Case unit
-                            Case 0, 1
+                            Case 0
                                 d.Unit = DPIUnit.Unit
-                            Case 2
+                            Case 1
                                 d.Unit = DPIUnit.DPI
-                            Case 3
+                            Case 2
                                 d.Unit = DPIUnit.DPCM
                             Case Else
                                 d.Unit = DPIUnit.Unknown

@@ -301,7 +301,7 @@ Namespace Picture
                   End If
                 Catch ex As Exception
                 End Try
-                tagItem = New IFDTag(ExifTag.StripByteCounts, Nothing, Nothing, Nothing, TIFF_IFDType.Unknown) : tagItem.InternValue = byteCounts
+                tagItem = TagAdd(New IFDTag(ExifTag.StripByteCounts, Nothing, Nothing, Nothing, TIFF_IFDType.Unknown)) : tagItem.InternValue = byteCounts
               ElseIf Not tagItem.IsArray Then
                 byteCounts = New UInteger() {CUInt(tagItem.InternValue)}
               Else
@@ -350,6 +350,7 @@ Namespace Picture
                 If CInt(Tag(ExifTag.MSThumbnailCompression).Value) = 6 Then
                   Dim msThumbTag As IFDTag = Tag(ExifTag.MSThumbnail)
                   If msThumbTag.ValueType = TIFF_IFDType.BYTE AndAlso msThumbTag.Length > 100 Then mv_JPEGThumbnail = New Binary(CType(msThumbTag.Value, Byte()), ak.gw("OŌ"), ak.gw(""), BinaryCharSet.Default, -1) : If mv_JPEGThumbnail.getByte(0) <> 255 Then mv_JPEGThumbnail = Nothing
+                  If mv_JPEGThumbnail IsNot Nothing AndAlso Not (TagExists(ExifTag.JPEGInterchangeFormat) AndAlso TagExists(ExifTag.JPEGInterchangeFormatLength)) Then TagAdd(ExifTag.JPEGInterchangeFormat, 0) : TagAdd(ExifTag.JPEGInterchangeFormatLength, mv_JPEGThumbnail.Count)
                 End If
               Catch
               End Try
@@ -487,7 +488,7 @@ Namespace Picture
       Dim finder As New TagFinder(TagNr)
       Try
         Return Array.Find(mv_Tags, AddressOf finder.Test).ValueType
-      Catch ex As ArgumentNullException
+      Catch ex As NullReferenceException
         Return TIFF_IFDType.Unknown ' Tag not available
       End Try
     End Function
@@ -496,7 +497,7 @@ Namespace Picture
       Dim finder As New TagFinder(TagNr)
       Try
         Return Array.Find(mv_Tags, AddressOf finder.Test).Value
-      Catch ex As ArgumentNullException
+      Catch ex As NullReferenceException
         Return Nothing ' Tag not available
       End Try
     End Function
@@ -505,7 +506,7 @@ Namespace Picture
       Dim finder As New TagFinder(TagNr)
       Try
         Return CInt(Array.Find(mv_Tags, AddressOf finder.Test).Length)
-      Catch ex As ArgumentNullException
+      Catch ex As NullReferenceException
         Return 0 ' Tag not available
       End Try
     End Function
@@ -677,7 +678,7 @@ Namespace Picture
         Dim notes As MakerNotes = TryCast(mv_Tags(index).InternValue, MakerNotes)
         If notes IsNot Nothing Then
           If Not CType(mv_Tags(index).InternValue, MakerNotes).ClearMSOffset Then
-            If offsetTagIndex > -1 Then writer.WriteSLONG(mv_Tags(offsetTagIndex).ValueOffset, mv_MakerNotesOffset + CInt(offset - mv_MakerNotesAbsolutOffset))
+            If offsetTagIndex > -1 Then writer.WriteSLONG(mv_Tags(offsetTagIndex).ValueOffset, mv_MakerNotesOffset + CInt(CLng(offset) - mv_MakerNotesAbsolutOffset))
           End If
           writer.WriteLONG(mv_Tags(index).ValueOffset, offset)
           mv_Tags(index).Write(writer, offset) : offset += mv_Tags(index).DataLength
@@ -933,7 +934,7 @@ Namespace Picture
       Dim bits As Integer = BitsPerPixel(samples)
       Dim imageWidth As Integer = CInt(Tag(ExifTag.ImageWidth).Value), imageHeight As Integer = CInt(Tag(ExifTag.ImageLength).Value), tileWidthPixels As Integer = CInt(Tag(ExifTag.TileWidth).Value), tileHeightPixels As Integer = CInt(Tag(ExifTag.TileLength).Value)
       Dim imageLineBytes As Integer = BytesPerLine(imageWidth, bits), tileLineBytes As Integer = BytesPerLine(tileWidthPixels, bits) ' Bytes
-      Dim colCount As Integer = imageWidth \ tileWidthPixels, rowCount As Integer = imageHeight \ tileHeightPixels ' Cols, rows
+      Dim colCount As Integer = (imageWidth + tileWidthPixels - 1) \ tileWidthPixels, rowCount As Integer = (imageHeight + tileHeightPixels - 1) \ tileHeightPixels ' Cols, rows
       Dim targetPos As Integer = 0, targetStep As Integer = imageLineBytes, sourceStep As Integer = tileLineBytes, rowStart As Integer, sourcePos As Integer
       tileIndex = 0
       Dim result As New Binary(Nothing, Root.ByteOrder, ak.gw(""), BinaryCharSet.Default, -1)
@@ -943,8 +944,9 @@ Namespace Picture
         For tileCol As Integer = 0 To colCount - 1
           targetPos = rowStart + tileCol * tileLineBytes ' Col
           sourcePos = 0 : Dim tile As Binary = mv_Tiles(tileIndex)
-          For line As Integer = 0 To tileLines - 1
-            result.setByteArray(targetPos, tile.getByteArray(sourcePos, tileLineBytes), tileLineBytes) : targetPos += targetStep : sourcePos += sourceStep
+          Dim copyBytes As Integer = Math.Min(tileLineBytes, imageLineBytes - tileCol * tileLineBytes)
+          For line As Integer = 0 To Math.Min(tileLines, imageHeight - tileRow * tileHeightPixels) - 1
+            result.setByteArray(targetPos, tile.getByteArray(sourcePos, copyBytes), copyBytes) : targetPos += targetStep : sourcePos += sourceStep
           Next
           tile = Nothing : tileIndex += 1
         Next
@@ -975,7 +977,7 @@ Namespace Picture
             bits = BitsPerPixel(samples) ' Get bits per pixel
             palette = {}
             If (ratio.Width >= 8 OrElse ratio.Height >= 8) AndAlso bits > 15 Then
-              Dim factor As Integer = CInt(IIf(ratio.Width < ratio.Height, CInt(ratio.Width), CInt(ratio.Height))) >> 1
+              Dim factor As Integer = Math.Max(1, CInt(IIf(ratio.Width < ratio.Height, CInt(ratio.Width), CInt(ratio.Height))) >> 1)
               targetSize = New Size(imageSize.Width \ factor, imageSize.Height \ factor)
               targetLineBytes = BytesPerLine(targetSize.Width, bits)
               sourceLineBytes = BytesPerLine(imageSize.Width, bits)

@@ -402,9 +402,9 @@ Partial Public Class IFDTag
                         Dim Dat As Tiff = CType(mv_Value, Tiff) : Dim Wert As UInt32 = CUInt(Dat.DataLength)
                         If Dat.DataLength > 4 Then
                             Target.WriteLONG(ValueOffset - 4UI, Wert) : Target.WriteLONG(ValueOffset, DataOffset)
-                            Target.Write(TIFF_IFDType.BYTE, DataOffset, Target.Data().toArray(), 1UI)
+                            Target.Write(TIFF_IFDType.BYTE, DataOffset, Dat.Data().getByteArray(0, -1), Wert)
                         Else
-                            Target.Write(TIFF_IFDType.BYTE, ValueOffset, Target.Data().toArray(), 1UI)
+                            Target.Write(TIFF_IFDType.BYTE, ValueOffset, Dat.Data().getByteArray(0, -1), Wert)
                         End If : Dat = Nothing
                     ElseIf IsOffset() Then : Target.Write(ValueType, DataOffset, mv_Value, Length())
                     Else : Target.Write(ValueType, ValueOffset, mv_Value, Length())
@@ -757,6 +757,7 @@ Partial Public Class IFDTag
             Case ExifTag.DNGProfileLookTableData : Return TIFF_IFDType.FLOAT
             Case ExifTag.DNGOpcodeList1 : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.DNGOpcodeList2 : Return TIFF_IFDType.UNDEFINED
+            Case ExifTag.DNGOpcodeList3 : Return TIFF_IFDType.UNDEFINED
             Case ExifTag.DNGNoiseProfile : Return TIFF_IFDType.DOUBLE
             Case Else : Return TIFF_IFDType.Unknown
         End Select

@@ -1406,9 +1406,9 @@ make_tiff:
 			For p As Integer = 0 To sourceTiff.Pages() - 1
 				If p > 1 Then Exit For
 
-				If p > lastPage Then
+				If p > 0 Then
 					sourcePage = sourcePage.Child
-					targetPage.PageAdd(sourcePage.Name)
+					If p > lastPage Then targetPage.PageAdd(sourcePage.Name)
 					targetPage = targetPage.Child
 				End If
 

@@ -259,7 +259,7 @@ Public Class TiffStruct
 
             Select Case IFDType
                 Case TIFF_IFDType.BYTE, TIFF_IFDType.UNDEFINED
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     If Count = 1 Then
@@ -268,12 +268,12 @@ Public Class TiffStruct
                         Return mv_Tiff.getByteArray(Offset, Count)
                     End If
                 Case TIFF_IFDType.ASCIIZ
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Return mv_Tiff.getString(Offset, Count)
                 Case TIFF_IFDType.SHORT
-                    If Offset + Count * 2 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 2 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -288,7 +288,7 @@ Public Class TiffStruct
                         Return aRet
                     End If
                 Case TIFF_IFDType.LONG, TIFF_IFDType.FLOAT
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -303,7 +303,7 @@ Public Class TiffStruct
                         Return aRet
                     End If
                 Case TIFF_IFDType.RATIONAL, TIFF_IFDType.DOUBLE
-                    If Offset + Count * 8 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 8 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -319,7 +319,7 @@ Public Class TiffStruct
                     End If
 
                 Case TIFF_IFDType.SBYTE
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -334,7 +334,7 @@ Public Class TiffStruct
                         Return aRet
                     End If
                 Case TIFF_IFDType.SSHORT
-                    If Offset + Count * 2 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 2 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -349,7 +349,7 @@ Public Class TiffStruct
                         Return aRet
                     End If
                 Case TIFF_IFDType.SLONG
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -364,7 +364,7 @@ Public Class TiffStruct
                         Return aRet
                     End If
                 Case TIFF_IFDType.SRATIONAL
-                    If Offset + Count * 8 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 8 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -380,7 +380,7 @@ Public Class TiffStruct
                     End If
 
                 Case TIFF_IFDType.SUBIFD
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
 
@@ -434,7 +434,7 @@ RangeUeberlauf:
         If Count > 0 And Offset >= 0 And mv_Init And Not Value Is Nothing Then ' Adresse 0 ist der Header
             Select Case IFDType
                 Case TIFF_IFDType.BYTE, TIFF_IFDType.UNDEFINED
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -449,7 +449,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.ASCIIZ
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -459,7 +459,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.SHORT
-                    If Offset + Count * 2 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 2 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -478,7 +478,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.LONG, TIFF_IFDType.FLOAT
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -497,7 +497,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.RATIONAL, TIFF_IFDType.DOUBLE
-                    If Offset + Count * 8 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 8 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -518,7 +518,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.SBYTE
-                    If Offset + Count - 1 > mv_Tiff.Count Then
+                    If Offset + Count - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -537,7 +537,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.SSHORT
-                    If Offset + Count * 2 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 2 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -556,7 +556,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.SLONG
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -575,7 +575,7 @@ RangeUeberlauf:
                         Write = False
                     End Try
                 Case TIFF_IFDType.SRATIONAL
-                    If Offset + Count * 8 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 8 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Write = True
@@ -592,7 +592,7 @@ RangeUeberlauf:
                     End If
                     Exit Function
                 Case TIFF_IFDType.SUBIFD
-                    If Offset + Count * 4 - 1 > mv_Tiff.Count Then
+                    If Offset + Count * 4 - 1 >= mv_Tiff.Count Then
                         GoTo RangeUeberlauf
                     End If
                     Try
@@ -645,7 +645,7 @@ RangeUeberlauf:
                     Return mv_Tiff.getASCIIZ(Offset, 0)
                 End If
             Case Else
-                If Offset >= 0 And Offset + Count - 1 <= mv_Tiff.Count Then
+                If Offset >= 0 And Offset + Count - 1 < mv_Tiff.Count Then
                     Return mv_Tiff.getString(Offset, Count)
                 End If
         End Select

@@ -66,6 +66,68 @@ Public Class TiffTests
         Assert.Equal(72.0, d.YResolution.ToDouble())
     End Sub
 
+    <Fact>
+    Public Sub ThirdOpcodeListIsFoundByItsOwnTagAndMissingTagsReadAsAbsent()
+        Dim s As New MemoryStream(), w As New BinaryWriter(s)
+        w.Write({&H49, &H49, 42, 0, 8, 0, 0, 0})
+        w.Write(2S) : Entry(w, &HC741, 7, 4, &H4030201) : Entry(w, &HC742, 7, 4, &H8070605) : w.Write(0)
+        Dim page As IFD = New Tiff(New Binary(s.ToArray(), "II")).Page(0), u As UNI_IFD = page
+        Assert.Equal(New Byte() {5, 6, 7, 8}, u.TagValue(ExifTag.DNGOpcodeList3))
+        Assert.Null(u.TagValue(ExifTag.Artist))
+        Assert.Equal(0, u.TagLength(ExifTag.Artist))
+        Assert.Equal(TIFF_IFDType.Unknown, page.TagType(ExifTag.Artist))
+    End Sub
+
+    <Fact>
+    Public Sub EmbeddedTiffIsWrittenWholeWithItsLength()
+        Dim s As New MemoryStream(), w As New BinaryWriter(s)
+        w.Write({&H49, &H49, 42, 0, 8, 0, 0, 0})
+        w.Write(1S) : Entry(w, &H13B, 2, 4, &H616E41) : w.Write(0)
+        Dim inner As New Tiff(New Binary(s.ToArray(), "II")) With {.IsMakerNotes = True} ' as IFD.New reads an embedded TIFF
+        Dim t As New Tiff("II")
+        t.Page(0).TagAdd(ExifTag.DNGPrivateData, inner, TIFF_IFDType.UNDEFINED)
+        Dim data As Byte() = t.Data().getByteArray(0, -1), pos As Integer = 10
+        Do While BitConverter.ToUInt16(data, pos) <> &HC634 : pos += 12 : Loop
+        Dim count As Integer = BitConverter.ToInt32(data, pos + 4), at As Integer = BitConverter.ToInt32(data, pos + 8)
+        Assert.Equal(inner.DataLength(), count)
+        Dim copy As New Tiff(New Binary(data.Skip(at).Take(count).ToArray(), "II"))
+        Assert.Equal("Ana", copy.Page(0).Tag(ExifTag.Artist).Value)
+    End Sub
+
+    <Fact>
+    Public Sub ReadAndWriteOfTheByteAtTheEndAreBoundsErrors()
+        Dim reader As New TiffStruct(New Binary(New Byte() {&H49, &H49, 42, 0, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0}, "II")), one As Object = CByte(1)
+        Assert.Null(reader.Read(TIFF_IFDType.BYTE, 14, 1))
+        Assert.Null(reader.Read(TIFF_IFDType.SHORT, 13, 1))
+        Assert.False(reader.Write(TIFF_IFDType.BYTE, 14, one, 1))
+        Assert.Equal(3, reader.Error.Count())
+    End Sub
+
+    <Fact>
+    Public Sub ExifImportCopiesEachPageOntoItsOwnPage()
+        Dim source As New Tiff("II"), target As New Tiff("II")
+        For Each t As Tiff In {source, target}
+            t.Page(0).PageAdd()
+        Next
+        source.Page(0).TagAdd(ExifTag.Artist, "A", TIFF_IFDType.ASCIIZ)
+        source.Page(1).TagAdd(ExifTag.Artist, "B", TIFF_IFDType.ASCIIZ)
+        Assert.True(target.ExifImport(source))
+        Assert.Equal("A", target.Page(0).Tag(ExifTag.Artist).Value)
+        Assert.Equal("B", target.Page(1).Tag(ExifTag.Artist).Value)
+    End Sub
+
+    <Fact>
+    Public Sub PictureShrinksAStripImageWithOneSmallRatio()
+        Dim page As IFD = New Tiff("II").Page(0)
+        page.TagAdd(ExifTag.ImageWidth, 64US, TIFF_IFDType.SHORT) : page.TagAdd(ExifTag.ImageLength, 10US, TIFF_IFDType.SHORT)
+        page.TagAdd(ExifTag.Compression, 1US, TIFF_IFDType.SHORT) : page.TagAdd(ExifTag.SamplesPerPixel, 3US, TIFF_IFDType.SHORT)
+        page.TagAdd(ExifTag.BitsPerSample, New UShort() {8, 8, 8}, TIFF_IFDType.SHORT)
+        page.SetStrips(New Byte(64 * 10 * 3 - 1) {})
+        Using bmp As Bitmap = page.Picture(New Size(8, 9))
+            Assert.NotNull(bmp)
+        End Using
+    End Sub
+
     Private Shared Sub Entry(w As BinaryWriter, tag As Integer, type As Integer, count As Integer, value As Integer)
         w.Write(CUShort(tag)) : w.Write(CUShort(type)) : w.Write(count) : w.Write(value)
     End Sub
