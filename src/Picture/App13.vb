@@ -246,7 +246,7 @@ Namespace Picture
           Dim Pos As Integer
           swap = True
           For Pos = 0 To mv_a8BIM.Count - 2
-            If mv_a8BIM(Pos + 1).TagNr = 1028 Then
+            If mv_a8BIM(Pos + 1).TagNr = 1028 AndAlso mv_a8BIM(Pos).TagNr <> 1028 Then
               tmp = mv_a8BIM(Pos)
               mv_a8BIM(Pos) = mv_a8BIM(Pos + 1)
               mv_a8BIM(Pos + 1) = tmp

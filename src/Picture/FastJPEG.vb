@@ -115,7 +115,7 @@ Namespace Picture
 										mv_JFIFIndex = mv_Markers.Count()
 									Case "NŅɚ͙"
 										mv_JFXXIndex = mv_Markers.Count()
-										mv_IOFile.Seek(hash.EntryPoint + 8, System.IO.SeekOrigin.Begin)
+										mv_IOFile.Seek(hash.EntryPoint + 7, System.IO.SeekOrigin.Begin)
 										Dim iThumbType As Integer = mv_IOFile.ReadByte()
 										Select Case iThumbType
 											Case 16

@@ -1507,9 +1507,9 @@ Namespace Picture
 				_ICCExists = False
 				If value Is Nothing Then Return
 
-				chunkCount = (value.Count + 65519) \ 65520
+				chunkCount = (value.Count + 65518) \ 65519
 				offset = 0
-				size = 65520
+				size = 65519
 				For part As Integer = 0 To chunkCount - 1
 					If offset + size > value.Count Then size = value.Count - offset
 					newMarker = New JPEGMarker With {.Marker = JPEG_Marker.APP2}
@@ -1888,6 +1888,7 @@ Namespace Picture
 						mv_bDirty = True
 					Case RenraRia.Picture.SubSampling.Sampling_4_4_4
 						JPEGEncoder.EncodeImage(value, CInt(_Quality), Me, False)
+						mv_oSOF = New SOFx(JPEG_Marker.SOF0, Me(JPEG_Marker.SOF0, 0).Data)
 						mv_bDirty = True
 					Case Else
 						Throw New NotSupportedException(cNoSubSampling & _SubSampling.ToString.Substring(9, 5).Replace("_"c, ":"c) & ")")

@@ -112,13 +112,13 @@ Namespace Picture
 
     Public Property FlagRepresentativeImage() As Boolean
       Get
-        Return (Me._ImageAttribute And &H80000000) <> 0
+        Return (Me._ImageAttribute And &H20000000) <> 0
       End Get
       Set(ByVal value As Boolean)
         If value = True Then
-          Me._ImageAttribute = Me._ImageAttribute Or &H80000000UI
+          Me._ImageAttribute = Me._ImageAttribute Or &H20000000UI
         Else
-          Me._ImageAttribute = Me._ImageAttribute And (Not &H80000000UI)
+          Me._ImageAttribute = Me._ImageAttribute And (Not &H20000000UI)
         End If
       End Set
     End Property
@@ -136,13 +136,13 @@ Namespace Picture
     End Property
     Public Property DependentParentImageFlag() As Boolean
       Get
-        Return (Me._ImageAttribute And &H40000000) <> 0
+        Return (Me._ImageAttribute And &H80000000) <> 0
       End Get
       Set(ByVal value As Boolean)
         If value = True Then
-          Me._ImageAttribute = Me._ImageAttribute Or &H40000000UI
+          Me._ImageAttribute = Me._ImageAttribute Or &H80000000UI
         Else
-          Me._ImageAttribute = Me._ImageAttribute And (Not &H40000000UI)
+          Me._ImageAttribute = Me._ImageAttribute And (Not &H80000000UI)
         End If
       End Set
     End Property

@@ -58,7 +58,8 @@ Namespace Picture
             '--- Compressed "text"-Value auslesen
             Dim Pos2 As Integer = Key.Length + 1
             Dim Method As Byte = Chunk.ChunkData.getByte(Pos2)
-            Pos2 += 1
+            '--- Methoden-Byte und der zwei Byte lange zlib-Kopf, DeflateStream liest nur die Deflate-Daten
+            Pos2 += 3
             Dim lCompressedData As Byte()
             lCompressedData = Chunk.ChunkData.getByteArray(Pos2, -1)
             Try
@@ -76,16 +77,16 @@ Namespace Picture
                       Data.Add(Buffer)
                       Data.Resize(Data.Count - (nCount - bCount))
                     End If
-                  Loop While bCount >= 128
+                  Loop While bCount > 0
                   InputStream.Close()
                   Value = Data.getString(0, -1).Replace(ak.gw(ChrW(1)), ak.gw("±"))
                 End Using
               End Using
             Catch ex As Exception
-              MsgBox(ex.Message, , ex.GetType.Name)
+              Diagnostics.Debug.Print(ex.GetType.Name & ": " & ex.Message)
             End Try
         End Select
-        MsgBox(Key & ak.gw(ChrW(12)) & Value)
+        Diagnostics.Debug.Print(Key & ak.gw(ChrW(12)) & Value)
         Chunk = Nothing
       Next
     End Sub

@@ -41,4 +41,23 @@ Public Class JpegTests
         Assert.False(New JPEG(New Binary(ascii.GetBytes("not a JPEG file"))).Init())
     End Sub
 
+    <Fact>
+    Public Sub EncodedJpegTakesANewPictureAndAnIccProfileOfOneFullSegment()
+        Dim jpeg As New JPEG(New Bitmap(16, 8), 90, SubSampling.Sampling_4_4_4) With {.Type = JPEGType.Thumbnail}
+        jpeg.Picture = New Bitmap(24, 16)
+        Assert.Equal({24, 16}, {jpeg.Width(), jpeg.Height()})
+        ' 65519 bytes and the 14-byte header fill one APP2 of length 65535; the last byte goes to a second
+        jpeg.ICCData = New Binary(New Byte(65519) {})
+        Assert.NotNull(jpeg.Data())
+        Assert.Equal({65535, 17}, jpeg.Markers(JPEG_Marker.APP2).Select(Function(m) m.Length))
+    End Sub
+
+    <Fact>
+    Public Sub App13SortsASecondIptcBlockWithoutLooping()
+        Dim app13 As New App13()
+        app13.TagAdd(1028) : app13.TagAdd(1061)
+        Assert.True(Threading.Tasks.Task.Run(Sub() app13.TagAdd(1028)).Wait(5000))
+        Assert.Equal({"0404", "0404", "0425"}, app13.Tags())
+    End Sub
+
 End Class

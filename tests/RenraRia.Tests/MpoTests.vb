@@ -36,4 +36,15 @@ Public Class MpoTests
         Assert.True(New JPEG(New Binary(file)).IsMPO())
     End Sub
 
+    <Fact>
+    Public Sub MpEntryFlagsUseTheirOwnAttributeBits()
+        ' representative image, baseline MP primary image
+        Dim entry As New MPEntry With {.ImageAttribute = &H20030000UI}
+        Assert.True(entry.FlagRepresentativeImage)
+        Assert.False(entry.DependentParentImageFlag)
+        entry.DependentParentImageFlag = True
+        Assert.False(entry.DependentChildImageFlag)
+        Assert.Equal(&HA0030000UI, entry.ImageAttribute)
+    End Sub
+
 End Class

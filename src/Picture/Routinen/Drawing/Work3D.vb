@@ -58,6 +58,7 @@ Public Class Work3D
             imageAttributes.SetColorMatrix(redBlueMatrixRight)
             g.DrawImage(rightImage, destinationBounds, 0, 0, leftImage.Width, leftImage.Height, GraphicsUnit.Pixel, imageAttributes)
         End Using
+        imageAttributes.Dispose()
 
         Return outputImage
     End Function
@@ -112,6 +113,7 @@ Public Class Work3D
             g.DrawImage(leftImage, destinationBounds, 0, 0, leftImage.Width, leftImage.Height, _
                                     GraphicsUnit.Pixel, imageAttributes) '' Finish color Matrix --> HighContrast
         End Using
+        imageAttributes.Dispose()
 
         Return leftImage
     End Function
@@ -166,6 +168,7 @@ Public Class Work3D
             g.CompositingMode = CompositingMode.SourceCopy
             g.DrawImage(leftImage, destinationBounds, 0, 0, leftImage.Width, leftImage.Height, GraphicsUnit.Pixel, imageAttributes) '' Finish color Matrix --> HighContrast
         End Using
+        imageAttributes.Dispose()
 
         Return leftImage
     End Function
@@ -218,6 +221,7 @@ Public Class Work3D
             imageAttributes.SetColorMatrix(_FinalColorMatrix)
             g.DrawImage(leftImage, destinationBounds, 0, 0, leftImage.Width, leftImage.Height, GraphicsUnit.Pixel, imageAttributes) '' Finish color Matrix --> HighContrast
         End Using
+        imageAttributes.Dispose()
 
         Return leftImage
     End Function
@@ -273,6 +277,7 @@ Public Class Work3D
             g.DrawImage(leftImage, destinationBounds, 0, 0, leftImage.Width, leftImage.Height, _
                                     GraphicsUnit.Pixel, imageAttributes) '' Finish color Matrix --> HighContrast
         End Using
+        imageAttributes.Dispose()
 
         Return leftImage
     End Function
