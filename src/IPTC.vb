@@ -54,12 +54,14 @@ Public Class IPTC
             index += 2
             dataLength = length
 
-            ' Extended length is stored in length field. Divide value and length again
+            ' Extended dataset: the low bits give the size of the length field that follows
             If length > &H7FFF Then
-              length = CUShort(length And &H7FFF)
-              newTag.ExtendedLength = stream.getUShort(index)
-              dataLength = CInt(length) * CInt(newTag.ExtendedLength)
-              index += 2
+              newTag.ExtendedLength = CUShort(length And &H7FFF)
+              dataLength = 0
+              For remaining = 1 To newTag.ExtendedLength
+                dataLength = CInt(Math.Min((CLng(dataLength) << 8) Or stream.getByte(index), Integer.MaxValue))
+                index += 1
+              Next
             End If
 
             ' Custom data can not reach beyond the end of the stream
@@ -232,21 +234,12 @@ Public Class IPTC
           ' Write byte length
           If mv_IPTCTags(index).ExtendedLength > 0 Then
 
-            ' Extended length, write 0x8000 and real byte length
-            size = mv_IPTCTags(index).BinaryValue.Count \ mv_IPTCTags(index).ExtendedLength
-            result.setUShort(CUShort(size Or &H8000))
-            result.setUShort(mv_IPTCTags(index).ExtendedLength)
-            size *= mv_IPTCTags(index).ExtendedLength
-
-            ' Write data to stream per extended length
-            If size > mv_IPTCTags(index).BinaryValue.Count Then
-              result.setByteArray(result.Cursor, mv_IPTCTags(index).BinaryValue.getByteArray(0, -1), -1)
-            Else
-
-              ' Raw value assignment
-              result.setByteArray(result.Cursor, mv_IPTCTags(index).BinaryValue.getByteArray(0, -1), size)
-            End If
-            result.Cursor = result.Cursor + size
+            ' Extended length, write 0x8000 with the size of the length field, then the byte length in it
+            result.setUShort(CUShort(mv_IPTCTags(index).ExtendedLength Or &H8000))
+            For size = mv_IPTCTags(index).ExtendedLength - 1 To 0 Step -1
+              result.setByte(CByte(If(size < 4, (mv_IPTCTags(index).BinaryValue.Count >> (8 * size)) And &HFF, 0)))
+            Next
+            result.setByteArrayByCursor(mv_IPTCTags(index).BinaryValue.getByteArray(0, -1), -1)
           Else
             result.setUShort(CUShort(mv_IPTCTags(index).BinaryValue.Count))
             result.setByteArrayByCursor(mv_IPTCTags(index).BinaryValue.getByteArray(0, -1), -1)
@@ -280,7 +273,7 @@ Public Class IPTC
         Case BinaryCharSet.Default, BinaryCharSet.Ascii, BinaryCharSet.UTF8
           newCodeSet = value
       End Select
-      mv_CodeSet = value
+      mv_CodeSet = newCodeSet
       Dim index As Integer
       For index = 0 To mv_IPTCTags.GetUpperBound(0)
         mv_IPTCTags(index).BinaryValue.CharSet = mv_CodeSet
@@ -553,7 +546,7 @@ Public Class IPTC
     Dim found() As IPTCTag = New IPTCTag(-1) {}
     Dim index As Integer
     Dim foundCount As Integer = 0
-    If IsNumeric("$" & tagName) Then
+    If IsNumeric("&H" & tagName) Then
       For index = 0 To CInt(mv_lTags - 1)
         ' Compare hex tag
         If String.Compare(tagName, mv_IPTCTags(index).xHexTag) = 0 Then
@@ -605,7 +598,7 @@ Public Class IPTC
     Dim deleted As Boolean = False
     Dim shiftIndex As Integer
 
-    If IsNumeric("$" & tagName) Then
+    If IsNumeric("&H" & tagName) Then
 
       ' Search tag by hex number
       Do While index <= mv_lTags - 1

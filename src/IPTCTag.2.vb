@@ -383,7 +383,7 @@ Partial Public Class IPTCTag
                         Case IPTCNewsPhotoTag.PixelHeight
                             Me.setUShort(Value, 0)
                         Case IPTCNewsPhotoTag.SupplementalType
-                            Me.setUShort(Value, 0)
+                            Me.setByte(Value, 0)
                         Case IPTCNewsPhotoTag.ColorRepresentation
                             Me.setUShort(Value, 0)
                         Case IPTCNewsPhotoTag.InterchangeColorSpace

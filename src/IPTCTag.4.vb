@@ -296,8 +296,7 @@ Partial Public Class IPTCTag
 
     Public Function Length() As Integer
         If Me.ExtendedLength > 0 Then
-            Dim iChunks As Integer = Me.mv_Value.Count \ Me.ExtendedLength
-            Return 7 + iChunks * Me.ExtendedLength
+            Return 5 + Me.ExtendedLength + mv_Value.Count
         Else
             Return 5 + mv_Value.Count
         End If

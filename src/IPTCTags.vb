@@ -88,14 +88,12 @@ Partial Public Class IPTCTag
 
         Case IPTCRecord.NewsPhoto
           Select Case Tag
-            Case 0 : Return Localizer.Translate("Model Version")
+            Case 0 : Return Localizer.Translate("NewsPhoto Version")
             Case 10 : Return Localizer.Translate("Prediction")
-            Case 20 : Return Localizer.Translate("NewsPhoto Version")
             Case 30 : Return Localizer.Translate("Pixel Size of Original Image")
-            Case 40 : Return Localizer.Translate("ColorRepresentation")
             Case 50 : Return Localizer.Translate("ConfInterpretations")
             Case 55 : Return Localizer.Translate("ChannelsInES")
-            Case 60 : Return Localizer.Translate("EnhancementMetadata")
+            Case 60 : Return Localizer.Translate("ColorRepresentation")
             Case 64 : Return Localizer.Translate("ParametersMetadata")
             Case 65 : Return Localizer.Translate("Original Editing Program")
             Case 66 : Return Localizer.Translate("Original Editing Program Version")
