@@ -58,7 +58,7 @@ Public Class IPTC
             If length > &H7FFF Then
               newTag.ExtendedLength = CUShort(length And &H7FFF)
               dataLength = 0
-              For remaining = 1 To newTag.ExtendedLength
+              For octet As Integer = 1 To newTag.ExtendedLength
                 dataLength = CInt(Math.Min((CLng(dataLength) << 8) Or stream.getByte(index), Integer.MaxValue))
                 index += 1
               Next
@@ -216,8 +216,9 @@ Public Class IPTC
         End Select
         TagAdd(IPTCRecord.Application, 0, 4)
 
-        ' Write size of IIM data
+        ' Write size of IIM data; data longer than 32767 bytes takes an extended dataset with a four-byte length
         For index = 0 To mv_lTags - 1
+          If mv_IPTCTags(index).BinaryValue.Count > &H7FFF AndAlso mv_IPTCTags(index).ExtendedLength = 0 Then mv_IPTCTags(index).ExtendedLength = 4
           size += mv_IPTCTags(index).Length
         Next
         size = (size + 3 >> 2) << 2

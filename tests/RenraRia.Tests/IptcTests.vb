@@ -24,6 +24,14 @@ Public Class IptcTests
     End Sub
 
     <Fact>
+    Public Sub DataLongerThan32767BytesIsReadBack()
+        Dim list As New IPTC()
+        list.TagAdd(IPTCRecord.Application, 202, New String("x"c, 40000))
+        Dim again As New IPTC(list.Data)
+        Assert.Equal(40000, again.Tag(IPTCRecord.Application, 202)(0).BinaryValue.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewsPhotoSupplementTypeReadsBackItsValue()
         Dim t As New IPTCTag(New Byte() {3, 55}, 3)
         Assert.Equal(3, CInt(t.Value))
