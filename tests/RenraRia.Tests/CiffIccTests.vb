@@ -16,6 +16,17 @@ Public Class CiffIccTests
         Assert.Equal({"desc", "text", "XYZ ", "XYZ ", "XYZ ", "XYZ ", "curv", "curv", "curv"}, icc.Tags.Select(Function(t) t.Type.Name))
     End Sub
 
+    <Fact>
+    Public Sub IccHeaderReadsVendorAttributesAndTheWholeProfileID()
+        Dim data As Byte() = CType(ICCProfile.AdobeRGB.Clone(), Byte())
+        data(60) = 1 : data(63) = 1
+        For i As Integer = 0 To 15 : data(84 + i) = CByte(i + 1) : Next
+        Dim header As Header = New ICC(New Binary(data, "BigEndian")).Header
+        Assert.Equal(16777217UL, header.VenderAttributes)
+        Assert.Equal("0102030405060708090A0B0C0D0E0F10", header.ProfileID.Description)
+        Assert.Equal("Not calculated", New ICC(New Binary(ICCProfile.AdobeRGB, "BigEndian")).Header.ProfileID.Description)
+    End Sub
+
     ''' <summary>A CIFF heap: the data, then the table (count, 10-byte records), then the table's offset.
     ''' A record's value is Byte() (kept in the heap) or UInteger (kept in the record).</summary>
     Private Shared Function Heap(ParamArray records() As Object) As Byte()

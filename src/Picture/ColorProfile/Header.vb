@@ -87,7 +87,7 @@ Namespace Picture.ColorProfile
 
             _DeviceAttributes = New DeviceAttributes(asFileData.getUInteger(56))
 
-            _VenderAttributes = (CULng(asFileData.getUInteger(60)) << 4)
+            _VenderAttributes = CULng(asFileData.getUInteger(60))
 
             _RenderIntent = New RenderIntent(asFileData.getUInteger(64))
 
@@ -95,7 +95,8 @@ Namespace Picture.ColorProfile
 
             _ProfileCreator = New Manufacturer(asFileData.getASCIIZ(80, 4))
 
-            _ProfileID = New ProfileID(asFileData.getASCIIZ(84, 4))
+            Dim ID As Byte() = asFileData.getByteArray(84, 16)    '16 bytes, all zero where not calculated
+            _ProfileID = New ProfileID(If(Array.TrueForAll(ID, Function(b) b = 0), "", BitConverter.ToString(ID).Replace("-", "")))
 
 
             'new Header(FileData) ist gültig

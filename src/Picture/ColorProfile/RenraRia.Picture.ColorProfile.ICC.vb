@@ -106,7 +106,7 @@ Namespace Picture.ColorProfile
                         Case 0
                             ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = ChrW(&H3A2)})
                         Case 1
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = Getu8Fixed8Number(Data, Offset).ToString("D")})
+                            ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = Getu8Fixed8Number(Data, Offset).ToString})
                         Case Else
                             Dim Temp(NumOfOutputEntries - 1) As Single
 
@@ -157,7 +157,7 @@ Namespace Picture.ColorProfile
                             Dim utf As New System.Text.StringBuilder
                             Dim c As Integer = 0
                             Dim Val As Byte
-                            For a As Integer = Tag.DataOffset + 12 To TagEnd(Tag, Data) - 1 - 12
+                            For a As Integer = Tag.DataOffset + 12 To TagEnd(Tag, Data) - 1
                                 Val = Data.getByte(a)
                                 hexText.Append(Val.ToString("X") & ChrW(&H21))
                                 Select Case Val
@@ -199,11 +199,11 @@ Namespace Picture.ColorProfile
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
                     Dim Blue As Byte = Data.getByte(TempOff + 10)
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Blue.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &HC), Gets15Fixed16Number(Data, &H10), Gets15Fixed16Number(Data, &H14))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &H18), Gets15Fixed16Number(Data, &H1C), Gets15Fixed16Number(Data, &H20))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &H24), Gets15Fixed16Number(Data, &H28), Gets15Fixed16Number(Data, &H2C))})
-                    Dim Segmentation As UShort = Data.getUShort(48)
-                    Dim Embebed As UShort = Data.getUShort(50)
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
+                    Dim Segmentation As UShort = Data.getUShort(TempOff + 48)
+                    Dim Embebed As UShort = Data.getUShort(TempOff + 50)
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Segmentation.ToString})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Embebed.ToString})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
@@ -219,9 +219,9 @@ Namespace Picture.ColorProfile
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Primary2.ToString})
                     Dim Secondary As Byte = Data.getByte(TempOff + 10)
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Secondary.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &HC), Gets15Fixed16Number(Data, &H10), Gets15Fixed16Number(Data, &H14))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &H18), Gets15Fixed16Number(Data, &H1C), Gets15Fixed16Number(Data, &H20))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, &H24), Gets15Fixed16Number(Data, &H28), Gets15Fixed16Number(Data, &H2C))})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
@@ -301,8 +301,8 @@ Namespace Picture.ColorProfile
 
                     For a As Integer = 0 To NumOfFunctions - 1
                         ProcElePosition(a).Position = Data.getInteger(TempOff) : TempOff += 4
-                        ProcElePosition(a).Position = Data.getInteger(TempOff) : TempOff += 4
-                        Dim Brand As String = Data.getASCIIZ(ProcElePosition(a).Position, 4)
+                        ProcElePosition(a).Length = Data.getInteger(TempOff) : TempOff += 4
+                        Dim Brand As String = Data.getASCIIZ(Tag.DataOffset + ProcElePosition(a).Position, 4)
                         ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC), .Value = Brand & ChrW(&H29) & GetMultiProcessElementName(Brand) & ChrW(&H28)})
                     Next
 
@@ -377,7 +377,7 @@ Namespace Picture.ColorProfile
                     ColonArray.Add(New ICCData With {.Description = "", .Value = Names})
 
                     For a As Integer = 0 To vec.GetUpperBound(0)
-                        ColonArray.Add(New ICCData With {.Description = String.Format("", ParamNames(a)), .Value = Gets15Fixed16Number(Data, Off).ToString("D")})
+                        ColonArray.Add(New ICCData With {.Description = String.Format("", ParamNames(a)), .Value = Gets15Fixed16Number(Data, Off).ToString})
                         Off += 4
                     Next
 
@@ -395,7 +395,7 @@ Namespace Picture.ColorProfile
                     Dim pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 4
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Gets15Fixed16Number(Data, q).ToString("D")})
+                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Gets15Fixed16Number(Data, q).ToString})
                         pos += 1
                     Next
 
@@ -417,7 +417,7 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset + 8, pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 4
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Getu16Fixed16Number(Data, q).ToString("D")})
+                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Getu16Fixed16Number(Data, q).ToString})
                         pos += 1
                     Next
 
@@ -448,7 +448,7 @@ Namespace Picture.ColorProfile
                     Dim appends As Integer = 0
 
                     For a As Integer = Off To TagEnd(Tag, Data) - 1
-                        S.Append(ChrW(&H21) & Data.getByte(a).ToString("Z"))
+                        S.Append(ChrW(&H21) & Data.getByte(a).ToString("X2"))
                         appends += 1
 
                         If appends = 8 Then
@@ -465,9 +465,9 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H72) & ChrW(&H16A) & ChrW(&H27D) & ChrW(&H336)
 
                     Dim Off As Integer = Tag.DataOffset + 8
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39C) & ChrW(&H36D) & ChrW(&H37A) & ChrW(&H3A3) & ChrW(&H3A3) & ChrW(&H37C) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString("D") & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39C) & ChrW(&H36D) & ChrW(&H37A) & ChrW(&H3A3) & ChrW(&H3A3) & ChrW(&H37C) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
                     Off += 12
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B7) & ChrW(&H37B) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString("D") & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B7) & ChrW(&H37B) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
                     Off += 12
                     Dim Illum() As String = {ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2F8), ChrW(&H2F2) & ChrW(&H36D) & ChrW(&H2F6), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F0), ChrW(&H2F2) & ChrW(&H2FE) & ChrW(&H2EF), ChrW(&H2F5) & ChrW(&H3A5), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F7), ChrW(&H2F5) & ChrW(&H39A), ChrW(&H42F) & ChrW(&H2EE), ChrW(&H2F4) & ChrW(&H3A5)}
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), .Value = Illum(Data.getInteger(Off))})
@@ -499,9 +499,10 @@ Namespace Picture.ColorProfile
                         Off += 4
                         Dim devicetAttri As New DeviceAttributes(Data.getUInteger(Off))
                         Off += 4
-                        Dim UIvalue As ULong = CULng(Data.getUInteger(Off)) << 4
+                        Dim UIvalue As ULong = CULng(Data.getUInteger(Off))
                         Off += 4
                         Dim ProfClass As New ProfileClass(Data.getASCIIZ(Off, 4))
+                        Off += 4
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = tpFnkSig.Description})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F5), a + 1), .Value = ModelName})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = devicetAttri.Description})
@@ -541,12 +542,12 @@ Namespace Picture.ColorProfile
                                     EndCeil = ChrW(&H2F7)
                                     ColonArray.Add(New ICCData With {.Description = MainCeil, .Value = TempStr})
                                 Case 24
-                                    Dim BeginCeil As String = Data.getASCIIZ(Data.getInteger(Base + Off + 16), Data.getInteger(Off + 20))
+                                    Dim BeginCeil As String = Data.getASCIIZ(Base + Data.getInteger(Off + 16), Data.getInteger(Off + 20))
                                     EndCeil = ChrW(&H2F7)
                                     ColonArray.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = TempStr})
                                 Case 32
-                                    Dim BeginCeil As String = Data.getASCIIZ(Data.getInteger(Base + Off + 16), Data.getInteger(Off + 20))
-                                    EndCeil = Data.getASCIIZ(Data.getInteger(Base + Off + 24), Data.getInteger(Off + 28))
+                                    Dim BeginCeil As String = Data.getASCIIZ(Base + Data.getInteger(Off + 16), Data.getInteger(Off + 20))
+                                    EndCeil = Data.getASCIIZ(Base + Data.getInteger(Off + 24), Data.getInteger(Off + 28))
                                     ColonArray.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = EndCeil & ChrW(&H29) & TempStr & ChrW(&H28)})
                             End Select
                         Catch
