@@ -437,14 +437,12 @@ tryArg:
 
         bin = obj.Data()
 
-        If TypeOf bin Is Binary Then
-          If bin.WriteFile(Bild) = True Then
-            Try
-              My.Computer.FileSystem.DeleteFile(strTemp)
-            Catch ex As Exception
-              oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
-            End Try
-          End If
+        If TypeOf bin Is Binary AndAlso bin.WriteFile(Bild) = True Then
+          Try
+            My.Computer.FileSystem.DeleteFile(strTemp)
+          Catch ex As Exception
+            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+          End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
@@ -711,6 +709,8 @@ tryArg:
             mult *= 60
           Next
       End Select
+    Else
+      Throw New ArgumentNullException("tmp")
     End If
     Return lng
   End Function
@@ -789,14 +789,12 @@ tryArg:
         End Try
         bin = obj.Data()
 
-        If TypeOf bin Is Binary Then
-          If bin.WriteFile(Bild) = True Then
-            Try
-              My.Computer.FileSystem.DeleteFile(strTemp)
-            Catch ex As Exception
-              oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
-            End Try
-          End If
+        If TypeOf bin Is Binary AndAlso bin.WriteFile(Bild) = True Then
+          Try
+            My.Computer.FileSystem.DeleteFile(strTemp)
+          Catch ex As Exception
+            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+          End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
@@ -919,14 +917,12 @@ tryArg:
         End Try
         bin = obj.Data()
 
-        If TypeOf bin Is Binary Then
-          If bin.WriteFile(Bild) = True Then
-            Try
-              My.Computer.FileSystem.DeleteFile(strTemp)
-            Catch ex As Exception
-              oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
-            End Try
-          End If
+        If TypeOf bin Is Binary AndAlso bin.WriteFile(Bild) = True Then
+          Try
+            My.Computer.FileSystem.DeleteFile(strTemp)
+          Catch ex As Exception
+            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+          End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
@@ -974,14 +970,12 @@ tryArg:
         End Try
         bin = obj.Data()
 
-        If TypeOf bin Is Binary Then
-          If bin.WriteFile(Bild) = True Then
-            Try
-              My.Computer.FileSystem.DeleteFile(strTemp)
-            Catch ex As Exception
-              oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
-            End Try
-          End If
+        If TypeOf bin Is Binary AndAlso bin.WriteFile(Bild) = True Then
+          Try
+            My.Computer.FileSystem.DeleteFile(strTemp)
+          Catch ex As Exception
+            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+          End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
