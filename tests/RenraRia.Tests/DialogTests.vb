@@ -100,6 +100,9 @@ Public Class DialogTests
             Assert.True(R.DataGridView.DelItem(dgv, -1))
             Assert.True(R.DataGridView.DelItem(dgv, 0))
             Assert.Equal({"b", "d"}, vals())
+            dgv.AllowUserToAddRows = True : dgv.Rows(0).Selected = True : dgv.Rows(1).Selected = True
+            Assert.True(R.DataGridView.DelItem(dgv, -2))
+            Assert.Equal({Nothing}, vals())
         End Using
     End Sub
 

@@ -114,10 +114,10 @@ Namespace Dialog.Routinen
                         colI = dgv.CurrentCell.ColumnIndex
                         Try
                             dgv.SuspendLayout()
-                            ' Deleting from the end backwards keeps the remaining indices in the
-                            ' selection valid.
-                            For x As Integer = dgv.SelectedRows.Count - 1 To 0 Step -1
-                                .RemoveAt(dgv.SelectedRows.Item(x).Index)
+                            ' The selected rows are taken first, as removing a row may clear the
+                            ' selection. The uncommitted new-entry row cannot be removed and stays.
+                            For Each row As DataGridViewRow In dgv.SelectedRows.Cast(Of DataGridViewRow).ToArray()
+                                If Not row.IsNewRow Then .Remove(row)
                             Next
                             If dgv.SelectedRows.Count = 0 Then
                                 Return True
