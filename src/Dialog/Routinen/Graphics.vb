@@ -539,7 +539,7 @@ ColorEnd:
         ' Both dimensions must be under 2 for the solid fill, so a 1 by 40 strip still gets the
         ' gradients. Any height of 2 or more keeps ZeroPoint and pa apart.
         If bounds.Width < 2 AndAlso bounds.Height < 2 Then
-            g.FillRectangle(New SolidBrush(c2), bounds)
+            Using br As New SolidBrush(c2) : g.FillRectangle(br, bounds) : End Using
             Exit Sub
         End If
 
@@ -559,22 +559,22 @@ ColorEnd:
         Select Case b
             Case 0.0F
                 ' Black gets a solid lower half, with a gradient only on top.
-                g.FillRectangle(New SolidBrush(c2), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, bounds.Width, otherstart)
+                Using br As New SolidBrush(c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is < 0.3F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)), 0, halfheight + 1, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is > 0.8F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, halfheight + 1, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Else
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)), 0, halfheight + 1, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
         End Select
 
         ' The white glaze covers the upper part in every brightness range. It must follow the
         ' colour fill so that it lightens it.
-        g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor), 0, 0, bounds.Width, otherstart)
+        Using br As New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
 
         g.ResetTransform()
     End Sub
@@ -796,20 +796,20 @@ ColorEnd:
         Select Case b
             Case 0.0F
                 ' The pressed bar has no white glaze, and its top fill starts at c2 itself.
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.SetBrightness(0.7), c2), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2, c2.SetBrightness(0.5)), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.SetBrightness(0.7), c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2, c2.SetBrightness(0.5)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             ' This is an exact match: only pure white (all channels 255) has brightness 1.
             ' Near-white colours fall through to Case Else. Both exact values are checked before
             ' the ranges.
             Case 1.0F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.95)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.95)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is < 0.3F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(1.75), c2.ModifyBrightness(1.2)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2, c2.ModifyBrightness(1.6)), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(1.75), c2.ModifyBrightness(1.2)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2, c2.ModifyBrightness(1.6)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Else
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(1.4), c2.ModifyBrightness(1.1)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2, c2.ModifyBrightness(1.3)), 0, 0, bounds.Width, otherstart)
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(1.4), c2.ModifyBrightness(1.1)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pb, c2, c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
         End Select
         g.ResetTransform()
     End Sub
