@@ -87,7 +87,7 @@ Namespace Picture.ColorProfile
 
             _DeviceAttributes = New DeviceAttributes(asFileData.getUInteger(56))
 
-            _VenderAttributes = CULng(asFileData.getUInteger(60))
+            _VenderAttributes = asFileData.getUInteger(60)
 
             _RenderIntent = New RenderIntent(asFileData.getUInteger(64))
 

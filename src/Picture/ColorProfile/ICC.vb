@@ -74,7 +74,7 @@ Namespace Picture.ColorProfile
 
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H32E)
 
-                    Dim NumOfInputEntries As Integer = CInt(Data.getUShort(Tag.DataOffset + 8))
+                    Dim NumOfInputEntries As Integer = Data.getUShort(Tag.DataOffset + 8)
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
                     Dim Offset As Integer = Tag.DataOffset + 12
 
@@ -125,8 +125,8 @@ Namespace Picture.ColorProfile
                                 Graph.Clear(Color.White)
                                 Using GridPen As New Pen(Color.FromArgb(225, 225, 225))
                                     For d As Integer = 0 To 99 Step 10
-                                        Graph.DrawLine(GridPen, 0, d, CInt(NumOfOutputEntries), d)
-                                        Graph.DrawLine(GridPen, d, 0, d, CInt(NumOfOutputEntries))
+                                        Graph.DrawLine(GridPen, 0, d, NumOfOutputEntries, d)
+                                        Graph.DrawLine(GridPen, d, 0, d, NumOfOutputEntries)
                                     Next
                                 End Using
                                 Graph.DrawLine(Pens.Red, 0, 100, 100, 0)
@@ -499,14 +499,14 @@ Namespace Picture.ColorProfile
                         Off += 4
                         Dim devicetAttri As New DeviceAttributes(Data.getUInteger(Off))
                         Off += 4
-                        Dim UIvalue As ULong = CULng(Data.getUInteger(Off))
+                        Dim UIvalue As ULong = Data.getUInteger(Off)
                         Off += 4
                         Dim ProfClass As New ProfileClass(Data.getASCIIZ(Off, 4))
                         Off += 4
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = tpFnkSig.Description})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F5), a + 1), .Value = ModelName})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = devicetAttri.Description})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = CULng(UIvalue).ToString})
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = UIvalue.ToString})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F3) & ChrW(&H2EE) & ChrW(&H391) & ChrW(&H2F5), a + 1), .Value = ProfClass.Description})
                         Dim Lang1 As New MultiLocalizedUnicodeType
                         Off = Lang1.ReadEntries(Data, Off)
