@@ -293,12 +293,12 @@ Public Class Manufacturer
                   New Entry With {.CMM = "~ŠȲ̱", .ID = 2053320752UI, .Name = ""}
                  }
 
-    Protected _Manufactor As String
+    Protected _CMM As String
 
 #Region "Constructors"
 
     Public Sub New()
-        _Manufactor = ""
+        _CMM = ""
     End Sub
 
     Public Sub New(ByVal CMM As String)
@@ -310,8 +310,8 @@ Public Class Manufacturer
 #Region "Methods"
 
     Private lItemIndex As Int32 = -1
-    Protected Function Compare(ByVal Custom As Manufacturer.Entry) As Boolean
-        Return _Manufactor.Equals(Custom.CMM)
+    Protected Function Compare(ByVal Item As Manufacturer.Entry) As Boolean
+        Return _CMM.Equals(Item.CMM)
     End Function
 
 #End Region
@@ -323,11 +323,11 @@ Public Class Manufacturer
     ''' </summary>
     Public Property CMM() As String
         Get
-            Return _Manufactor
+            Return _CMM
 
         End Get
         Set(ByVal value As String)
-            _Manufactor = value
+            _CMM = value
             lItemIndex = Array.FindIndex(_Items, AddressOf Compare)
         End Set
     End Property
@@ -340,7 +340,7 @@ Public Class Manufacturer
             If lItemIndex > -1 Then
                 Return _Items(lItemIndex).Name
             End If
-            Return _Manufactor
+            Return _CMM
         End Get
     End Property
     ''' <summary>
