@@ -32,13 +32,13 @@ Namespace Picture.ColorProfile
             Dim NumOfTags As Integer = Data.getInteger(128)
             Dim CurrOff As Integer = 132
             NumOfTags = FitCount(NumOfTags, Data, CurrOff, 12)
-            Dim Temp As TagStructure
+            Dim Tag As TagStructure
 
             For a As Integer = 0 To NumOfTags - 1
-                Temp = New TagStructure
-                _Tags.Add(Temp)
+                Tag = New TagStructure
+                _Tags.Add(Tag)
 
-                With Temp
+                With Tag
                     .Name = New ICCTag(Data.getASCIIZ(CurrOff, 4))
                     .DataOffset = Data.getInteger(CurrOff + 4)
                     .DataLength = Data.getInteger(CurrOff + 8)
@@ -47,13 +47,13 @@ Namespace Picture.ColorProfile
                 CurrOff += 12
 
                 Try
-                    InterPretICCTagData(Temp, Data)
+                    InterpretICCTagData(Tag, Data)
                 Catch ex As System.Exception
                 End Try
             Next
         End Sub
 
-        Public Sub InterPretICCTagData(ByVal Tag As TagStructure, ByVal Data As Binary)
+        Public Sub InterpretICCTagData(ByVal Tag As TagStructure, ByVal Data As Binary)
             Tag.Type = New ICCTagType(Data.getASCIIZ(Tag.DataOffset, 4))
             Dim ColonArray As List(Of ICCData) = Tag.Value
 
@@ -203,9 +203,9 @@ Namespace Picture.ColorProfile
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
                     Dim Segmentation As UShort = Data.getUShort(TempOff + 48)
-                    Dim Embebed As UShort = Data.getUShort(TempOff + 50)
+                    Dim Embedded As UShort = Data.getUShort(TempOff + 50)
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Segmentation.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Embebed.ToString})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Embedded.ToString})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
@@ -311,23 +311,23 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H6A) & ChrW(&H167) & ChrW(&H27C) & ChrW(&H333)
 
                     Dim Off As Integer = Tag.DataOffset
-                    Dim Points As Integer = Data.getInteger(Off + &HC)
-                    Dim grid As UInteger = Data.getUInteger(Off + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (grid And 65535).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (grid And &HFFFF0000UI).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = Points.ToString})
-                    Dim NumOfFuc As Integer = Data.getInteger(Off + &H10)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = NumOfFuc.ToString})
+                    Dim ColorCount As Integer = Data.getInteger(Off + &HC)
+                    Dim VendorFlags As UInteger = Data.getUInteger(Off + 8)
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And 65535).ToString})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And &HFFFF0000UI).ToString})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = ColorCount.ToString})
+                    Dim DeviceCoordCount As Integer = Data.getInteger(Off + &H10)
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = DeviceCoordCount.ToString})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FC), .Value = Data.getASCIIZ(Off + &H14, 32)})
                     ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39B) & ChrW(&H2FD), .Value = Data.getASCIIZ(Off + &H34, 32)})
                     Off = Tag.DataOffset + &H54
-                    NumOfFuc = FitCount(NumOfFuc, Data, Off, 2)
-                    Points = FitCount(Points, Data, Off, 38 + 2 * Math.Max(NumOfFuc, 0))
-                    Dim Funcs(NumOfFuc - 1) As String
+                    DeviceCoordCount = FitCount(DeviceCoordCount, Data, Off, 2)
+                    ColorCount = FitCount(ColorCount, Data, Off, 38 + 2 * Math.Max(DeviceCoordCount, 0))
+                    Dim DeviceCoords(DeviceCoordCount - 1) As String
                     Dim Data_XYZ(2) As Double
 
-                    For Curve As Integer = 0 To Points - 1
-                        Dim Header As String = Data.getASCIIZ(Off, 32)
+                    For ColorIndex As Integer = 0 To ColorCount - 1
+                        Dim ColorName As String = Data.getASCIIZ(Off, 32)
                         Off += 32
 
                         For a As Integer = 0 To 2
@@ -335,10 +335,10 @@ Namespace Picture.ColorProfile
                             Off += 2
                         Next
 
-                        For a As Integer = 0 To NumOfFuc - 1
-                            Funcs(a) = Data.getUShort(Off).ToString : Off += 2
+                        For a As Integer = 0 To DeviceCoordCount - 1
+                            DeviceCoords(a) = Data.getUShort(Off).ToString : Off += 2
                         Next
-                        ColonArray.Add(New ICCData With {.Description = Header, .Value = String.Format(ChrW(&H39F) & ChrW(&H2F5) & ChrW(&H390) & ChrW(&H2EA), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2)) & String.Join(ChrW(&H2EB) & ChrW(&H120) & ChrW(&H2FC), Funcs)})
+                        ColonArray.Add(New ICCData With {.Description = ColorName, .Value = String.Format(ChrW(&H39F) & ChrW(&H2F5) & ChrW(&H390) & ChrW(&H2EA), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2)) & String.Join(ChrW(&H2EB) & ChrW(&H120) & ChrW(&H2FC), DeviceCoords)})
                     Next
 
                 Case Is = ChrW(&H74) & ChrW(&H162) & ChrW(&H27C) & ChrW(&H330)
@@ -492,28 +492,28 @@ Namespace Picture.ColorProfile
                     Count = FitCount(Count, Data, Off, 20)
 
                     For a As Integer = 0 To Count - 1
-                        Dim tpFnkSig As Manufacturer = New Manufacturer(Data.getASCIIZ(Off, 4))
+                        Dim DeviceManufacturer As Manufacturer = New Manufacturer(Data.getASCIIZ(Off, 4))
                         Off += 4
                         Dim ModelName As String = Data.getASCIIZ(Off, 4)
 
                         Off += 4
-                        Dim devicetAttri As New DeviceAttributes(Data.getUInteger(Off))
+                        Dim DeviceAttrib As New DeviceAttributes(Data.getUInteger(Off))
                         Off += 4
-                        Dim UIvalue As ULong = Data.getUInteger(Off)
+                        Dim VendorAttributes As ULong = Data.getUInteger(Off)
                         Off += 4
                         Dim ProfClass As New ProfileClass(Data.getASCIIZ(Off, 4))
                         Off += 4
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = tpFnkSig.Description})
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceManufacturer.Description})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F5), a + 1), .Value = ModelName})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = devicetAttri.Description})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = UIvalue.ToString})
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceAttrib.Description})
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = VendorAttributes.ToString})
                         ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F3) & ChrW(&H2EE) & ChrW(&H391) & ChrW(&H2F5), a + 1), .Value = ProfClass.Description})
-                        Dim Lang1 As New MultiLocalizedUnicodeType
-                        Off = Lang1.ReadEntries(Data, Off)
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H386) & ChrW(&H2F5), a + 1), .Value = Lang1.DefaultDescription()})
-                        Lang1 = New MultiLocalizedUnicodeType
-                        Off = Lang1.ReadEntries(Data, Off)
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A6) & ChrW(&H3A5) & ChrW(&H2F5), a + 1), .Value = Lang1.DefaultDescription()})
+                        Dim LocalizedText As New MultiLocalizedUnicodeType
+                        Off = LocalizedText.ReadEntries(Data, Off)
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H386) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
+                        LocalizedText = New MultiLocalizedUnicodeType
+                        Off = LocalizedText.ReadEntries(Data, Off)
+                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A6) & ChrW(&H3A5) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
                     Next
 
                 Case Is = ChrW(&H75) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H325)
@@ -524,19 +524,19 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H77) & ChrW(&H162) & ChrW(&H27B) & ChrW(&H321)
 
                     Dim Off As Integer = Tag.DataOffset
-                    Dim ColonantPos As Integer = Data.getInteger(Off + 8)
-                    Dim ColonantSig As Integer = Data.getInteger(Off + 12)
+                    Dim RecordCount As Integer = Data.getInteger(Off + 8)
+                    Dim RecordSize As Integer = Data.getInteger(Off + 12)
                     Off += 16
-                    ColonantPos = FitCount(ColonantPos, Data, Off, Math.Max(ColonantSig, 1))
+                    RecordCount = FitCount(RecordCount, Data, Off, Math.Max(RecordSize, 1))
                     Dim Base As Integer = Tag.DataOffset
 
-                    For a As Integer = 0 To ColonantPos - 1
+                    For a As Integer = 0 To RecordCount - 1
                         Try
                             Dim MainCeil As String = Data.getASCIIZ(Base + Data.getInteger(Off), Data.getInteger(Off + 4))
                             Dim TempStr As String = Data.getASCIIZ(Base + Data.getInteger(Off + 8), Data.getInteger(Off + 12))
                             Dim EndCeil As String
 
-                            Select Case ColonantSig
+                            Select Case RecordSize
                                 Case 16
                                     Dim BeginCeil As String = ChrW(&H2F7)
                                     EndCeil = ChrW(&H2F7)
@@ -554,7 +554,7 @@ Namespace Picture.ColorProfile
 
                         End Try
 
-                        Off += ColonantSig
+                        Off += RecordSize
                     Next
 
                 Case Is = ChrW(&H78) & ChrW(&H16A) & ChrW(&H2A5) & ChrW(&H33D)
@@ -563,23 +563,23 @@ Namespace Picture.ColorProfile
                     Offset += 8
 
                     Do While Offset <= TagEnd(Tag, Data) - 5
-                        Dim p As Integer = Data.getInteger(Offset)
+                        Dim Length As Integer = Data.getInteger(Offset)
 
-                        Select Case p
+                        Select Case Length
                             Case Is <= 0
                                 Exit Do
                             Case Else
                                 Offset += 4
-                                ColonArray.Add(New ICCData With {.Value = Data.getASCIIZ(Offset, p).Replace(ChrW(0), "°"c)})
-                                Offset += p + 7
+                                ColonArray.Add(New ICCData With {.Value = Data.getASCIIZ(Offset, Length).Replace(ChrW(0), "°"c)})
+                                Offset += Length + 7
                         End Select
                     Loop
 
             End Select
         End Sub
 
-        Public Function GetMultiProcessElementName(ByVal ProcBrand As String) As String
-            Select Case ProcBrand
+        Public Function GetMultiProcessElementName(ByVal Signature As String) As String
+            Select Case Signature
                 Case Is = ChrW(&H67) & ChrW(&H15F) & ChrW(&H27C) & ChrW(&H333) : Return ChrW(&H2F6) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H37C)
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H333) : Return ChrW(&H3A0) & ChrW(&H3A2) & ChrW(&H37D) & ChrW(&H36D)
                 Case Is = ChrW(&H74) & ChrW(&H165) & ChrW(&H27A) & ChrW(&H333) : Return ChrW(&H3A9) & ChrW(&H2FC) & ChrW(&H2FE) & ChrW(&H387) & ChrW(&H3A5) & ChrW(&H39A) & ChrW(&H2FC)
@@ -591,7 +591,7 @@ Namespace Picture.ColorProfile
 
             End Select
 
-            Return ProcBrand
+            Return Signature
         End Function
 
         Private Shared Function FitCount(ByVal Count As Integer, ByVal Data As Binary, ByVal Offset As Integer, ByVal EntrySize As Integer) As Integer
@@ -735,9 +735,9 @@ Namespace Picture.ColorProfile
             Return (Data.getByte(Offset) - 128 + Data.getByte(Offset + 1) / 256) / 65280 * 65535
         End Function
 
-        Public Shared Function TechSignature(ByVal Inp As String) As String
+        Public Shared Function TechSignature(ByVal Signature As String) As String
 
-            Select Case Inp
+            Select Case Signature
                 Case Is = ChrW(&H62) & ChrW(&H15E) & ChrW(&H27D) & ChrW(&H333) : Return ChrW(&H2EC) & ChrW(&H302) & ChrW(&H2ED)
                 Case Is = ChrW(&H63) & ChrW(&H165) & ChrW(&H27A) & ChrW(&H333) : Return ChrW(&H393) & ChrW(&H2FC) & ChrW(&H2EE)
                 Case Is = ChrW(&H63) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333) : Return ChrW(&H303) & ChrW(&H2EF) & ChrW(&H37D)
@@ -771,7 +771,7 @@ Namespace Picture.ColorProfile
 
             End Select
 
-            Return Inp
+            Return Signature
         End Function
 
 #End Region
