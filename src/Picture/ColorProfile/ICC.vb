@@ -108,16 +108,16 @@ Namespace Picture.ColorProfile
                         Case 1
                             ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = Getu8Fixed8Number(Data, Offset).ToString})
                         Case Else
-                            Dim Temp(NumOfOutputEntries - 1) As Single
+                            Dim Curve(NumOfOutputEntries - 1) As Single
 
                             For a As Integer = 0 To NumOfOutputEntries - 1
-                                Temp(a) = Data.getUShort(Offset)
+                                Curve(a) = Data.getUShort(Offset)
                                 Offset += 2
                             Next
-                            Dim p As Single = 100 / Temp(NumOfOutputEntries - 1)
+                            Dim Scale As Single = 100 / Curve(NumOfOutputEntries - 1)
 
                             For a As Integer = 0 To NumOfOutputEntries - 1
-                                Temp(a) *= p
+                                Curve(a) *= Scale
                             Next
 
                             Dim Img As New Bitmap(100, 100, Imaging.PixelFormat.Format24bppRgb)
@@ -135,7 +135,7 @@ Namespace Picture.ColorProfile
                                 Graph.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
                                 Graph.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
                                 For b As Integer = 0 To NumOfOutputEntries - 2
-                                    Graph.DrawLine(Pens.Green, x1, 100 - Temp(b), x1 + Incr, 100 - Temp(b + 1))
+                                    Graph.DrawLine(Pens.Green, x1, 100 - Curve(b), x1 + Incr, 100 - Curve(b + 1))
                                     x1 += Incr
                                 Next
                                 Graph.DrawRectangle(Pens.Black, New Rectangle(1, 1, 99, 99))
@@ -306,8 +306,6 @@ Namespace Picture.ColorProfile
                         ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC), .Value = Brand & ChrW(&H29) & GetMultiProcessElementName(Brand) & ChrW(&H28)})
                     Next
 
-                    TempOff = Tag.DataOffset
-
                 Case Is = ChrW(&H6A) & ChrW(&H167) & ChrW(&H27C) & ChrW(&H333)
 
                     Dim Off As Integer = Tag.DataOffset
@@ -344,11 +342,11 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H74) & ChrW(&H162) & ChrW(&H27C) & ChrW(&H330)
 
                     Dim Off As Integer = Tag.DataOffset
-                    Dim nC As Integer = Data.getUShort(Off + 8)
+                    Dim FunctionType As Integer = Data.getUShort(Off + 8)
                     Dim ParamNames() As String = {"f", "`", "c", "b", "e", "d", "g"}
                     Dim vec() As Double
                     Dim Names As String
-                    Select Case nC
+                    Select Case FunctionType
                         Case 0
                             vec = New Double(0) {}
                             Names = ChrW(&H38F) & ChrW(&H393) & ChrW(&H397) & ChrW(&H3A5)
@@ -517,9 +515,7 @@ Namespace Picture.ColorProfile
                     Next
 
                 Case Is = ChrW(&H75) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H325)
-                    Dim Off As Integer = Tag.DataOffset
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B4) & ChrW(&H370) & ChrW(&H2F8), .Value = Data.getInteger(Off + 8).ToString})
-                    Off += 12
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B4) & ChrW(&H370) & ChrW(&H2F8), .Value = Data.getInteger(Tag.DataOffset + 8).ToString})
 
                 Case Is = ChrW(&H77) & ChrW(&H162) & ChrW(&H27B) & ChrW(&H321)
 
