@@ -273,14 +273,14 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H69) & ChrW(&H16F) & ChrW(&H27E) & ChrW(&H337)
 
                     Dim TempOff As Integer = Tag.DataOffset
-                    Dim x As Integer = Data.getInteger((TempOff + &H8))
-                    Dim y As Integer = Data.getInteger((TempOff + &HC))
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = x.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = y.ToString})
+                    Dim RecordCount As Integer = Data.getInteger(TempOff + &H8)
+                    Dim RecordSize As Integer = Data.getInteger(TempOff + &HC)
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordCount.ToString})
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordSize.ToString})
                     TempOff += 16
-                    x = FitCount(x, Data, TempOff, 12)
+                    RecordCount = FitCount(RecordCount, Data, TempOff, 12)
 
-                    For a As Integer = 0 To x - 1
+                    For a As Integer = 0 To RecordCount - 1
                         Dim o As New MultiLocalizedUnicodeEntry(Data, TempOff, Tag.DataOffset)
                         ColonArray.Add(New ICCData With {.Description = o.Language & ChrW(&H2EC) & o.Country, .Value = o.Value})
                         TempOff += 12
@@ -403,11 +403,11 @@ Namespace Picture.ColorProfile
                 Case Is = ChrW(&H70) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333)
 
                     Dim Sep As String() = {ChrW(&H2ED), ChrW(&HB), ChrW(&HC)}
-                    Dim List() As String = Data.getASCIIZ(Tag.DataOffset + 8, Tag.DataLength - 8).TrimEnd({ChrW(&HD), ChrW(&HA)}).Split(Sep, StringSplitOptions.None)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333), .Value = List(0)})
+                    Dim Parts() As String = Data.getASCIIZ(Tag.DataOffset + 8, Tag.DataLength - 8).TrimEnd({ChrW(&HD), ChrW(&HA)}).Split(Sep, StringSplitOptions.None)
+                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333), .Value = Parts(0)})
 
-                    For a As Integer = 1 To List.GetUpperBound(0)
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2EF) & ChrW(&H2F0), .Value = List(a)})
+                    For a As Integer = 1 To Parts.GetUpperBound(0)
+                        ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2EF) & ChrW(&H2F0), .Value = Parts(a)})
                     Next
 
                 Case Is = ChrW(&H71) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H331)
