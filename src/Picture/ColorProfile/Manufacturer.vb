@@ -293,12 +293,12 @@ Public Class Manufacturer
                   New Entry With {.CMM = "~ŠȲ̱", .ID = 2053320752UI, .Name = ""}
                  }
 
-    Protected _CMM As String
+    Protected _Signature As String
 
 #Region "Constructors"
 
     Public Sub New()
-        _CMM = ""
+        _Signature = ""
     End Sub
 
     Public Sub New(ByVal CMM As String)
@@ -311,7 +311,7 @@ Public Class Manufacturer
 
     Private lItemIndex As Int32 = -1
     Protected Function Compare(ByVal Item As Manufacturer.Entry) As Boolean
-        Return _CMM.Equals(Item.CMM)
+        Return _Signature.Equals(Item.CMM)
     End Function
 
 #End Region
@@ -323,11 +323,11 @@ Public Class Manufacturer
     ''' </summary>
     Public Property CMM() As String
         Get
-            Return _CMM
+            Return _Signature
 
         End Get
         Set(ByVal value As String)
-            _CMM = value
+            _Signature = value
             lItemIndex = Array.FindIndex(_Items, AddressOf Compare)
         End Set
     End Property
@@ -340,7 +340,7 @@ Public Class Manufacturer
             If lItemIndex > -1 Then
                 Return _Items(lItemIndex).Name
             End If
-            Return _CMM
+            Return _Signature
         End Get
     End Property
     ''' <summary>
