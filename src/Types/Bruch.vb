@@ -65,7 +65,7 @@ Public MustInherit Class Bruch : Implements ICloneable
     ''' Die letzte Stelle bleibt ungeprüft, da sie gerundet sein kann; andere Zeichen als Ziffern
     ''' (etwa der Punkt, der bei negativen Werten noch vorne steht) zählen nicht.
     ''' </summary>
-    Protected Shared Function ConvVar_0_1(ByVal digits As String, ByVal maxLength As Object) As String
+    Protected Shared Function FindPeriod(ByVal digits As String, ByVal maxLength As Object) As String
         digits = Left(New String(digits.Where(AddressOf Char.IsDigit).ToArray()), CInt(maxLength))
         If digits.Length < 5 Then Return ""
         For p As Integer = 1 To digits.Length \ 2

@@ -41,40 +41,40 @@ Namespace Types
         value = Math.Round(value, 8)
         If Math.Abs(value) > Integer.MaxValue Then Return
         '2) Deklarationen
-        Dim _rest As Double, _an As Integer, _ias As Integer
+        Dim _rest As Double, _len As Integer, _whole As Integer
         'Analysis dimension.
-        _an = Len(value.ToString) ' Converted Double Value, reconverted as String! 
-        _ias = Fix(value) ' e.x: 5.0 -> 5
-        _rest = value - _ias ' Decimal Remainder (=rest)
+        _len = Len(value.ToString) ' Converted Double Value, reconverted as String! 
+        _whole = Fix(value) ' e.x: 5.0 -> 5
+        _rest = value - _whole ' Decimal Remainder (=rest)
         Select Case _rest
             Case Is = 0 : mv_Numerator = 0 : mv_Denominator = 1
             Case Else
-                Dim _top As String = ConvVar_0_1(Mid(_rest.ToString, 3, 8), _
-                              IIf((_an - (_ias.ToString.Length + 1)) < 5, 5, (_an - (_ias.ToString.Length + 1))))
-                If _top.Length > 0 Then
-                    mv_Denominator = CInt(Math.Pow(10, _top.Length)) - 1
-                    mv_Numerator = Math.Sign(_rest) * CInt(_top)
+                Dim _period As String = FindPeriod(Mid(_rest.ToString, 3, 8), _
+                              IIf((_len - (_whole.ToString.Length + 1)) < 5, 5, (_len - (_whole.ToString.Length + 1))))
+                If _period.Length > 0 Then
+                    mv_Denominator = CInt(Math.Pow(10, _period.Length)) - 1
+                    mv_Numerator = Math.Sign(_rest) * CInt(_period)
                 Else
-                    _rest = Math.Round(_rest, _an - (_ias.ToString.Length + 1))
+                    _rest = Math.Round(_rest, _len - (_whole.ToString.Length + 1))
                     mv_Denominator = Math.Pow(10, (_rest.ToString.Length - 2))
                     mv_Numerator = _rest * mv_Denominator
                 End If
         End Select
         Me.set_bruch(mv_Numerator, mv_Denominator)
         Try
-            mv_Numerator = (mv_Denominator * _ias) + mv_Numerator
+            mv_Numerator = (mv_Denominator * _whole) + mv_Numerator
         Catch e As OverflowException
-            Dim _by As Integer = 10
+            Dim _divisor As Integer = 10
             Do
                 Try
-                    If (mv_Denominator \ _by) = False Then
-                        mv_Numerator = _ias : mv_Denominator = 1 : Return
+                    If (mv_Denominator \ _divisor) = False Then
+                        mv_Numerator = _whole : mv_Denominator = 1 : Return
                     Else
-                        mv_Numerator = (mv_Numerator \ _by) + ((mv_Denominator \ _by) * _ias)
-                        mv_Denominator = (mv_Denominator \ _by) : Return
+                        mv_Numerator = (mv_Numerator \ _divisor) + ((mv_Denominator \ _divisor) * _whole)
+                        mv_Denominator = (mv_Denominator \ _divisor) : Return
                     End If
                 Catch e1 As OverflowException
-                    _by *= 10
+                    _divisor *= 10
                 End Try
             Loop
         End Try
@@ -124,7 +124,7 @@ Namespace Types
         Return If(mv_Denominator = False, New Double, CDbl(mv_Numerator) / mv_Denominator)
     End Function
     Public Overrides Function ToStringEx(Optional ByVal reduce As Boolean = False) As String
-        Dim _an, _ias, _whole As Integer, _gcf As Integer, _rest As Double
+        Dim _num, _den, _whole As Integer, _gcf As Integer, _rest As Double
         Dim _s As String = TextResources.GetText("")
         Select Case mv_Denominator
             Case Is <> False
@@ -133,17 +133,17 @@ Namespace Types
                     Case True : _gcf = GCF(mv_Numerator, mv_Denominator)
                     Case Else
                 End Select
-                _an = mv_Numerator \ _gcf
-                _ias = mv_Denominator \ _gcf
-                _rest = _an / _ias
+                _num = mv_Numerator \ _gcf
+                _den = mv_Denominator \ _gcf
+                _rest = _num / _den
                 _whole = Fix(_rest)
                 Select Case _whole
                     Case Is <> 0 : _s = _whole.ToString
                 End Select
-                Select Case _ias
+                Select Case _den
                     Case Is <> 1
-                        _s &= TextResources.GetText("!") & If(_whole = 0, _an, Math.Abs(_an - (_whole * _ias))).ToString
-                        _s &= TextResources.GetText(".") & _ias.ToString
+                        _s &= TextResources.GetText("!") & If(_whole = 0, _num, Math.Abs(_num - (_whole * _den))).ToString
+                        _s &= TextResources.GetText(".") & _den.ToString
                 End Select
                 Select Case Len(_s)
                     Case Is > New Integer

@@ -41,37 +41,37 @@ Namespace Types
         '1) Negative möglich?
         value = Math.Abs(Math.Round(value, 8))
         '2) Deklarationen
-        Dim _an As Integer = value.ToString.Length ' Converted Double Value, reconverted as String! 
-        Dim _ias As UInteger = Fix(value), _rest As Double = value - _ias ' e.x: 5.0 -> 5
+        Dim _len As Integer = value.ToString.Length ' Converted Double Value, reconverted as String! 
+        Dim _whole As UInteger = Fix(value), _rest As Double = value - _whole ' e.x: 5.0 -> 5
         Select Case _rest
             Case Is = 0 : mv_Numerator = 0 : mv_Denominator = 1
             Case Else
-                Dim _top As String = ConvVar_0_1(Mid(_rest.ToString, 3, 8), _
-                              IIf((_an - (_ias.ToString.Length + 1)) < 6, 6, (_an - (_ias.ToString.Length + 1))))
-                If _top.Length > 0 Then
-                    mv_Denominator = (Math.Pow(10, _top.Length)) - 1
-                    mv_Numerator = _top
+                Dim _period As String = FindPeriod(Mid(_rest.ToString, 3, 8), _
+                              IIf((_len - (_whole.ToString.Length + 1)) < 6, 6, (_len - (_whole.ToString.Length + 1))))
+                If _period.Length > 0 Then
+                    mv_Denominator = (Math.Pow(10, _period.Length)) - 1
+                    mv_Numerator = _period
                 Else
-                    _rest = Math.Round(_rest, _an - (_ias.ToString.Length + 1))
+                    _rest = Math.Round(_rest, _len - (_whole.ToString.Length + 1))
                     mv_Denominator = Math.Pow(10, (Len(_rest.ToString) - 2))
                     mv_Numerator = _rest * mv_Denominator
                 End If
         End Select
         Me.set_bruch(mv_Numerator, mv_Denominator)
         Try
-            mv_Numerator = (mv_Denominator * _ias) + mv_Numerator
+            mv_Numerator = (mv_Denominator * _whole) + mv_Numerator
         Catch e As OverflowException
-            Dim _by As UInteger = 10
+            Dim _divisor As UInteger = 10
             Do
                 Try
-                    If (mv_Denominator \ _by) = False Then
-                        mv_Numerator = _ias : mv_Denominator = 1 : Return
+                    If (mv_Denominator \ _divisor) = False Then
+                        mv_Numerator = _whole : mv_Denominator = 1 : Return
                     Else
-                        mv_Numerator = (mv_Numerator \ _by) + ((mv_Denominator \ _by) * _ias)
-                        mv_Denominator = (mv_Denominator \ _by) : Return
+                        mv_Numerator = (mv_Numerator \ _divisor) + ((mv_Denominator \ _divisor) * _whole)
+                        mv_Denominator = (mv_Denominator \ _divisor) : Return
                     End If
                 Catch e1 As OverflowException
-                    _by *= 10
+                    _divisor *= 10
                 End Try
             Loop
         End Try
@@ -110,7 +110,7 @@ Namespace Types
         Return If(mv_Denominator = False, New Double, CDbl(mv_Numerator) / mv_Denominator)
     End Function
     Public Overrides Function ToStringEx(Optional ByVal reduce As Boolean = False) As String
-        Dim _an, _ias, _whole, _gcf As UInteger, _rest As Double
+        Dim _num, _den, _whole, _gcf As UInteger, _rest As Double
         Dim _s As String = TextResources.GetText("")
         Select Case mv_Denominator
             Case Is <> False
@@ -119,17 +119,17 @@ Namespace Types
                     Case True : _gcf = GCF(mv_Numerator, mv_Denominator)
                     Case Else
                 End Select
-                _an = mv_Numerator \ _gcf
-                _ias = mv_Denominator \ _gcf
-                _rest = _an / _ias
+                _num = mv_Numerator \ _gcf
+                _den = mv_Denominator \ _gcf
+                _rest = _num / _den
                 _whole = Fix(Math.Abs(_rest))
                 Select Case _whole
                     Case Is > 0 : _s = _whole.ToString
                 End Select
-                Select Case _ias
+                Select Case _den
                     Case Is <> 1
-                        _s &= TextResources.GetText("!") & (_an - (_whole * _ias)).ToString
-                        _s &= TextResources.GetText(".") & _ias.ToString
+                        _s &= TextResources.GetText("!") & (_num - (_whole * _den)).ToString
+                        _s &= TextResources.GetText(".") & _den.ToString
                 End Select
                 Select Case Len(_s)
                     Case Is > New Integer
