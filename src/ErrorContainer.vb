@@ -180,12 +180,11 @@
     End Sub
 
     Public Sub Resize(ByVal ToCount As Integer)
-        Dim lCount As Integer = ToCount
         ' This only shrinks: ToCount must be from 0 to Count - 1, and other values are ignored
         ' without an event.
-        If (lCount > -1 And lCount < mv_lError) Then
+        If (ToCount > -1 And ToCount < mv_lError) Then
             SyncLock mv_ThreadSync
-                mv_lError = lCount
+                mv_lError = ToCount
                 ReDim Preserve mv_aError(mv_lError - 1)
             End SyncLock
             RaiseEvent OnResize()
@@ -200,12 +199,11 @@
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As ErrorSingle
         Get
-            Dim tErr As ErrorSingle = Nothing
             ' Out-of-range indexes return Nothing instead of throwing.
             If Index < 0 Then
-                Return tErr
+                Return Nothing
             ElseIf Index >= mv_lError Then
-                Return tErr
+                Return Nothing
             Else
                 Return mv_aError(Index)
             End If
@@ -214,9 +212,9 @@
 
     Public Overloads Function ToString(Optional ByVal ShowUnset As Boolean = False) As String
         Dim sRet As New System.Text.StringBuilder
-        Dim mv_lError As ErrorSingle
-        For Each mv_lError In mv_aError
-            sRet.AppendLine(mv_lError.ToString(ShowUnset))
+        Dim oError As ErrorSingle
+        For Each oError In mv_aError
+            sRet.AppendLine(oError.ToString(ShowUnset))
         Next
         Return sRet.ToString
     End Function
