@@ -326,14 +326,14 @@ Public Class Binary
                         oInputStream.Dispose()
                     End If
                     ReadFile = False
-                    [Error].Raise(-2147221504 + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message, mv_ObjectName _
+                    [Error].Raise(vbObjectError + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message, mv_ObjectName _
                             , Filename & My.Resources.BinaryClass_ReadFile_Exception1_Sep2 & BytesLength.ToString & My.Resources.BinaryClass_ReadFile_Exception1_Sep3)
                 End Try
                 oInputStream = Nothing
             End If
         Catch ex As Exception
             ReadFile = False
-            [Error].Raise(-2147221504 + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message, mv_ObjectName _
+            [Error].Raise(vbObjectError + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message, mv_ObjectName _
                     , Filename)
         End Try
         mv_PositionCursor = 0
@@ -392,7 +392,7 @@ Public Class Binary
                 End If
                 Return True
             Catch ex As Exception
-                [Error].Raise(-2147221504 + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message _
+                [Error].Raise(vbObjectError + Err.Number, Err.Number & My.Resources.BinaryClass_ReadFile_Exception1_Sep1 & ex.Message _
                         , mv_ObjectName, Filename)
                 If bHasOriginalTemp Then
                     If System.IO.File.Exists(Filename) Then
