@@ -198,19 +198,19 @@ Public Module Path
 
     Public Function GetSpecialFolderPath(ByVal Folder As String) As String
         Select Case Folder.ToLower
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyDocuments).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyDocuments.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Desktop).ToLower, CStr(RenraRia.Path.SpecialFolderNames.DesktopDirectory).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Desktop.ToLower, RenraRia.Path.SpecialFolderNames.DesktopDirectory.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory)
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyPictures).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyPictures.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyPictures)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Personal).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Personal.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyMusic).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyMusic.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyMusic)
-            Case CStr(RenraRia.Path.SpecialFolderNames.System).ToLower
+            Case RenraRia.Path.SpecialFolderNames.System.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)
-            Case CStr(RenraRia.Path.SpecialFolderNames.ProgramFiles).ToLower
+            Case RenraRia.Path.SpecialFolderNames.ProgramFiles.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles)
             Case "userprofile"
                 Return System.Environment.ExpandEnvironmentVariables("%userprofile%")
@@ -218,125 +218,125 @@ Public Module Path
                 Return Path.FFPath()
             Case "ffdata"
                 Return Path.FFDataPath()
-            Case CStr(RenraRia.Path.SpecialFolderNames.Favorites).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Favorites.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Favorites)
-            Case CStr(RenraRia.Path.SpecialFolderNames.NetHood).ToLower
+            Case RenraRia.Path.SpecialFolderNames.NetHood.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer", "NetHood", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.PrintHood).ToLower
+            Case RenraRia.Path.SpecialFolderNames.PrintHood.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer", "PrintHood", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.ApplicationData).ToLower
+            Case RenraRia.Path.SpecialFolderNames.ApplicationData.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Cookies).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Cookies.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Cookies)
-            Case CStr(RenraRia.Path.SpecialFolderNames.History).ToLower
+            Case RenraRia.Path.SpecialFolderNames.History.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.History)
-            Case CStr(RenraRia.Path.SpecialFolderNames.InternetCache).ToLower
+            Case RenraRia.Path.SpecialFolderNames.InternetCache.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.InternetCache)
-            Case CStr(RenraRia.Path.SpecialFolderNames.LocalApplicationData).ToLower
+            Case RenraRia.Path.SpecialFolderNames.LocalApplicationData.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Programs).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Programs.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Recent).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Recent.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Recent)
-            Case CStr(RenraRia.Path.SpecialFolderNames.SendTo).ToLower
+            Case RenraRia.Path.SpecialFolderNames.SendTo.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.SendTo)
-            Case CStr(RenraRia.Path.SpecialFolderNames.StartMenu).ToLower
+            Case RenraRia.Path.SpecialFolderNames.StartMenu.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.StartMenu)
-            Case CStr(RenraRia.Path.SpecialFolderNames.StartUp).ToLower
+            Case RenraRia.Path.SpecialFolderNames.StartUp.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Startup)
-            Case CStr(RenraRia.Path.SpecialFolderNames.Templates).ToLower
+            Case RenraRia.Path.SpecialFolderNames.Templates.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.Templates)
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyVideo).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyVideo.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "My Video", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyContacts).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyContacts.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "My Contacts", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyDownloads).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyDownloads.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Download", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.AllUsersDesktop).ToLower, CStr(RenraRia.Path.SpecialFolderNames.CommonDesktop).ToLower
+            Case RenraRia.Path.SpecialFolderNames.AllUsersDesktop.ToLower, RenraRia.Path.SpecialFolderNames.CommonDesktop.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Desktop", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.AllUsersStartMenu).ToLower, CStr(RenraRia.Path.SpecialFolderNames.CommonStartMenu).ToLower
+            Case RenraRia.Path.SpecialFolderNames.AllUsersStartMenu.ToLower, RenraRia.Path.SpecialFolderNames.CommonStartMenu.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Start Menu", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.AllUsersPrograms).ToLower, CStr(RenraRia.Path.SpecialFolderNames.CommonPrograms).ToLower
+            Case RenraRia.Path.SpecialFolderNames.AllUsersPrograms.ToLower, RenraRia.Path.SpecialFolderNames.CommonPrograms.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Programs", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.AllUsersStartUp).ToLower, CStr(RenraRia.Path.SpecialFolderNames.CommonStartUp).ToLower
+            Case RenraRia.Path.SpecialFolderNames.AllUsersStartUp.ToLower, RenraRia.Path.SpecialFolderNames.CommonStartUp.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Startup", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonDocuments).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonDocuments.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Documents", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonTemplates).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonTemplates.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Templates", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonMusic).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonMusic.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "CommonMusic", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonPictures).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonPictures.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Pictures", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonVideo).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonVideo.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Video", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonDownloads).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonDownloads.ToLower
                 Try
                     Return My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Download", "").ToString
                 Catch ex As Exception
                     Return ""
                 End Try
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonApplicationData).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonApplicationData.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData)
-            Case CStr(RenraRia.Path.SpecialFolderNames.CommonProgramFiles).ToLower
+            Case RenraRia.Path.SpecialFolderNames.CommonProgramFiles.ToLower
                 Return System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonProgramFiles)
-            Case CStr(RenraRia.Path.SpecialFolderNames.MyLinks).ToLower
+            Case RenraRia.Path.SpecialFolderNames.MyLinks.ToLower
                 Try
                     Return CStr(My.Computer.Registry.GetValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Links", ""))
                 Catch ex As Exception
