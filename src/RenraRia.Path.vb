@@ -97,7 +97,7 @@ Public Module Path
     Public Function Normalize(ByVal Path As String) As String
         Dim Tmp() As String
         Dim I As Int32
-        Dim aPlaceHolderNew As String
+        Dim RegFolder As String
         Dim FolderPath As String
         If String.IsNullOrEmpty(Path) Then
             Return Nothing
@@ -130,15 +130,15 @@ Public Module Path
                                     Case "pfdir"
                                         FolderPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles)
                                     Case "ffdir"
-                                        aPlaceHolderNew = RegValue("SOFTWARE\Mozilla\Mozilla Firefox\" & RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "CurrentVersion", "") & "\Main", "Install Directory", "")
-                                        If String.IsNullOrEmpty(aPlaceHolderNew) Then Throw New PathException("FF-Dir not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
-                                        FolderPath = aPlaceHolderNew
+                                        RegFolder = RegValue("SOFTWARE\Mozilla\Mozilla Firefox\" & RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "CurrentVersion", "") & "\Main", "Install Directory", "")
+                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("FF-Dir not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
+                                        FolderPath = RegFolder
                                     Case "ffdatadir"
                                         FolderPath = Environment.ExpandEnvironmentVariables("%appdata%") & "\Mozilla\Firefox"
                                     Case "windowssearchdir"
-                                        aPlaceHolderNew = RegValue("SOFTWARE\Microsoft\Windows Search", "DataDirectory", "")
-                                        If String.IsNullOrEmpty(aPlaceHolderNew) Then Throw New PathException("WinSearch-Path not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
-                                        FolderPath = aPlaceHolderNew
+                                        RegFolder = RegValue("SOFTWARE\Microsoft\Windows Search", "DataDirectory", "")
+                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("WinSearch-Path not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
+                                        FolderPath = RegFolder
                                     Case Else
                                         Return Path
                                 End Select
@@ -392,13 +392,13 @@ Public Module Path
         Loop While System.IO.File.Exists(GetTemporaryFileName)
     End Function
 
-    Public Function GetTemporaryFileName(ByVal Path As String, Optional ByVal CheckDir As Boolean = True, Optional ByVal BaseFolder As String = "") As String
+    Public Function GetTemporaryFileName(ByVal Path As String, Optional ByVal CheckDir As Boolean = True, Optional ByVal Prefix As String = "") As String
         Dim TmpFile As String = Path.TrimEnd(System.IO.Path.DirectorySeparatorChar)
         If CheckDir AndAlso Not IO.Directory.Exists(TmpFile) Then
             Throw New PathException(String.Format("The path '{0}' was not found", TmpFile), PathException.ErrCode.FolderNotFound, , TmpFile)
         Else
-            If BaseFolder Is Nothing Then BaseFolder = "_"
-            TmpFile &= System.IO.Path.DirectorySeparatorChar & "_" & BaseFolder
+            If Prefix Is Nothing Then Prefix = "_"
+            TmpFile &= System.IO.Path.DirectorySeparatorChar & "_" & Prefix
         End If
         Do
             GetTemporaryFileName = TmpFile & Hex(Now.ToBinary) & ".tmp"
