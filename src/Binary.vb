@@ -255,11 +255,11 @@ Public Class Binary
     ''' </summary>
     ''' -----------------------------------------------------------------------------
     Public Overloads Function Add(ByRef Value() As Byte) As Boolean
-        Dim len1 As Integer = Value.Length
-        Dim len2 As Integer = mv_Array.Length
+        Dim AddLength As Integer = Value.Length
+        Dim OldLength As Integer = mv_Array.Length
 
-        System.Array.Resize(mv_Array, len2 + len1)
-        System.Array.Copy(Value, 0, mv_Array, len2, len1)
+        System.Array.Resize(mv_Array, OldLength + AddLength)
+        System.Array.Copy(Value, 0, mv_Array, OldLength, AddLength)
 
         Return True
     End Function
@@ -285,11 +285,11 @@ Public Class Binary
     ''' </summary>
     ''' -----------------------------------------------------------------------------
     Public Overloads Function Add(ByRef Value As Binary) As Boolean
-        Dim len1 As Integer = Value.Count
-        Dim len2 As Integer = mv_Array.Length
+        Dim AddLength As Integer = Value.Count
+        Dim OldLength As Integer = mv_Array.Length
 
-        System.Array.Resize(mv_Array, len2 + len1)
-        System.Array.Copy(Value.getByteArray(), 0, mv_Array, len2, len1)
+        System.Array.Resize(mv_Array, OldLength + AddLength)
+        System.Array.Copy(Value.getByteArray(), 0, mv_Array, OldLength, AddLength)
 
         Return True
     End Function
@@ -535,28 +535,28 @@ Public Class Binary
     End Function
 
     Public Function insStringByCursor(ByRef Value As String) As Boolean
-        Dim Remain, Start, Len0 As Integer
+        Dim OldLength, Start, AddLength As Integer
 
-        Len0 = mv_TextConvert.GetByteCount(Value)
-        Remain = mv_Array.Length
+        AddLength = mv_TextConvert.GetByteCount(Value)
+        OldLength = mv_Array.Length
         '----- position
         Start = mv_PositionCursor
         If Start < 0 Then Start = 0
 
         ' nothing to insert
-        If Len0 = 0 Then Return True
+        If AddLength = 0 Then Return True
         ' illegal value
-        If Start > Remain Then
-            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, Start.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & Len0.ToString)
+        If Start > OldLength Then
+            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, Start.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & AddLength.ToString)
             Return False
         End If
         ' resize array
-        System.Array.Resize(mv_Array, Remain + Len0)
+        System.Array.Resize(mv_Array, OldLength + AddLength)
         ' if insert in the middle of array
-        If Start < Remain Then System.Array.Copy(mv_Array, Start, mv_Array, Start + Len0, Remain - Start)
-        mv_PositionCursor = Start + Len0
+        If Start < OldLength Then System.Array.Copy(mv_Array, Start, mv_Array, Start + AddLength, OldLength - Start)
+        mv_PositionCursor = Start + AddLength
         ' insert text
-        System.Array.Copy(mv_TextConvert.GetBytes(Value), 0, mv_Array, Start, Len0)
+        System.Array.Copy(mv_TextConvert.GetBytes(Value), 0, mv_Array, Start, AddLength)
         Return True
     End Function
     ''' -----------------------------------------------------------------------------
@@ -569,65 +569,65 @@ Public Class Binary
     ''' am Ende des Arrays eingefügt.</param>
     ''' -----------------------------------------------------------------------------
     Public Function insString(ByRef Value As String, Optional ByVal Position As Integer = -1) As Boolean
-        Dim Remain, Start, Len0 As Integer
+        Dim OldLength, Start, AddLength As Integer
 
-        Len0 = mv_TextConvert.GetByteCount(Value)
-        Remain = mv_Array.Length
+        AddLength = mv_TextConvert.GetByteCount(Value)
+        OldLength = mv_Array.Length
         '----- position
         Start = Position
-        If Start < 0 Then Start = Remain
+        If Start < 0 Then Start = OldLength
 
         ' nothing to insert
-        If Len0 = 0 Then Return True
+        If AddLength = 0 Then Return True
         ' illegal value
-        If Start > Remain Then
-            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, Start.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & Len0.ToString)
+        If Start > OldLength Then
+            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, Start.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & AddLength.ToString)
             Return False
         End If
         ' resize array
-        System.Array.Resize(mv_Array, Remain + Len0)
+        System.Array.Resize(mv_Array, OldLength + AddLength)
         ' if insert in the middle of array
-        If Start < Remain Then System.Array.Copy(mv_Array, Start, mv_Array, Start + Len0, Remain - Start)
+        If Start < OldLength Then System.Array.Copy(mv_Array, Start, mv_Array, Start + AddLength, OldLength - Start)
         ' insert text
-        System.Array.Copy(mv_TextConvert.GetBytes(Value), 0, mv_Array, Start, Len0)
+        System.Array.Copy(mv_TextConvert.GetBytes(Value), 0, mv_Array, Start, AddLength)
         Return True
     End Function
 
     Public Function getString2EndMark(ByVal Endmark As Char) As String
-        Dim start0 As Integer
+        Dim Start As Integer
         Dim TermPos As Integer
         Dim FuncName As String
 
-        start0 = mv_PositionCursor
+        Start = mv_PositionCursor
 
         FuncName = mv_ObjectName & My.Resources.ZeroLengthString
 
         ' check pos
-        If (start0 >= mv_Array.Length) Then
-            [Error].Raise(-2147221500, , FuncName, start0.ToString)
+        If (Start >= mv_Array.Length) Then
+            [Error].Raise(-2147221500, , FuncName, Start.ToString)
             mv_PositionCursor = mv_Array.Length
             Return My.Resources.ZeroLengthString
         End If
-        TermPos = System.Array.IndexOf(mv_Array, CByte(AscW(Endmark) And &HFF), start0)
+        TermPos = System.Array.IndexOf(mv_Array, CByte(AscW(Endmark) And &HFF), Start)
         If TermPos = -1 Then TermPos = mv_Array.Length
         mv_PositionCursor = TermPos + 1
-        Return mv_TextConvert.GetString(mv_Array, start0, TermPos - start0)
+        Return mv_TextConvert.GetString(mv_Array, Start, TermPos - Start)
     End Function
 
     Public Function getByteArrayByCursor(Optional ByVal Length As Integer = -1) As Byte()
         Dim a() As [Byte]
-        Dim start0 As Integer
+        Dim Start As Integer
 
-        start0 = mv_PositionCursor
-        If Length < 0 Then Length = mv_Array.Length - start0
+        Start = mv_PositionCursor
+        If Length < 0 Then Length = mv_Array.Length - Start
         If mv_Array.Length > 0 Then
-            If (start0 + Length) <= mv_Array.Length Then
+            If (Start + Length) <= mv_Array.Length Then
                 ReDim a(Length - 1)
-                System.Array.Copy(mv_Array, start0, a, 0, Length)
-                mv_PositionCursor = start0 + Length
+                System.Array.Copy(mv_Array, Start, a, 0, Length)
+                mv_PositionCursor = Start + Length
                 Return a
             End If
-            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, start0.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & Length.ToString)
+            [Error].Raise(-2147221500, , mv_ObjectName & My.Resources.ZeroLengthString, Start.ToString & My.Resources.BinaryClass_getStringByCursor_Exception02_Sep1 & Length.ToString)
         End If
         Return New Byte() {}
     End Function
