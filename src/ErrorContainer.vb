@@ -33,7 +33,7 @@
     End Function
 
     ''' <summary>
-    ''' L√∂scht den zuletzt installierten Errorhandler
+    ''' Löscht den zuletzt installierten Errorhandler
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub ClearErrhandler()
@@ -47,10 +47,10 @@
     End Sub
 
     ''' <summary>
-    ''' √úbergeben Sie in Ihre Funktion die Instanz von 
-    ''' einem ByRef-√ºbergebenen Errobhandler im ByRef
+    ''' Übergeben Sie in Ihre Funktion die Instanz von 
+    ''' einem ByRef-übergebenen Errobhandler im ByRef
     ''' Return(True) - Fehler wird geworfen
-    ''' Return(False) - Fehler wird unterdr√ºckt
+    ''' Return(False) - Fehler wird unterdrückt
     ''' </summary>
     ''' <param name="ErrHfunc"></param>
     ''' <remarks></remarks>
