@@ -95,28 +95,28 @@ Public Module Path
     ''' <param name="Path">The Path</param>
     ''' <returns>Returns the normalized Path</returns>
     Public Function Normalize(ByVal Path As String) As String
-        Dim Tmp() As String
+        Dim Parts() As String
         Dim I As Int32
         Dim RegFolder As String
         Dim FolderPath As String
         If String.IsNullOrEmpty(Path) Then
             Return Nothing
         Else
-            Tmp = Split(Path, System.IO.Path.DirectorySeparatorChar, 2)
+            Parts = Split(Path, System.IO.Path.DirectorySeparatorChar, 2)
             For I = 0 To _aPlaceHolder.GetUpperBound(0) Step 2
-                If Tmp(0).StartsWith(_aPlaceHolder(I)) Then
-                    If Tmp(0).EndsWith(_aPlaceHolder(I + 1)) Then
-                        Tmp(0) = Tmp(0).TrimStart(CChar(_aPlaceHolder(I))).TrimEnd(CChar(_aPlaceHolder(I + 1)))
-                        Select Case Tmp(0).Length
+                If Parts(0).StartsWith(_aPlaceHolder(I)) Then
+                    If Parts(0).EndsWith(_aPlaceHolder(I + 1)) Then
+                        Parts(0) = Parts(0).TrimStart(CChar(_aPlaceHolder(I))).TrimEnd(CChar(_aPlaceHolder(I + 1)))
+                        Select Case Parts(0).Length
                             Case 0
                                 Return Path
                             Case Else
-                                FolderPath = GetSpecialFolderPath(Tmp(0))
+                                FolderPath = GetSpecialFolderPath(Parts(0))
                                 If Not String.IsNullOrEmpty(FolderPath) Then
-                                    Tmp(0) = FolderPath
-                                    Return Join(Tmp, System.IO.Path.DirectorySeparatorChar)
+                                    Parts(0) = FolderPath
+                                    Return Join(Parts, System.IO.Path.DirectorySeparatorChar)
                                 End If
-                                Select Case Tmp(0).ToLower
+                                Select Case Parts(0).ToLower
                                     Case "systemdir", "syswowdir"
                                         FolderPath = Environment.SystemDirectory
                                     Case "tempdir", "temp", "tmp"
@@ -131,20 +131,20 @@ Public Module Path
                                         FolderPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles)
                                     Case "ffdir"
                                         RegFolder = RegValue("SOFTWARE\Mozilla\Mozilla Firefox\" & RegValue("SOFTWARE\Mozilla\Mozilla Firefox", "CurrentVersion", "") & "\Main", "Install Directory", "")
-                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("FF-Dir not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
+                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("FF-Dir not found", PathException.ErrCode.PlaceHolderNotFound, , Parts(0))
                                         FolderPath = RegFolder
                                     Case "ffdatadir"
                                         FolderPath = Environment.ExpandEnvironmentVariables("%appdata%") & "\Mozilla\Firefox"
                                     Case "windowssearchdir"
                                         RegFolder = RegValue("SOFTWARE\Microsoft\Windows Search", "DataDirectory", "")
-                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("WinSearch-Path not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
+                                        If String.IsNullOrEmpty(RegFolder) Then Throw New PathException("WinSearch-Path not found", PathException.ErrCode.PlaceHolderNotFound, , Parts(0))
                                         FolderPath = RegFolder
                                     Case Else
                                         Return Path
                                 End Select
-                                If String.IsNullOrEmpty(FolderPath) Then Throw New PathException("PlaceHolder not found", PathException.ErrCode.PlaceHolderNotFound, , Tmp(0))
-                                Tmp(0) = FolderPath
-                                Return Join(Tmp, System.IO.Path.DirectorySeparatorChar)
+                                If String.IsNullOrEmpty(FolderPath) Then Throw New PathException("PlaceHolder not found", PathException.ErrCode.PlaceHolderNotFound, , Parts(0))
+                                Parts(0) = FolderPath
+                                Return Join(Parts, System.IO.Path.DirectorySeparatorChar)
                         End Select
                     End If
                 End If
