@@ -335,7 +335,7 @@ ColorEnd:
     ''' <remarks></remarks>
     Public Shared Sub DrawVistaBar(ByVal bounds As GraphicsPath, ByVal g As System.Drawing.Graphics, ByVal mode As BarType, Optional ByVal color As Color = Nothing)
         ' Truncate drops the fractions of the float path bounds.
-        Dim graphicsPathRectangle2 As Rectangle = Rectangle.Truncate(bounds.GetBounds())
+        Dim graphicsPathRectangle As Rectangle = Rectangle.Truncate(bounds.GetBounds())
 
         Dim colorVistaBar1, colorVistaBar1Under, colorVistaBar2, colorVistaBar2Under As Color
         Dim vistaBarGradientRect, vistaBarGradientRect2 As Rectangle
@@ -353,7 +353,7 @@ ColorEnd:
             bounds.FillMode = FillMode.Alternate
 
 
-            Dim lowerDiff As Integer = CInt(-3 * graphicsPathRectangle2.Height / 100) - 1
+            Dim lowerDiff As Integer = CInt(-3 * graphicsPathRectangle.Height / 100) - 1
 
             Select Case mode
                 Case BarType.Standard
@@ -361,13 +361,13 @@ ColorEnd:
                     colorVistaBar1Under = Color.FromArgb(230, 230, 230)
                     colorVistaBar2 = Color.FromArgb(219, 219, 219)
                     colorVistaBar2Under = Color.FromArgb(207, 207, 207)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.Hover
                     colorVistaBar1 = Color.FromArgb(234, 246, 253)
                     colorVistaBar1Under = Color.FromArgb(194, 234, 255)
                     colorVistaBar2 = Color.FromArgb(186, 224, 249)
                     colorVistaBar2Under = Color.FromArgb(167, 217, 245)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.Pressed
                     colorVistaBar1 = Color.FromArgb(229, 244, 252)
                     colorVistaBar1Under = Color.FromArgb(196, 229, 246)
@@ -379,14 +379,14 @@ ColorEnd:
                     colorVistaBar1Under = Color.FromArgb(73, 73, 73)
                     colorVistaBar2 = Color.FromArgb(1, 1, 1)
                     colorVistaBar2Under = Color.FromArgb(2, 2, 2)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.BlackPressed
                     colorVistaBar1 = Color.FromArgb(64, 64, 64)
                     colorVistaBar1Under = Color.FromArgb(41, 41, 41)
                     colorVistaBar2 = Color.FromArgb(2, 2, 2)
                     colorVistaBar2Under = Color.FromArgb(0)
                 Case BarType.UserDefined
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                     Dim b As Single = color.GetBrightness()
                     Select Case b
                         ' Unlike the Rectangle overload, there is no Color.Black preset here, so
@@ -426,14 +426,14 @@ ColorEnd:
 
             'Verlaufsgradient 1
 
-            vistaBarGradientRect = graphicsPathRectangle2
+            vistaBarGradientRect = graphicsPathRectangle
             With vistaBarGradientRect
-                .Height = graphicsPathRectangle2.Height \ 2
+                .Height = graphicsPathRectangle.Height \ 2
                 .Y = 0
 
                 vistaBarGradientRect2 = vistaBarGradientRect
                 .Height -= lowerDiff
-                vistaBarGradientRect2.Height = graphicsPathRectangle2.Height - .Height + 1
+                vistaBarGradientRect2.Height = graphicsPathRectangle.Height - .Height + 1
                 vistaBarGradientRect2.Y = 0
             End With
             vistaBarPoint.X = 0
@@ -446,7 +446,7 @@ ColorEnd:
                     Try
                         ' The same one-row upward shift applies here, and the path's X is used as
                         ' is.
-                        g.TranslateTransform(0, graphicsPathRectangle2.Y - 1)
+                        g.TranslateTransform(0, graphicsPathRectangle.Y - 1)
 
                         g.FillRectangle(lgb1, vistaBarGradientRect)
 
@@ -596,29 +596,29 @@ ColorEnd:
         ' this change.
         bounds.FillMode = FillMode.Alternate
 
-        Dim halfHeight1 As Integer = graphicsPathRectangle.Height \ 2
-        Dim otherStart1 As Integer = halfHeight1 + 1
-        Dim pb As PointF = New PointF(0, otherStart1)
-        Dim pa As PointF = New PointF(0, halfHeight1)
+        Dim halfheight As Integer = graphicsPathRectangle.Height \ 2
+        Dim otherstart As Integer = halfheight + 1
+        Dim pb As PointF = New PointF(0, otherstart)
+        Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(graphicsPathRectangle.X, graphicsPathRectangle.Y)
         Dim b As Single = c2.GetBrightness()
         Select Case b
             Case 0.0F
-                g.FillRectangle(New SolidBrush(c2), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New SolidBrush(c2), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Is < 0.3F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Is > 0.8F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Else
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)), 0, 0, graphicsPathRectangle.Width, otherstart)
         End Select
 
-        g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor), 0, 0, graphicsPathRectangle.Width, otherStart1)
+        g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor), 0, 0, graphicsPathRectangle.Width, otherstart)
         g.ResetTransform()
 
         g.Clip = oldRegion
