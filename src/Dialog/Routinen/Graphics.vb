@@ -911,12 +911,12 @@ ColorEnd:
                     ' out-of-range value throws, and the Catch below leaves the control unchanged.
                     If InStr(values(index), "-") > 0 Then
                         Dim rgbValues() As String = Split(values(index), "-")
-                        DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))))
+                        DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))))
                     Else
                         ' Color.FromName gives an all-zero ARGB value for an unknown name. Such a
                         ' colour takes the SetBrightness black branch of DrawVistaBar, not the
                         ' Color.Black preset.
-                        DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromName(values(index)))
+                        DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromName(values(index)))
                     End If
                 End Using
                 ' The image is assigned only after drawing succeeded, so a failed parse never
@@ -943,7 +943,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, BarType.UserDefined, color)
+                    DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, BarType.UserDefined, color)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
@@ -972,9 +972,9 @@ ColorEnd:
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
                     If InStr(values(index), "-") > 0 Then
                         Dim rgbValues() As String = Split(values(index), "-")
-                        DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))), g)
+                        DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))), g)
                     Else
-                        DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), Color.FromName(values(index)), g)
+                        DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), Color.FromName(values(index)), g)
                     End If
                 End Using
                 .BackgroundImage = returnObject
@@ -999,7 +999,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), color, g)
+                    DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), color, g)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
@@ -1023,7 +1023,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawGlassBarPressed(New Rectangle(New Point(0, 0), returnObject.Size), color, g)
+                    DrawGlassBarPressed(New Rectangle(ZeroPoint, returnObject.Size), color, g)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
