@@ -562,13 +562,13 @@ ColorEnd:
                 Using br As New SolidBrush(c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is < 0.3F
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is > 0.8F
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Else
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
         End Select
 
@@ -683,19 +683,19 @@ ColorEnd:
         Select Case b
             Case 0.0F
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.2)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, otherstart)
             Case Is < 0.3F
                 ' Here the gradients run from pa to pb, which span one row. The path overload uses
                 ' ZeroPoint to pa instead, so the two overloads do not draw the same bar for one
                 ' colour.
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, bounds.Width, otherstart)
             Case Is > 0.8F
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.3), c2.ModifyBrightness(1.0)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.6), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.6), c2), 0, 0, bounds.Width, otherstart)
             Case Else
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.3), c2.ModifyBrightness(1.1)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.2), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.2), c2), 0, 0, bounds.Width, otherstart)
         End Select
         g.ResetTransform()
     End Sub
