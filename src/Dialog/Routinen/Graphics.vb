@@ -210,8 +210,7 @@ Public Class Graphics
                 colorVistaBar2Under = Color.FromArgb(0)
             Case BarType.UserDefined
                 lowerDiff = CInt(3 * bounds.Height / 100) - 1
-                Dim b As Single = color.GetBrightness()
-                Select Case b
+                Select Case color.GetBrightness()
                     ' GetBrightness returns 0 only when R, G and B are all 0, so every black lands
                     ' here, whatever its alpha.
                     Case 0.0F
@@ -387,8 +386,7 @@ ColorEnd:
                     colorVistaBar2Under = Color.FromArgb(0)
                 Case BarType.UserDefined
                     lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
-                    Dim b As Single = color.GetBrightness()
-                    Select Case b
+                    Select Case color.GetBrightness()
                         ' Unlike the Rectangle overload, there is no Color.Black preset here, so
                         ' every black, named or not, takes these stops.
                         Case 0.0F
@@ -555,8 +553,7 @@ ColorEnd:
         ' from near its start colour.
         Dim pa As PointF = New PointF(0, halfheight)
 
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 ' Black gets a solid lower half, with a gradient only on top.
                 Using br As New SolidBrush(c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
@@ -602,8 +599,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(graphicsPathRectangle.X, graphicsPathRectangle.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 g.FillRectangle(New SolidBrush(c2), 0, otherstart, graphicsPathRectangle.Width, halfheight)
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
@@ -679,8 +675,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(bounds.X, bounds.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.2)), 0, otherstart, bounds.Width, halfheight)
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, otherstart)
@@ -720,8 +715,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(graphicsPathRectangle.X, graphicsPathRectangle.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.2)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
@@ -792,8 +786,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(bounds.X, bounds.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 ' The pressed bar has no white glaze, and its top fill starts at c2 itself.
                 Using br As New LinearGradientBrush(ZeroPoint, pa, c2.SetBrightness(0.7), c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
