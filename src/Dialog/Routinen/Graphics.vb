@@ -291,10 +291,10 @@ ColorEnd:
         ' colorVistaBar1Under.
         vistaBarPoint.Y = vistaBarGradientRect.Height + 1
         Using lgb1 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint, colorVistaBar1, colorVistaBar1Under)
-            Dim ap As Point
-            ap.X = 0
-            ap.Y = vistaBarGradientRect2.Height + 1
-            Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, ap, colorVistaBar2, colorVistaBar2Under)
+            Dim vistaBarPoint2 As Point
+            vistaBarPoint2.X = 0
+            vistaBarPoint2.Y = vistaBarGradientRect2.Height + 1
+            Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint2, colorVistaBar2, colorVistaBar2Under)
                 Try
                     ' Only Y is translated, and the rectangles keep bounds.X as their X. Brushes
                     ' work in world coordinates, so the gradients move with the transform.
@@ -437,10 +437,10 @@ ColorEnd:
             vistaBarPoint.X = 0
             vistaBarPoint.Y = vistaBarGradientRect.Height + 1
             Using lgb1 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint, colorVistaBar1, colorVistaBar1Under)
-                Dim ap As Point
-                ap.X = 0
-                ap.Y = vistaBarGradientRect2.Height + 1
-                Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, ap, colorVistaBar2, colorVistaBar2Under)
+                Dim vistaBarPoint2 As Point
+                vistaBarPoint2.X = 0
+                vistaBarPoint2.Y = vistaBarGradientRect2.Height + 1
+                Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint2, colorVistaBar2, colorVistaBar2Under)
                     Try
                         ' The same one-row upward shift applies here, and the path's X is used as
                         ' is.
