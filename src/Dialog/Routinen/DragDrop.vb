@@ -12,9 +12,8 @@ Public Class DragDrop
             Dim lvDragDropSize = SystemInformation.DragSize
 
             Dim lvDragDropCenter = New Point(MouseEvent.X - lvDragDropSize.Width / 2, MouseEvent.Y - lvDragDropSize.Height / 2)
-            Dim lvDragBox = New Rectangle(lvDragDropCenter, lvDragDropSize)
 
-            Return lvDragBox
+            Return New Rectangle(lvDragDropCenter, lvDragDropSize)
          Case Else
             Return Rectangle.Empty
       End Select
@@ -29,9 +28,8 @@ Public Class DragDrop
                Dim lvDragDropSize = SystemInformation.DragSize
 
                Dim lvDragDropCenter = New Point(MouseEvent.X - lvDragDropSize.Width / 2, MouseEvent.Y - lvDragDropSize.Height / 2)
-               Dim lvDragBox = New Rectangle(lvDragDropCenter, lvDragDropSize)
 
-               Return lvDragBox
+               Return New Rectangle(lvDragDropCenter, lvDragDropSize)
             Case Else
                Return Rectangle.Empty
          End Select
@@ -57,9 +55,7 @@ Public Class DragDrop
          For lvIndex = 0 To lvFiles.Length - 1
             If Not File.Exists(lvFiles(lvIndex)) Then Continue For
 
-            Dim lvExtension = IO.Path.GetExtension(lvFiles(lvIndex)).ToLower
-
-            Select Case lvExtension
+            Select Case IO.Path.GetExtension(lvFiles(lvIndex)).ToLower
                Case ".lnk"
                   Dim lvLink As New ShellLink(lvFiles(lvIndex))
 
