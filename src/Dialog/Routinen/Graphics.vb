@@ -855,12 +855,12 @@ ColorEnd:
     Public Shared Function GenerateBackgroundImageGlassBar(ByVal color As Color, ByVal size As Size) As Bitmap
         ' 24bpp RGB has no alpha channel. The translucent glaze and any unfilled rows blend with
         ' the bitmap's initial pixels instead of staying transparent.
-        Dim vistaBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
-        Using vistaBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(vistaBarBitmap)
-            Dim vistaBarRectangle As New Rectangle(New Point, vistaBarBitmap.Size)
-            DrawGlassBar(vistaBarRectangle, color, vistaBarGraphics)
+        Dim glassBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
+        Using glassBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(glassBarBitmap)
+            Dim glassBarRectangle As New Rectangle(New Point, glassBarBitmap.Size)
+            DrawGlassBar(glassBarRectangle, color, glassBarGraphics)
         End Using
-        Return vistaBarBitmap
+        Return glassBarBitmap
     End Function
 
     ''' <summary>
@@ -871,12 +871,12 @@ ColorEnd:
     ''' <returns>Bitmap als Hintergrundbild</returns>
     ''' <remarks></remarks>
     Public Shared Function GenerateBackgroundImagePressedGlassBar(ByVal color As Color, ByVal size As Size) As Bitmap
-        Dim vistaBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
-        Using vistaBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(vistaBarBitmap)
-            Dim vistaBarRectangle As New Rectangle(New Point, vistaBarBitmap.Size)
-            DrawGlassBarPressed(vistaBarRectangle, color, vistaBarGraphics)
+        Dim glassBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
+        Using glassBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(glassBarBitmap)
+            Dim glassBarRectangle As New Rectangle(New Point, glassBarBitmap.Size)
+            DrawGlassBarPressed(glassBarRectangle, color, glassBarGraphics)
         End Using
-        Return vistaBarBitmap
+        Return glassBarBitmap
     End Function
 
     ''' <summary>
