@@ -53,27 +53,27 @@ Public Class ComboBox
     End Sub
     ' Aktuellen Eintrag der ComboBox aus der Liste löschen
     Public Shared Sub DelItem(ByVal oCombobox As System.Windows.Forms.ComboBox, ByVal strString As String)
-        Dim lngIndex1 As Integer, lngIndex2 As Integer
+        Dim lngSelected As Integer, lngFound As Integer
         With oCombobox
-            lngIndex1 = .SelectedIndex
-            lngIndex2 = .FindStringExact(strString)
-            If lngIndex2 > -1 Then
+            lngSelected = .SelectedIndex
+            lngFound = .FindStringExact(strString)
+            If lngFound > -1 Then
                 ' Der Eintrag existiert
                 Try
                     .BeginUpdate()
-                    .Items.RemoveAt(lngIndex2)
+                    .Items.RemoveAt(lngFound)
                 Finally
                     .EndUpdate()
                 End Try
-                If lngIndex1 = lngIndex2 Then
+                If lngSelected = lngFound Then
                     ' Es war der selectierte
-                    If lngIndex2 >= .Items.Count Then
-                        lngIndex2 = .Items.Count - 1
+                    If lngFound >= .Items.Count Then
+                        lngFound = .Items.Count - 1
                     End If
-                    .SelectedIndex = lngIndex2
-                ElseIf lngIndex1 > lngIndex2 Then
+                    .SelectedIndex = lngFound
+                ElseIf lngSelected > lngFound Then
                     ' Es war ein höherer Eintrag als der selectierte
-                    .SelectedIndex = lngIndex1 - 1
+                    .SelectedIndex = lngSelected - 1
                 Else
                     ' Es war ein niedrigerer
                 End If
