@@ -172,10 +172,9 @@ Public Class ListBox
                         For intItem As Integer = .SelectedIndices.Count - 1 To 0 Step -1
                             .Items.RemoveAt(.SelectedIndices.Item(intItem))
                         Next
-                        Dim Removed As Boolean = True
-                        If Removed = True And .Items.Count = 0 Then Exit Sub
+                        If .Items.Count = 0 Then Exit Sub
 
-                        If Removed AndAlso intFrom < .Items.Count Then
+                        If intFrom < .Items.Count Then
                             .SelectedIndex = intFrom
                         Else
                             .SelectedIndex = .Items.Count - 1
