@@ -210,8 +210,7 @@ Public Class Graphics
                 colorVistaBar2Under = Color.FromArgb(0)
             Case BarType.UserDefined
                 lowerDiff = CInt(3 * bounds.Height / 100) - 1
-                Dim b As Single = color.GetBrightness()
-                Select Case b
+                Select Case color.GetBrightness()
                     ' GetBrightness returns 0 only when R, G and B are all 0, so every black lands
                     ' here, whatever its alpha.
                     Case 0.0F
@@ -292,10 +291,10 @@ ColorEnd:
         ' colorVistaBar1Under.
         vistaBarPoint.Y = vistaBarGradientRect.Height + 1
         Using lgb1 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint, colorVistaBar1, colorVistaBar1Under)
-            Dim ap As Point
-            ap.X = 0
-            ap.Y = vistaBarGradientRect2.Height + 1
-            Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, ap, colorVistaBar2, colorVistaBar2Under)
+            Dim vistaBarPoint2 As Point
+            vistaBarPoint2.X = 0
+            vistaBarPoint2.Y = vistaBarGradientRect2.Height + 1
+            Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint2, colorVistaBar2, colorVistaBar2Under)
                 Try
                     ' Only Y is translated, and the rectangles keep bounds.X as their X. Brushes
                     ' work in world coordinates, so the gradients move with the transform.
@@ -335,7 +334,7 @@ ColorEnd:
     ''' <remarks></remarks>
     Public Shared Sub DrawVistaBar(ByVal bounds As GraphicsPath, ByVal g As System.Drawing.Graphics, ByVal mode As BarType, Optional ByVal color As Color = Nothing)
         ' Truncate drops the fractions of the float path bounds.
-        Dim graphicsPathRectangle2 As Rectangle = Rectangle.Truncate(bounds.GetBounds())
+        Dim graphicsPathRectangle As Rectangle = Rectangle.Truncate(bounds.GetBounds())
 
         Dim colorVistaBar1, colorVistaBar1Under, colorVistaBar2, colorVistaBar2Under As Color
         Dim vistaBarGradientRect, vistaBarGradientRect2 As Rectangle
@@ -353,7 +352,7 @@ ColorEnd:
             bounds.FillMode = FillMode.Alternate
 
 
-            Dim lowerDiff As Integer = CInt(-3 * graphicsPathRectangle2.Height / 100) - 1
+            Dim lowerDiff As Integer = CInt(-3 * graphicsPathRectangle.Height / 100) - 1
 
             Select Case mode
                 Case BarType.Standard
@@ -361,13 +360,13 @@ ColorEnd:
                     colorVistaBar1Under = Color.FromArgb(230, 230, 230)
                     colorVistaBar2 = Color.FromArgb(219, 219, 219)
                     colorVistaBar2Under = Color.FromArgb(207, 207, 207)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.Hover
                     colorVistaBar1 = Color.FromArgb(234, 246, 253)
                     colorVistaBar1Under = Color.FromArgb(194, 234, 255)
                     colorVistaBar2 = Color.FromArgb(186, 224, 249)
                     colorVistaBar2Under = Color.FromArgb(167, 217, 245)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.Pressed
                     colorVistaBar1 = Color.FromArgb(229, 244, 252)
                     colorVistaBar1Under = Color.FromArgb(196, 229, 246)
@@ -379,16 +378,15 @@ ColorEnd:
                     colorVistaBar1Under = Color.FromArgb(73, 73, 73)
                     colorVistaBar2 = Color.FromArgb(1, 1, 1)
                     colorVistaBar2Under = Color.FromArgb(2, 2, 2)
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
                 Case BarType.BlackPressed
                     colorVistaBar1 = Color.FromArgb(64, 64, 64)
                     colorVistaBar1Under = Color.FromArgb(41, 41, 41)
                     colorVistaBar2 = Color.FromArgb(2, 2, 2)
                     colorVistaBar2Under = Color.FromArgb(0)
                 Case BarType.UserDefined
-                    lowerDiff = CInt(3 * graphicsPathRectangle2.Height / 100) - 1
-                    Dim b As Single = color.GetBrightness()
-                    Select Case b
+                    lowerDiff = CInt(3 * graphicsPathRectangle.Height / 100) - 1
+                    Select Case color.GetBrightness()
                         ' Unlike the Rectangle overload, there is no Color.Black preset here, so
                         ' every black, named or not, takes these stops.
                         Case 0.0F
@@ -426,27 +424,27 @@ ColorEnd:
 
             'Verlaufsgradient 1
 
-            vistaBarGradientRect = graphicsPathRectangle2
+            vistaBarGradientRect = graphicsPathRectangle
             With vistaBarGradientRect
-                .Height = graphicsPathRectangle2.Height \ 2
+                .Height = graphicsPathRectangle.Height \ 2
                 .Y = 0
 
                 vistaBarGradientRect2 = vistaBarGradientRect
                 .Height -= lowerDiff
-                vistaBarGradientRect2.Height = graphicsPathRectangle2.Height - .Height + 1
+                vistaBarGradientRect2.Height = graphicsPathRectangle.Height - .Height + 1
                 vistaBarGradientRect2.Y = 0
             End With
             vistaBarPoint.X = 0
             vistaBarPoint.Y = vistaBarGradientRect.Height + 1
             Using lgb1 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint, colorVistaBar1, colorVistaBar1Under)
-                Dim ap As Point
-                ap.X = 0
-                ap.Y = vistaBarGradientRect2.Height + 1
-                Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, ap, colorVistaBar2, colorVistaBar2Under)
+                Dim vistaBarPoint2 As Point
+                vistaBarPoint2.X = 0
+                vistaBarPoint2.Y = vistaBarGradientRect2.Height + 1
+                Using lgb2 As New Drawing2D.LinearGradientBrush(MinusPoint, vistaBarPoint2, colorVistaBar2, colorVistaBar2Under)
                     Try
                         ' The same one-row upward shift applies here, and the path's X is used as
                         ' is.
-                        g.TranslateTransform(0, graphicsPathRectangle2.Y - 1)
+                        g.TranslateTransform(0, graphicsPathRectangle.Y - 1)
 
                         g.FillRectangle(lgb1, vistaBarGradientRect)
 
@@ -555,20 +553,19 @@ ColorEnd:
         ' from near its start colour.
         Dim pa As PointF = New PointF(0, halfheight)
 
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 ' Black gets a solid lower half, with a gradient only on top.
                 Using br As New SolidBrush(c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is < 0.3F
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Is > 0.8F
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
             Case Else
-                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)) : g.FillRectangle(br, 0, halfheight + 1, bounds.Width, halfheight) : End Using
+                Using br As New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
                 Using br As New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)) : g.FillRectangle(br, 0, 0, bounds.Width, otherstart) : End Using
         End Select
 
@@ -596,29 +593,28 @@ ColorEnd:
         ' this change.
         bounds.FillMode = FillMode.Alternate
 
-        Dim halfHeight1 As Integer = graphicsPathRectangle.Height \ 2
-        Dim otherStart1 As Integer = halfHeight1 + 1
-        Dim pb As PointF = New PointF(0, otherStart1)
-        Dim pa As PointF = New PointF(0, halfHeight1)
+        Dim halfheight As Integer = graphicsPathRectangle.Height \ 2
+        Dim otherstart As Integer = halfheight + 1
+        Dim pb As PointF = New PointF(0, otherstart)
+        Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(graphicsPathRectangle.X, graphicsPathRectangle.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
-                g.FillRectangle(New SolidBrush(c2), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New SolidBrush(c2), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.6), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Is < 0.3F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.9), c2.ModifyBrightness(0.8)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Is > 0.8F
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.6), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
             Case Else
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)), 0, otherStart1, graphicsPathRectangle.Width, halfHeight1)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)), 0, 0, graphicsPathRectangle.Width, otherStart1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2.ModifyBrightness(0.85), c2.ModifyBrightness(0.75)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(1.025), c2.ModifyBrightness(0.935)), 0, 0, graphicsPathRectangle.Width, otherstart)
         End Select
 
-        g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor), 0, 0, graphicsPathRectangle.Width, otherStart1)
+        g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, UpperWhiteColor, UnderWhiteColor), 0, 0, graphicsPathRectangle.Width, otherstart)
         g.ResetTransform()
 
         g.Clip = oldRegion
@@ -679,23 +675,22 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(bounds.X, bounds.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.2)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, bounds.Width, otherstart)
             Case Is < 0.3F
                 ' Here the gradients run from pa to pb, which span one row. The path overload uses
                 ' ZeroPoint to pa instead, so the two overloads do not draw the same bar for one
                 ' colour.
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(0.8), c2.ModifyBrightness(1.3)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.ModifyBrightness(2.0), c2), 0, 0, bounds.Width, otherstart)
             Case Is > 0.8F
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.3), c2.ModifyBrightness(1.0)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.6), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.6), c2), 0, 0, bounds.Width, otherstart)
             Case Else
                 g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.3), c2.ModifyBrightness(1.1)), 0, otherstart, bounds.Width, halfheight)
-                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.2), c2), 0, 0, bounds.Width, halfheight + 1)
+                g.FillRectangle(New LinearGradientBrush(pa, pb, c2.ModifyBrightness(1.2), c2), 0, 0, bounds.Width, otherstart)
         End Select
         g.ResetTransform()
     End Sub
@@ -720,8 +715,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(graphicsPathRectangle.X, graphicsPathRectangle.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pa, c2, c2.SetBrightness(0.2)), 0, otherstart, graphicsPathRectangle.Width, halfheight)
                 g.FillRectangle(New LinearGradientBrush(ZeroPoint, pb, c2.SetBrightness(0.8), c2), 0, 0, graphicsPathRectangle.Width, otherstart)
@@ -792,8 +786,7 @@ ColorEnd:
         Dim pa As PointF = New PointF(0, halfheight)
 
         g.TranslateTransform(bounds.X, bounds.Y)
-        Dim b As Single = c2.GetBrightness()
-        Select Case b
+        Select Case c2.GetBrightness()
             Case 0.0F
                 ' The pressed bar has no white glaze, and its top fill starts at c2 itself.
                 Using br As New LinearGradientBrush(ZeroPoint, pa, c2.SetBrightness(0.7), c2) : g.FillRectangle(br, 0, otherstart, bounds.Width, halfheight) : End Using
@@ -862,12 +855,12 @@ ColorEnd:
     Public Shared Function GenerateBackgroundImageGlassBar(ByVal color As Color, ByVal size As Size) As Bitmap
         ' 24bpp RGB has no alpha channel. The translucent glaze and any unfilled rows blend with
         ' the bitmap's initial pixels instead of staying transparent.
-        Dim vistaBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
-        Using vistaBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(vistaBarBitmap)
-            Dim vistaBarRectangle As New Rectangle(New Point, vistaBarBitmap.Size)
-            DrawGlassBar(vistaBarRectangle, color, vistaBarGraphics)
+        Dim glassBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
+        Using glassBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(glassBarBitmap)
+            Dim glassBarRectangle As New Rectangle(New Point, glassBarBitmap.Size)
+            DrawGlassBar(glassBarRectangle, color, glassBarGraphics)
         End Using
-        Return vistaBarBitmap
+        Return glassBarBitmap
     End Function
 
     ''' <summary>
@@ -878,12 +871,12 @@ ColorEnd:
     ''' <returns>Bitmap als Hintergrundbild</returns>
     ''' <remarks></remarks>
     Public Shared Function GenerateBackgroundImagePressedGlassBar(ByVal color As Color, ByVal size As Size) As Bitmap
-        Dim vistaBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
-        Using vistaBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(vistaBarBitmap)
-            Dim vistaBarRectangle As New Rectangle(New Point, vistaBarBitmap.Size)
-            DrawGlassBarPressed(vistaBarRectangle, color, vistaBarGraphics)
+        Dim glassBarBitmap As Bitmap = New Bitmap(size.Width, size.Height, PixelFormat.Format24bppRgb)
+        Using glassBarGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(glassBarBitmap)
+            Dim glassBarRectangle As New Rectangle(New Point, glassBarBitmap.Size)
+            DrawGlassBarPressed(glassBarRectangle, color, glassBarGraphics)
         End Using
-        Return vistaBarBitmap
+        Return glassBarBitmap
     End Function
 
     ''' <summary>
@@ -911,12 +904,12 @@ ColorEnd:
                     ' out-of-range value throws, and the Catch below leaves the control unchanged.
                     If InStr(values(index), "-") > 0 Then
                         Dim rgbValues() As String = Split(values(index), "-")
-                        DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))))
+                        DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))))
                     Else
                         ' Color.FromName gives an all-zero ARGB value for an unknown name. Such a
                         ' colour takes the SetBrightness black branch of DrawVistaBar, not the
                         ' Color.Black preset.
-                        DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromName(values(index)))
+                        DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, Graphics.BarType.UserDefined, Color.FromName(values(index)))
                     End If
                 End Using
                 ' The image is assigned only after drawing succeeded, so a failed parse never
@@ -943,7 +936,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawVistaBar(New Rectangle(New Point(0, 0), returnObject.Size), g, BarType.UserDefined, color)
+                    DrawVistaBar(New Rectangle(ZeroPoint, returnObject.Size), g, BarType.UserDefined, color)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
@@ -972,9 +965,9 @@ ColorEnd:
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
                     If InStr(values(index), "-") > 0 Then
                         Dim rgbValues() As String = Split(values(index), "-")
-                        DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))), g)
+                        DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), Color.FromArgb(255, CInt(rgbValues(0)), CInt(rgbValues(1)), CInt(rgbValues(2))), g)
                     Else
-                        DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), Color.FromName(values(index)), g)
+                        DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), Color.FromName(values(index)), g)
                     End If
                 End Using
                 .BackgroundImage = returnObject
@@ -999,7 +992,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawGlassBar(New Rectangle(New Point(0, 0), returnObject.Size), color, g)
+                    DrawGlassBar(New Rectangle(ZeroPoint, returnObject.Size), color, g)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
@@ -1023,7 +1016,7 @@ ColorEnd:
             Dim returnObject As Bitmap = New Bitmap(10, .Height, PixelFormat.Format24bppRgb)
             Try
                 Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(returnObject)
-                    DrawGlassBarPressed(New Rectangle(New Point(0, 0), returnObject.Size), color, g)
+                    DrawGlassBarPressed(New Rectangle(ZeroPoint, returnObject.Size), color, g)
                 End Using
                 .BackgroundImage = returnObject
                 .BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
