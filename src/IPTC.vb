@@ -65,7 +65,7 @@ Public Class IPTC
             End If
 
             ' Custom data can not reach beyond the end of the stream
-            remaining = CInt(stream.Count) - index
+            remaining = stream.Count - index
             If remaining < 0 Then remaining = 0
             If dataLength > remaining Then dataLength = remaining
 
@@ -464,7 +464,7 @@ Public Class IPTC
           If mv_SequenceIndex = -1 AndAlso mv_CodePage > -1 Then
 
             ' Search sequences by codepage number
-            For index = 0 To CInt(mv_Sequences.GetUpperBound(0))
+            For index = 0 To mv_Sequences.GetUpperBound(0)
               If mv_CodePage = mv_Sequences(index).CodePage Then
                 mv_SequenceIndex = index
                 Exit For
@@ -548,7 +548,7 @@ Public Class IPTC
     Dim index As Integer
     Dim foundCount As Integer = 0
     If IsNumeric("&H" & tagName) Then
-      For index = 0 To CInt(mv_lTags - 1)
+      For index = 0 To mv_lTags - 1
         ' Compare hex tag
         If String.Compare(tagName, mv_IPTCTags(index).xHexTag) = 0 Then
           ReDim Preserve found(foundCount)
@@ -697,8 +697,7 @@ Public Class IPTC
     End If
 
     ' Set coding of the binary value
-    Dim currentCodeSet As BinaryCharSet = mv_CodeSet
-    Select Case currentCodeSet
+    Select Case mv_CodeSet
       Case BinaryCharSet.CodePage
         newTag.BinaryValue.CodePageNumber = mv_CodePage
     End Select
