@@ -165,9 +165,9 @@ Public Class IPTC
   ''' <summary>Serialized Data of all tags</summary>
   Public ReadOnly Property Data() As Binary
     Get
-      TagDelete(IPTCRecord.Envelope, 90)
-      TagDelete(IPTCRecord.Envelope, 0)
-      TagDelete(IPTCRecord.Application, 0)
+      TagDelete(IPTCRecord.Envelope, IPTCEnvelopeTag.CodedCharacterSet)
+      TagDelete(IPTCRecord.Envelope, IPTCEnvelopeTag.Version)
+      TagDelete(IPTCRecord.Application, IPTCApplicationTag.Version)
       Dim index, size As Integer
 
       ' Create output stream, set codepage if needed
@@ -184,12 +184,12 @@ Public Class IPTC
         Select Case mv_CodeSet
 
           Case BinaryCharSet.UTF8
-            TagAdd(IPTCRecord.Envelope, 90, "")
-            TagAdd(IPTCRecord.Envelope, 0, 4)
+            TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.CodedCharacterSet, "")
+            TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.Version, 4)
 
           Case BinaryCharSet.Ascii
-            TagAdd(IPTCRecord.Envelope, 90, "")
-            TagAdd(IPTCRecord.Envelope, 0, 4)
+            TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.CodedCharacterSet, "")
+            TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.Version, 4)
 
           Case BinaryCharSet.CodePage
             Dim escape As String = ""
@@ -210,11 +210,11 @@ Public Class IPTC
 
             ' Write escape sequence and record version
             If escape.Length > 0 Then
-              TagAdd(IPTCRecord.Envelope, 90, escape)
-              TagAdd(IPTCRecord.Envelope, 0, 4)
+              TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.CodedCharacterSet, escape)
+              TagAdd(IPTCRecord.Envelope, IPTCEnvelopeTag.Version, 4)
             End If
         End Select
-        TagAdd(IPTCRecord.Application, 0, 4)
+        TagAdd(IPTCRecord.Application, IPTCApplicationTag.Version, 4)
 
         ' Write size of IIM data; data longer than 32767 bytes takes an extended dataset with a four-byte length
         For index = 0 To mv_lTags - 1
