@@ -11,9 +11,7 @@ Partial Public Class IPTCTag
             Case IPTCRecord.Envelope
                 ' The byte converts to the enum without a range check, so any tag number is
                 ' accepted. Numbers matching no listed member reach Case Else.
-                Dim tmp As IPTCEnvelopeTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCEnvelopeTag)
 
                     Case IPTCEnvelopeTag.Version _
                        , IPTCEnvelopeTag.FileFormat _
@@ -40,9 +38,7 @@ Partial Public Class IPTCTag
                 End Select
 
             Case IPTCRecord.Application
-                Dim tmp As IPTCApplicationTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCApplicationTag)
 
                     Case IPTCApplicationTag.Version
                         If mv_Value.Count >= 2 Then Return IPTCValueType.UShort
@@ -86,9 +82,7 @@ Partial Public Class IPTCTag
                 End Select
 
             Case IPTCRecord.NewsPhoto
-                Dim tmp As IPTCNewsPhotoTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCNewsPhotoTag)
 
                     Case IPTCNewsPhotoTag.Version _
                        , IPTCNewsPhotoTag.ImageWidth _
@@ -149,9 +143,7 @@ Partial Public Class IPTCTag
         Select Case Section
 
             Case IPTCRecord.Envelope
-                Dim tmp As IPTCEnvelopeTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCEnvelopeTag)
 
                     Case IPTCEnvelopeTag.Version _
                        , IPTCEnvelopeTag.FileFormat _
@@ -170,9 +162,7 @@ Partial Public Class IPTCTag
                 End Select
 
             Case IPTCRecord.Application
-                Dim tmp As IPTCApplicationTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCApplicationTag)
 
                     Case IPTCApplicationTag.Version
                         Return IPTCValueType.UShort
@@ -212,9 +202,7 @@ Partial Public Class IPTCTag
                 End Select
 
             Case IPTCRecord.NewsPhoto
-                Dim tmp As IPTCNewsPhotoTag = Tag
-
-                Select Case tmp
+                Select Case CType(Tag, IPTCNewsPhotoTag)
 
                     Case IPTCNewsPhotoTag.Version _
                        , IPTCNewsPhotoTag.ImageWidth _

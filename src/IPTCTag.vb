@@ -40,8 +40,7 @@ Partial Public Class IPTCTag
     ''' <param name="tagValue">Tag value</param>
     Public Sub New(ByVal tagName As String, ByVal tagValue As Binary, Optional ByVal charSet As BinaryCharSet = BinaryCharSet.UnKnown)
         Dim tagBytes As Byte() = TagNr(tagName)
-        Dim upper As Integer = tagBytes.GetUpperBound(0)
-        For i As Integer = 1 To upper
+        For i As Integer = 1 To tagBytes.GetUpperBound(0)
             Section = tagBytes(0)
             Tag = tagBytes(1)
             tagValue.ByteOrder = "BigEndian"
@@ -73,8 +72,7 @@ Partial Public Class IPTCTag
 
     Public Sub Create(ByVal tagName As String, ByVal tagValue As Object)
         Dim tagBytes As Byte() = TagNr(tagName)
-        Dim upper As Integer = tagBytes.GetUpperBound(0)
-        For i As Integer = 1 To upper
+        For i As Integer = 1 To tagBytes.GetUpperBound(0)
             Section = tagBytes(0)
             Tag = tagBytes(1)
             Value = tagValue
