@@ -125,13 +125,13 @@ Partial Public Class IPTCTag
     Private Sub setString( _
         ByVal p_Value As Object, _
         Optional ByVal p_MaxLength As Integer = -1, _
-        Optional ByVal p_LeftTrim As String = Nothing, _
-        Optional ByVal p_RightTrim As String = Nothing _
+        Optional ByVal p_AllowedChars As String = Nothing, _
+        Optional ByVal p_ForbiddenChars As String = Nothing _
     )
         Dim l_String As String
         Dim l_Length As Integer
-        Dim l_Start As Integer
-        Dim l_End As Integer
+        Dim l_Pos As Integer
+        Dim l_CharNr As Integer
 
         If TypeOf p_Value Is Binary Then
             ' Binary value
@@ -166,27 +166,27 @@ Partial Public Class IPTCTag
             End Select
         End If
 
-        If Not String.IsNullOrEmpty(p_LeftTrim) Then
-            For l_Start = 0 To l_String.Length - 1
-                Select Case p_LeftTrim.Contains(l_String.Substring(l_Start, 1))
+        If Not String.IsNullOrEmpty(p_AllowedChars) Then
+            For l_Pos = 0 To l_String.Length - 1
+                Select Case p_AllowedChars.Contains(l_String.Substring(l_Pos, 1))
                     Case True
                     Case Else
                         mv_Value.Resize(0)
                         Exit Sub
                 End Select
-            Next l_Start
+            Next l_Pos
         End If
 
-        If Not String.IsNullOrEmpty(p_RightTrim) Then
-            For l_End = 0 To p_RightTrim.Length - 1
-                ' If any p_RightTrim character occurs in the string, the value is emptied and
+        If Not String.IsNullOrEmpty(p_ForbiddenChars) Then
+            For l_CharNr = 0 To p_ForbiddenChars.Length - 1
+                ' If any p_ForbiddenChars character occurs in the string, the value is emptied and
                 ' nothing is stored.
-                Select Case l_String.Contains(p_RightTrim.Substring(l_End, 1))
+                Select Case l_String.Contains(p_ForbiddenChars.Substring(l_CharNr, 1))
                     Case True
                         mv_Value.Resize(0)
                         Exit Sub
                 End Select
-            Next l_End
+            Next l_CharNr
         End If
 
         ' Set new string
