@@ -45,7 +45,7 @@ Partial Public Class IPTCTag
             Tag = tagBytes(1)
             tagValue.ByteOrder = "BigEndian"
             Select Case charSet
-                Case Is <> 0
+                Case Is <> BinaryCharSet.UnKnown
                     tagValue.CharSet = charSet
             End Select
             mv_Value = tagValue
