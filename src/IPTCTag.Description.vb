@@ -12,37 +12,37 @@ Partial Public Class IPTCTag
             Select Case Section
                 Case IPTCRecord.Envelope
                     Select Case Tag
-                        Case 0
+                        Case IPTCEnvelopeTag.Version
                             Return ak.gw("")
-                        Case 5
+                        Case IPTCEnvelopeTag.Destination
                             Return ak.gw("")
-                        Case 20
+                        Case IPTCEnvelopeTag.FileFormat
                             Return ak.gw("")
-                        Case 22
+                        Case IPTCEnvelopeTag.FileVersion
                             Return ak.gw("")
-                        Case 30
+                        Case IPTCEnvelopeTag.ServiceIdentifier
                             Return ak.gw("")
-                        Case 40
+                        Case IPTCEnvelopeTag.EnvelopeNumber
                             Return ak.gw("")
-                        Case 50
+                        Case IPTCEnvelopeTag.ProductID
                             Return ak.gw("")
-                        Case 60
+                        Case IPTCEnvelopeTag.EnvelopePriority
                             Return ak.gw("")
-                        Case 70
+                        Case IPTCEnvelopeTag.DateSent
                             Return ak.gw("")
-                        Case 80
-                            Return ak.gw("")
-
-                        Case 90
+                        Case IPTCEnvelopeTag.TimeSent
                             Return ak.gw("")
 
-                        Case 100
+                        Case IPTCEnvelopeTag.CodedCharacterSet
                             Return ak.gw("")
 
-                        Case 120
+                        Case IPTCEnvelopeTag.UniqueObjectName
                             Return ak.gw("")
 
-                        Case 122
+                        Case IPTCEnvelopeTag.ARMIdentifier
+                            Return ak.gw("")
+
+                        Case IPTCEnvelopeTag.ARMVersion
                             Return ak.gw("")
 
 
@@ -52,119 +52,119 @@ Partial Public Class IPTCTag
 
                 Case IPTCRecord.Application
                     Select Case Tag
-                        Case 0
+                        Case IPTCApplicationTag.Version
                             Return ak.gw("")
-                        Case 3
+                        Case IPTCApplicationTag.ObjectTypeReference
                             Return ak.gw("")
-                        Case 4
+                        Case IPTCApplicationTag.ObjectAttributeReference
                             Return ak.gw("")
-                        Case 5
+                        Case IPTCApplicationTag.ObjectName
                             Return ak.gw("")
-                        Case 7
+                        Case IPTCApplicationTag.EditStatus
                             Return ak.gw("")
-                        Case 8
+                        Case IPTCApplicationTag.EditorialUpdate
                             Return ak.gw("")
-                        Case 10
+                        Case IPTCApplicationTag.Urgency
                             Return ak.gw("")
-                        Case 12
+                        Case IPTCApplicationTag.SubjectReference
                             Return ak.gw("")
-                        Case 15
+                        Case IPTCApplicationTag.Category
                             Return ak.gw("")
-                        Case 20
+                        Case IPTCApplicationTag.SupplementalCategories
                             Return ak.gw("")
-                        Case 22
+                        Case IPTCApplicationTag.FixtureIdentifier
                             Return ak.gw("")
-                        Case 25
+                        Case IPTCApplicationTag.Keywords
                             Return ak.gw("")
-                        Case 26
+                        Case IPTCApplicationTag.ContentLocationCode
                             Return ak.gw("")
-                        Case 27
+                        Case IPTCApplicationTag.ContentLocationName
                             Return ak.gw("")
-                        Case 30
+                        Case IPTCApplicationTag.ReleaseDate
                             Return ak.gw("")
-                        Case 35
+                        Case IPTCApplicationTag.ReleaseTime
                             Return ak.gw("")
-                        Case 37
+                        Case IPTCApplicationTag.ExpirationDate
                             Return ak.gw("")
-                        Case 38
+                        Case IPTCApplicationTag.ExpirationTime
                             Return ak.gw("")
-                        Case 40
+                        Case IPTCApplicationTag.SpecialInstructions
                             Return ak.gw("")
-                        Case 42
+                        Case IPTCApplicationTag.ActionAdvised
                             Return ak.gw("")
-                        Case 45
+                        Case IPTCApplicationTag.ReferenceService
                             Return ak.gw("")
-                        Case 47
+                        Case IPTCApplicationTag.ReferenceDate
                             Return ak.gw("")
-                        Case 50
+                        Case IPTCApplicationTag.ReferenceNumber
                             Return ak.gw("")
-                        Case 55
+                        Case IPTCApplicationTag.DateCreated
                             Return ak.gw("")
-                        Case 60
+                        Case IPTCApplicationTag.TimeCreated
                             Return ak.gw("")
-                        Case 62
+                        Case IPTCApplicationTag.DigitalCreationDate
                             Return ak.gw("")
-                        Case 63
+                        Case IPTCApplicationTag.DigitalCreationTime
                             Return ak.gw("")
-                        Case 65
+                        Case IPTCApplicationTag.OriginatingProgram
                             Return ak.gw("")
-                        Case 70
+                        Case IPTCApplicationTag.ProgramVersion
                             Return ak.gw("")
-                        Case 75
+                        Case IPTCApplicationTag.ObjectCycle
                             Return ak.gw("")
-                        Case 80
+                        Case IPTCApplicationTag.ByLine
                             Return ak.gw("")
-                        Case 85
+                        Case IPTCApplicationTag.ByLineTitle
                             Return ak.gw("")
-                        Case 90
+                        Case IPTCApplicationTag.City
                             Return ak.gw("")
-                        Case 92
+                        Case IPTCApplicationTag.SubLocation
                             Return ak.gw("")
-                        Case 95
+                        Case IPTCApplicationTag.ProvinceState
                             Return ak.gw("")
-                        Case 100
+                        Case IPTCApplicationTag.CountryPrimaryLocationCode
                             Return ak.gw("")
-                        Case 101
+                        Case IPTCApplicationTag.CountryPrimaryLocationName
                             Return ak.gw("")
-                        Case 103
+                        Case IPTCApplicationTag.OriginalTransmissionReference
                             Return ak.gw("")
-                        Case 105
+                        Case IPTCApplicationTag.Headline
                             Return ak.gw("")
-                        Case 110
+                        Case IPTCApplicationTag.Credit
                             Return ak.gw("")
-                        Case 115
+                        Case IPTCApplicationTag.Source
                             Return ak.gw("")
-                        Case 116
+                        Case IPTCApplicationTag.CopyrightNotice
                             Return ak.gw("")
-                        Case 118
+                        Case IPTCApplicationTag.Contact
                             Return ak.gw("")
-                        Case 120
+                        Case IPTCApplicationTag.CaptionAbstract
                             Return ak.gw("")
-                        Case 122
+                        Case IPTCApplicationTag.WriterEditor
                             Return ak.gw("")
-                        Case 125
+                        Case IPTCApplicationTag.RasterizedCaption
                             Return ak.gw("")
-                        Case 130
+                        Case IPTCApplicationTag.ImageType
                             Return ak.gw("")
-                        Case 131
+                        Case IPTCApplicationTag.ImageOrientation
                             Return ak.gw("")
-                        Case 135
+                        Case IPTCApplicationTag.LanguageIdentifier
                             Return ak.gw("")
-                        Case 150
+                        Case IPTCApplicationTag.AudioType
                             Return ak.gw("")
-                        Case 151
+                        Case IPTCApplicationTag.AudioSamplingRate
                             Return ak.gw("")
-                        Case 152
+                        Case IPTCApplicationTag.AudioSamplingResolution
                             Return ak.gw("")
-                        Case 153
+                        Case IPTCApplicationTag.AudioDuration
                             Return ak.gw("")
-                        Case 154
+                        Case IPTCApplicationTag.AudioOutcue
                             Return ak.gw("")
-                        Case 200
+                        Case IPTCApplicationTag.ObjectPreviewFileFormat
                             Return ak.gw("")
-                        Case 201
+                        Case IPTCApplicationTag.ObjectPreviewFileVersion
                             Return ak.gw("")
-                        Case 202
+                        Case IPTCApplicationTag.ObjectPreviewData
                             Return ak.gw("")
 
 
@@ -174,68 +174,68 @@ Partial Public Class IPTCTag
 
                 Case IPTCRecord.NewsPhoto
                     Select Case Tag
-                        Case 0
+                        Case IPTCNewsPhotoTag.Version
                             Return ak.gw("")
-                        Case 10
-                            Return ak.gw("")
-
-                        Case 20
-                            Return ak.gw("")
-                        Case 30
-                            Return ak.gw("")
-                        Case 40
-                            Return ak.gw("")
-                        Case 50
-                            Return ak.gw("")
-                        Case 55
+                        Case IPTCNewsPhotoTag.PictureNumber
                             Return ak.gw("")
 
-
-                        Case 60
+                        Case IPTCNewsPhotoTag.ImageWidth
                             Return ak.gw("")
-                        Case 64
+                        Case IPTCNewsPhotoTag.ImageHeight
                             Return ak.gw("")
-                        Case 65
+                        Case IPTCNewsPhotoTag.PixelWidth
                             Return ak.gw("")
-                        Case 66
+                        Case IPTCNewsPhotoTag.PixelHeight
                             Return ak.gw("")
-                        Case 70
-                            Return ak.gw("")
-                        Case 80
-                            Return ak.gw("")
-                        Case 84
-                            Return ak.gw("")
-                        Case 85
-                            Return ak.gw("")
-                        Case 86
+                        Case IPTCNewsPhotoTag.SupplementalType
                             Return ak.gw("")
 
 
-                        Case 90
+                        Case IPTCNewsPhotoTag.ColorRepresentation
                             Return ak.gw("")
-                        Case 100
+                        Case IPTCNewsPhotoTag.InterchangeColorSpace
                             Return ak.gw("")
-                        Case 102
+                        Case IPTCNewsPhotoTag.ColorSequence
                             Return ak.gw("")
-
-                        Case 110
+                        Case IPTCNewsPhotoTag.ICCProfile
                             Return ak.gw("")
-                        Case 120
+                        Case IPTCNewsPhotoTag.ColorCalibrationMatrix
                             Return ak.gw("")
-
-                        Case 125
+                        Case IPTCNewsPhotoTag.LookUpTable
                             Return ak.gw("")
-                        Case 130
+                        Case IPTCNewsPhotoTag.NumIndexEntries
                             Return ak.gw("")
-
-                        Case 135
+                        Case IPTCNewsPhotoTag.ColorPalette
                             Return ak.gw("")
-
-
-                        Case 140
+                        Case IPTCNewsPhotoTag.BitsPerSample
                             Return ak.gw("")
 
-                        Case 145
+
+                        Case IPTCNewsPhotoTag.SampleStructure
+                            Return ak.gw("")
+                        Case IPTCNewsPhotoTag.ScanningDirection
+                            Return ak.gw("")
+                        Case IPTCNewsPhotoTag.ImageRotation
+                            Return ak.gw("")
+
+                        Case IPTCNewsPhotoTag.DataCompressionMethod
+                            Return ak.gw("")
+                        Case IPTCNewsPhotoTag.QuantizationMethod
+                            Return ak.gw("")
+
+                        Case IPTCNewsPhotoTag.EndPoints
+                            Return ak.gw("")
+                        Case IPTCNewsPhotoTag.ExcursionTolerance
+                            Return ak.gw("")
+
+                        Case IPTCNewsPhotoTag.BitsPerComponent
+                            Return ak.gw("")
+
+
+                        Case IPTCNewsPhotoTag.MaximumDensityRange
+                            Return ak.gw("")
+
+                        Case IPTCNewsPhotoTag.GammaCompensatedValue
                             Return ak.gw("")
 
                         Case Else
@@ -246,13 +246,13 @@ Partial Public Class IPTCTag
                 Case IPTCRecord.PreObject
 
                     Select Case Tag
-                        Case 10
+                        Case IPTCPreObjectTag.SizeMode
                             Return ak.gw("")
-                        Case 20
+                        Case IPTCPreObjectTag.MaxSubFileSize
                             Return ak.gw("")
-                        Case 90
+                        Case IPTCPreObjectTag.ObjectSizeAnnounced
                             Return ak.gw("")
-                        Case 95
+                        Case IPTCPreObjectTag.MaximumObjectSize
                             Return ak.gw("")
                         Case Else
                             Return xHexTag()
@@ -262,7 +262,7 @@ Partial Public Class IPTCTag
 
 
                     Select Case Tag
-                        Case 10
+                        Case IPTCObjectTag.SubFile
                             Return ak.gw("")
                         Case Else
                             Return xHexTag()
@@ -272,7 +272,7 @@ Partial Public Class IPTCTag
 
 
                     Select Case Tag
-                        Case 10
+                        Case IPTCPostObjectTag.ConfirmedObjectSize
                             Return ak.gw("")
                         Case Else
                             Return xHexTag()
