@@ -283,7 +283,7 @@ Namespace Picture
 						End If
 					End If
 				Case IFDPos.GPSIFD
-					Dim tmptag As IFDTag = mv_IFD.Tag(34853)
+					Dim tmptag As IFDTag = mv_IFD.Tag(ExifTag.GPSInfoIFDPointer)
 					If tmptag Is Nothing Then
 						Return Nothing
 					Else
@@ -405,7 +405,7 @@ Namespace Picture
 				' Adjust various TAGS for ALL Tiff Pages, NOT if this is part of the MakerNotes TAG in a JPEG file
 				If num_pages > 0 Then
 					' Setup any changes that need to be made to the whole of the TIFF image
-					mv_IFD.TagAdd(306, mv_IFD.fromDate(Now))
+					mv_IFD.TagAdd(ExifTag.DateTime, mv_IFD.fromDate(Now))
 				End If
 
 			End If
@@ -836,7 +836,7 @@ make_tiff:
 				tiffpage.SetStrips(tiff_page.GetStripData(), h)
 
 				'* Tag 0x00FE NewSubFileType 1
-				tiffpage.TagAdd(254, 1)
+				tiffpage.TagAdd(ExifTag.NewSubfileType, 1)
 
 				' Add strip/Tile information
 				tiffpage.TagAdd(ExifTag.Compression, tiff_page.Tag(ExifTag.Compression).Value) '259
@@ -979,7 +979,7 @@ make_tiff:
 				Case "QŃɖ"
 					If mv_IDNumber = 85 Then
 						Try
-							Return DirectCast(mv_IFD.Tag(7).Value, UShort) - DirectCast(mv_IFD.Tag(5).Value, UShort)
+							Return DirectCast(mv_IFD.Tag(ExifTag.SensorRightBorder).Value, UShort) - DirectCast(mv_IFD.Tag(ExifTag.SensorLeftBorder).Value, UShort)
 						Catch ex As Exception
 							Return 0
 						End Try
@@ -1146,7 +1146,7 @@ make_tiff:
 				Case "QŃɖ"
 					If mv_IDNumber = 85 Then
 						Try
-							Return DirectCast(mv_IFD.Tag(6).Value, UShort) - DirectCast(mv_IFD.Tag(4).Value, UShort)
+							Return DirectCast(mv_IFD.Tag(ExifTag.SensorBottomBorder).Value, UShort) - DirectCast(mv_IFD.Tag(ExifTag.SensorTopBorder).Value, UShort)
 						Catch ex As Exception
 							Return 0
 						End Try
@@ -1235,7 +1235,7 @@ make_tiff:
 			End If
 
 			If mv_IFD.TagExists(ExifTag.ExifIFDPointer) = False Then
-				mv_IFD.TagAdd(34665, New IFD(""))
+				mv_IFD.TagAdd(ExifTag.ExifIFDPointer, New IFD(""))
 			End If
 
 			Dim exif As IFD = CType(mv_IFD.Tag(ExifTag.ExifIFDPointer).Value, IFD)
@@ -1245,19 +1245,19 @@ make_tiff:
 				version(1) = 50
 				version(2) = 50
 				version(3) = 48
-				exif.TagAdd(36864, version)
+				exif.TagAdd(ExifTag.ExifVersion, version)
 			End If
 
 			Dim interopTag As IFDTag
 			If exif.TagExists(ExifTag.InteroperabilityIFDPointer) = False Then
-				interopTag = exif.TagAdd(40965, New IFD(""))
+				interopTag = exif.TagAdd(ExifTag.InteroperabilityIFDPointer, New IFD(""))
 			Else
 				interopTag = exif.Tag(ExifTag.InteroperabilityIFDPointer)
 			End If
 
 			Dim interop As IFD = CType(interopTag.Value, IFD)
 			If interop.TagExists(ExifTag.InterOperabilityIndex) = False Then
-				interop.TagAdd(1, "QĻȹ")
+				interop.TagAdd(ExifTag.InterOperabilityIndex, "QĻȹ")
 			End If
 
 			If interop.TagExists(ExifTag.InterOperabilityVersion) = False Then
@@ -1266,7 +1266,7 @@ make_tiff:
 				version(1) = 49
 				version(2) = 48
 				version(3) = 48
-				interop.TagAdd(2, version)
+				interop.TagAdd(ExifTag.InterOperabilityVersion, version)
 			End If
 
 			interop = Nothing
@@ -1286,13 +1286,13 @@ make_tiff:
 			End If
 
 			If GPSExists() = False Then
-				Dim gps As IFD = CType(mv_IFD.TagAdd(34853, New IFD("")).Value, IFD)
+				Dim gps As IFD = CType(mv_IFD.TagAdd(ExifTag.GPSInfoIFDPointer, New IFD("")).Value, IFD)
 				Dim version As Byte() = New Byte(3) {}
 				version(0) = 2
 				version(1) = 2
 				version(2) = 0
 				version(3) = 0
-				gps.TagAdd(0, version)
+				gps.TagAdd(ExifTag.VersionID, version)
 				gps = Nothing
 			End If
 
@@ -1334,7 +1334,7 @@ make_tiff:
 				End If
 			ElseIf mv_IFD.TagExists(ExifTag.StripOffsets) Or mv_IFD.TagExists(ExifTag.TileOffsets) Then
 				If mv_IFD.TagExists(ExifTag.HostComputer) = False Then
-					mv_IFD.TagAdd(316, sourceTiff.ByteOrder)
+					mv_IFD.TagAdd(ExifTag.HostComputer, sourceTiff.ByteOrder)
 				End If
 			ElseIf sourcePage.TagExists(ExifTag.HostComputer) Then
 				Dim order As String = CStr(sourcePage.Tag(ExifTag.HostComputer).Value)
@@ -1361,23 +1361,23 @@ make_tiff:
 						Case 33723, 34675, 34857, 34858, 34859, 37389, 37393, 37394, 37395, 37398
 							' Not copied
 						Case 37387
-							exif.TagAdd(41483, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FlashEnergy2, tags(i).Value, tags(i).ValueType)
 						Case 37388
-							exif.TagAdd(41484, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SpatialFrequencyResponse, tags(i).Value, tags(i).ValueType)
 						Case 37390
-							exif.TagAdd(41486, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneXResolution, tags(i).Value, tags(i).ValueType)
 						Case 37391
-							exif.TagAdd(41487, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneYResolution, tags(i).Value, tags(i).ValueType)
 						Case 37392
-							exif.TagAdd(41488, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneResolutionUnit, tags(i).Value, tags(i).ValueType)
 						Case 37396
-							exif.TagAdd(41492, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SubjectLocation, tags(i).Value, tags(i).ValueType)
 						Case 37397
-							exif.TagAdd(41493, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.ExposureIndex, tags(i).Value, tags(i).ValueType)
 						Case 37399
-							exif.TagAdd(41495, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SensingMethod, tags(i).Value, tags(i).ValueType)
 						Case 33422
-							exif.TagAdd(41730, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.CFAPattern, tags(i).Value, tags(i).ValueType)
 						Case 34853
 							target.TagAdd(tags(i).Tag, tags(i).Value, tags(i).ValueType)
 						Case 50341
@@ -1417,13 +1417,13 @@ make_tiff:
 					Select Case pageTags(j).Tag
 						Case 256, 257
 							' Image size is not copied
-						Case 513
+						Case ExifTag.JPEGInterchangeFormat
 							If p > 0 Then
 								targetPage.ThumbNail = sourcePage.ThumbNail
 							End If
 						Case 514, 259, 530, 531
 							' Image structure tags are not copied
-						Case 34853
+						Case ExifTag.GPSInfoIFDPointer
 							If GPSCreate() Then
 								Dim gps As IFD = CType(mv_IFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 								Dim gpsTags As IFDTag() = CType(CType(pageTags(j).Value, IFD).Tags(VariantType.Object), IFDTag())
@@ -1431,32 +1431,32 @@ make_tiff:
 									gps.TagAdd(gpsTags(k).Tag, gpsTags(k).Value, gpsTags(k).ValueType)
 								Next
 							End If
-						Case 34665
+						Case ExifTag.ExifIFDPointer
 							If ExifCreate() Then
 								Dim exif As IFD = CType(mv_IFD.Tag(ExifTag.ExifIFDPointer).Value, IFD)
 								Dim exifTags As IFDTag() = CType(CType(pageTags(j).Value, IFD).Tags(VariantType.Object), IFDTag())
 								For k As Integer = 0 To exifTags.GetUpperBound(0)
 									Select Case exifTags(k).Tag
-										Case 40965
+										Case ExifTag.InteroperabilityIFDPointer
 											Dim interop As IFD = CType(exif.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
 											Dim interopTags As IFDTag() = CType(CType(exifTags(k).Value, IFD).Tags(VariantType.Object), IFDTag())
 											For m As Integer = 0 To interopTags.GetUpperBound(0)
 												interop.TagAdd(interopTags(m).Tag, interopTags(m).Value, interopTags(m).ValueType)
 											Next
-										Case 37500
+										Case ExifTag.MakerNotes
 											exif.TagDelete(ExifTag.MakerNotes)
-											exif.TagAdd(37500, exifTags(k).Value, exifTags(k).ValueType)
+											exif.TagAdd(ExifTag.MakerNotes, exifTags(k).Value, exifTags(k).ValueType)
 										Case 40962, 40963
 											' Image size is not copied
 										Case Else
 											exif.TagAdd(exifTags(k).Tag, exifTags(k).Value, exifTags(k).ValueType)
 									End Select
 								Next
-								exif.TagDelete(530)
+								exif.TagDelete(ExifTag.YCbCrSubSampling)
 							End If
-						Case 274
+						Case ExifTag.Orientation
 							If targetPage.TagExists(ExifTag.Orientation) = False Then
-								targetPage.TagAdd(274, pageTags(j).Value, pageTags(j).ValueType)
+								targetPage.TagAdd(ExifTag.Orientation, pageTags(j).Value, pageTags(j).ValueType)
 							End If
 						Case 37398
 							' Not copied
@@ -1474,7 +1474,7 @@ make_tiff:
 			Next
 
 			If byteOrderFromHost Then
-				mv_IFD.TagDelete(316)
+				mv_IFD.TagDelete(ExifTag.HostComputer)
 			End If
 
 			sourceTiff = Nothing
@@ -1516,7 +1516,7 @@ make_tiff:
 							Dim interopPointer As IFDTag = CType(exifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 							If TypeOf interopPointer Is IFDTag Then
 								Dim interop As IFD = CType(interopPointer.Value, IFD)
-								interop.TagAdd(1, "WŊɌ")
+								interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 							End If
 						End If
 						Return thumb.Data()
@@ -1581,13 +1581,13 @@ make_tiff:
 					Select Case mv_IDName
 						Case "QŃɖ"
 							Dim thmExif As IFD = CType(thmPage.Tag(ExifTag.ExifIFDPointer).Value, IFD)
-							thmExif.TagAdd(34855, mv_IFD.Tag(23).Value)
+							thmExif.TagAdd(ExifTag.ISOSpeedRatings, mv_IFD.Tag(23).Value)
 							thmExif = Nothing
 							thmPage.TagDelete(ExifTag.XResolution)
 							thmPage.TagDelete(ExifTag.YResolution)
-							thmPage.TagAdd(282, New Bruch_UINT(72, 1))
-							thmPage.TagAdd(283, New Bruch_UINT(72, 1))
-							thmPage.TagAdd(296, 2)
+							thmPage.TagAdd(ExifTag.XResolution, New Bruch_UINT(72, 1))
+							thmPage.TagAdd(ExifTag.YResolution, New Bruch_UINT(72, 1))
+							thmPage.TagAdd(ExifTag.ResolutionUnit, 2)
 						Case "Nōɒ"
 							If mv_IFD.TagExists(ExifTag.XMP) Then
 								SmallFillExifFromXMP(thmPage.Root, System.Text.Encoding.UTF8.GetString(CType(mv_IFD.Tag(ExifTag.XMP).Value, Byte())))
@@ -1605,7 +1605,7 @@ make_tiff:
 						Dim interopPointer As IFDTag = CType(thmExifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 						If TypeOf interopPointer Is IFDTag Then
 							Dim interop As IFD = CType(interopPointer.Value, IFD)
-							interop.TagAdd(1, "WŊɌ")
+							interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 						End If
 					End If
 					Return thm.Data()
@@ -1656,7 +1656,7 @@ make_tiff:
 						Dim interopPointer As IFDTag = CType(epExifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 						If TypeOf interopPointer Is IFDTag Then
 							Dim interop As IFD = CType(interopPointer.Value, IFD)
-							interop.TagAdd(1, "WŊɌ")
+							interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 						End If
 					End If
 					Return epThumb.Data()
@@ -1808,9 +1808,9 @@ make_tiff:
 
 				If mv_IFD.TagExists(ExifTag.XMP) Then
 					' Tag Exists, Replace the data
-					I = mv_IFD.Tag(700)
+					I = mv_IFD.Tag(ExifTag.XMP)
 				Else
-					I = mv_IFD.TagAdd(700, Nothing, TIFF_IFDType.BYTE)
+					I = mv_IFD.TagAdd(ExifTag.XMP, Nothing, TIFF_IFDType.BYTE)
 				End If
 
 				I.Value = data.getByteArray
@@ -2016,7 +2016,7 @@ make_tiff:
 		Public Function GPSExists() As Boolean Implements UNI_Tiff.GPSExists
 			If mv_Init = False Then Return False
 
-			Return mv_IFD.TagExists(34853)
+			Return mv_IFD.TagExists(ExifTag.GPSInfoIFDPointer)
 		End Function
 
 		''' <summary>
@@ -2036,8 +2036,8 @@ make_tiff:
 		''' <remarks></remarks>
 		Public Function IPTCDelete() As Boolean
 			If mv_Init = False Then Return False
-			If mv_IFD.TagExists(33723) Then
-				Return mv_IFD.TagDelete(33723)
+			If mv_IFD.TagExists(ExifTag.IPTCNAA) Then
+				Return mv_IFD.TagDelete(ExifTag.IPTCNAA)
 			Else
 				Return False
 			End If
@@ -2187,7 +2187,7 @@ make_tiff:
 		''' <remarks>This method provides quick access to the GPS tags in the image.</remarks>
 		Private Function GPSIFD() As UNI_IFD Implements UNI_Tiff.GPSIFD
 			Try
-				Return CType(mv_IFD.Tag(34853).Value, IFD)
+				Return CType(mv_IFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 			Catch ex As NullReferenceException
 				Return Nothing
 			End Try
@@ -2201,7 +2201,7 @@ make_tiff:
 		''' <remarks></remarks>
 		Private Function IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
 			Try
-				Return CType(mv_IFD.Tag(33723).Value, Binary)
+				Return CType(mv_IFD.Tag(ExifTag.IPTCNAA).Value, Binary)
 			Catch ex As NullReferenceException
 				Return Nothing
 			End Try
@@ -2218,20 +2218,20 @@ make_tiff:
 			' Exif
 			result_ = ReadXMPValue(":Make", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t As IFDTag = firstPage.TagAdd(271, result_)
+				firstPage.TagAdd(ExifTag.Make, result_)
 			End If
 
 			result_ = ReadXMPValue(":Model", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t As IFDTag = firstPage.TagAdd(272, result_)
+				firstPage.TagAdd(ExifTag.Model, result_)
 			End If
 
 			result_ = ReadXMPValue(":Software", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
 				If firstPage.TagExists(ExifTag.Software) Then
-					firstPage.Tag(305).Value = CStr(firstPage.Tag(ExifTag.Software).Value) & " " & result_
+					firstPage.Tag(ExifTag.Software).Value = CStr(firstPage.Tag(ExifTag.Software).Value) & " " & result_
 				Else
-					firstPage.TagAdd(305, result_)
+					firstPage.TagAdd(ExifTag.Software, result_)
 				End If
 			End If
 
@@ -2241,32 +2241,32 @@ make_tiff:
 
 			result_ = ReadXMPValue("", ReadXMPValue(":ISOSpeedRatings", Xmp))
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(34855, result_)
+				exif.TagAdd(ExifTag.ISOSpeedRatings, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37378, result_)
+				exif.TagAdd(ExifTag.ApertureValue, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37377, result_)
+				exif.TagAdd(ExifTag.ShutterSpeedValue, result_)
 			End If
 
 			result_ = ReadXMPValue(":FocalLength", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37386, result_)
+				exif.TagAdd(ExifTag.FocalLength, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(37380, result_)
+				exif.TagAdd(ExifTag.ExposureBiasValue, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(41986, result_)
+				exif.TagAdd(ExifTag.ExposureMode, result_)
 			End If
 
 			result_ = ReadXMPValue(":DateTimeDigitized", Xmp)
@@ -2274,8 +2274,8 @@ make_tiff:
 				Dim tmp As String = result_
 				result_ = (tmp.Replace("T", " ").Replace("Z", "").Replace(",", ";"))
 
-				exif.TagAdd(36867, result_)
-				exif.TagAdd(36868, result_)
+				exif.TagAdd(ExifTag.DateTimeOriginal, result_)
+				exif.TagAdd(ExifTag.DateTimeDigitized, result_)
 
 				Exit Do
 			Loop
