@@ -212,14 +212,14 @@ Namespace Picture
 		''' <summary>
 		''' Returns an IFD page from the Tiff object
 		''' </summary>
-		''' <param name="this"></param>
+		''' <param name="index"></param>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Function Page(ByVal this As UInt32) As IFD
+		Public Function Page(ByVal index As UInt32) As IFD
 			Dim count As UInt32 = 0
 			Dim candidate As IFD = mv_IFD
 
-			Do While candidate IsNot Nothing And count <> this
+			Do While candidate IsNot Nothing And count <> index
 				candidate = candidate.Child
 				count += 1UI
 			Loop
@@ -270,9 +270,9 @@ Namespace Picture
 					If tmptag Is Nothing Then
 						Return Nothing
 					Else
-						Dim tmptag2 As IFD = TryCast(tmptag.Value, IFD)
-						If tmptag2 IsNot Nothing Then
-							tmptag = tmptag2.Tag(ExifTag.InteroperabilityIFDPointer)
+						Dim exifIfd As IFD = TryCast(tmptag.Value, IFD)
+						If exifIfd IsNot Nothing Then
+							tmptag = exifIfd.Tag(ExifTag.InteroperabilityIFDPointer)
 							If tmptag Is Nothing Then
 								Return Nothing
 							Else
@@ -299,13 +299,13 @@ Namespace Picture
 		''' <summary>
 		''' Rerturns a pages from a TIFF Image
 		''' </summary>
-		''' <param name="this">The page number in the Tiff Image file (starting at page=0)</param>
+		''' <param name="index">The page number in the Tiff Image file (starting at page=0)</param>
 		''' <returns>The IFD that is the page of the file, or nothing if the page does not exist</returns>
-		Private Function InterfacePage(ByVal this As Integer) As UNI_IFD Implements UNI_Tiff.Page
+		Private Function InterfacePage(ByVal index As Integer) As UNI_IFD Implements UNI_Tiff.Page
 			Dim count As Integer = 0
 			Dim candidate As IFD = mv_IFD
 
-			Do While candidate IsNot Nothing And count <> this
+			Do While candidate IsNot Nothing And count <> index
 				candidate = candidate.Child
 				count += 1
 			Loop
@@ -400,10 +400,8 @@ Namespace Picture
 			' If we are dealing with a Tiff that is a part of a JPEG MakerNotes, the data is unknown, so the Tiff page data is left and not automatically updated
 			If IsMakerNotes = False Then
 
-				Dim num_pages As Integer = Pages()
-
 				' Adjust various TAGS for ALL Tiff Pages, NOT if this is part of the MakerNotes TAG in a JPEG file
-				If num_pages > 0 Then
+				If Pages() > 0 Then
 					' Setup any changes that need to be made to the whole of the TIFF image
 					mv_IFD.TagAdd(ExifTag.DateTime, mv_IFD.fromDate(Now))
 				End If
@@ -504,8 +502,7 @@ Namespace Picture
 		''' <remarks></remarks>
 		Private Function IsFullResolutionPage(ByRef level As IFD) As Boolean
 
-			Dim c As IFD = level
-			If c IsNot Nothing Then
+			If level IsNot Nothing Then
 				Dim tmpTag As IFDTag
 
 				tmpTag = level.Tag(ExifTag.NewSubfileType)
@@ -529,8 +526,7 @@ Namespace Picture
 		''' <remarks></remarks>
 		Private Function IsReducedResolutionPage(ByRef level As IFD) As Boolean
 
-			Dim c As IFD = level
-			If c IsNot Nothing Then
+			If level IsNot Nothing Then
 				Dim tmpTag As IFDTag
 
 				tmpTag = level.Tag(ExifTag.NewSubfileType)
@@ -568,8 +564,7 @@ Namespace Picture
 				' Traverse SubIFD if necessary
 				t = level.Tag(ExifTag.SubIFDS)
 				If t IsNot Nothing Then
-					Dim look As UInt32 = t.Length()
-					Select Case look
+					Select Case t.Length()
 						Case 1
 							If IsFullResolutionPage(CType(t.Value, IFD)) = True Then
 								Return CType(t.Value, IFD)
@@ -614,8 +609,7 @@ Namespace Picture
 				' Traverse SubIFD if necessary
 				t = level.Tag(ExifTag.SubIFDS)
 				If t IsNot Nothing Then
-					Dim look As UInt32 = t.Length()
-					Select Case look
+					Select Case t.Length()
 						Case 1
 							If IsReducedResolutionPage(CType(t.Value, IFD)) = True Then
 								Return CType(t.Value, IFD)
@@ -761,8 +755,8 @@ make_thumb:
 				mv_IFD.PageAdd("Tiff")
 			End If
 
-			Dim tmp As IFD = mv_IFD.Child
-			If tmp.ThumbNailExists Or tmp.Count = 0 Then
+			Dim thumbPage As IFD = mv_IFD.Child
+			If thumbPage.ThumbNailExists Or thumbPage.Count = 0 Then
 
 				' Create new Thumbnail
 				Dim big As Drawing.Bitmap = mv_IFD.Picture(New Size(160, 160))
@@ -777,12 +771,12 @@ make_thumb:
 				big.Dispose()
 				j.ConvertToThumbnail()
 
-				tmp.ThumbNail = j.Data
+				thumbPage.ThumbNail = j.Data
 				Dirty = True
 				Return True
 			End If
 
-			tmp = Nothing
+			thumbPage = Nothing
 			Return False
 
 			' We will create a thumb, an RBG/PAL one
@@ -1712,16 +1706,16 @@ make_tiff:
 			Get
 				If mv_Init Then
 					If mv_IFD.TagExists(ExifTag.ICCProfile) Then
-						Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.ICCProfile)
-						Select Case tmp.Length()
+						Dim iccTag As IFDTag = mv_IFD.Tag(ExifTag.ICCProfile)
+						Select Case iccTag.Length()
 							Case 0
 								Return Nothing
 							Case 1
 								Dim by(0) As Byte
-								by(0) = DirectCast(tmp.Value, Byte)
+								by(0) = DirectCast(iccTag.Value, Byte)
 								Return New Binary(by, "MM", "")
 							Case Else
-								Return New Binary(CType(tmp.Value, Byte()), "MM", "")
+								Return New Binary(CType(iccTag.Value, Byte()), "MM", "")
 						End Select
 					End If
 				End If
@@ -1733,7 +1727,7 @@ make_tiff:
 				If mv_IFD.TagExists(ExifTag.ICCProfile) Then
 					mv_IFD.Tag(ExifTag.ICCProfile).Value = Value
 				Else
-					Dim tag As IFDTag = mv_IFD.TagAdd(ExifTag.ICCProfile, Value)
+					mv_IFD.TagAdd(ExifTag.ICCProfile, Value)
 				End If
 
 				Dirty = True
@@ -1864,7 +1858,7 @@ make_tiff:
 			Get
 				Dim res As New DPI
 				Dim t As IFDTag
-				Dim u2 As Integer
+				Dim unitValue As Integer
 				With mv_IFD
 					t = .Tag(ExifTag.XResolution)
 					Do While t IsNot Nothing
@@ -1921,15 +1915,15 @@ make_tiff:
 						Try
 							Select Case t.ValueType
 								Case TIFF_IFDType.RATIONAL, TIFF_IFDType.SRATIONAL
-									u2 = CInt(CType(t.Value, Bruch).ToDouble)
+									unitValue = CInt(CType(t.Value, Bruch).ToDouble)
 
 								Case TIFF_IFDType.SHORT, TIFF_IFDType.LONG, TIFF_IFDType.SSHORT, TIFF_IFDType.SLONG
-									u2 = CInt(t.Value)
+									unitValue = CInt(t.Value)
 								Case Else
-									u2 = 1
+									unitValue = 1
 							End Select
 
-							Select Case u2
+							Select Case unitValue
 								Case 0, 1
 									res.Unit = DPIUnit.Unit
 								Case 2
@@ -2069,7 +2063,7 @@ make_tiff:
 
 				If exif.TagExists(ExifTag.MakerNotes) Then
 					'  Delete outdated sub-tags
-					Dim result_ As Boolean = exif.TagDelete(ExifTag.MSOffsetMakerNotes)
+					exif.TagDelete(ExifTag.MSOffsetMakerNotes)
 					Return exif.TagDelete(ExifTag.MakerNotes)
 				End If
 			End If
@@ -2090,25 +2084,25 @@ make_tiff:
 		''' table accurately, attending to MakerNotes if neccessary, and at the same time, call each rotation method on each page IFD object.
 		'''</remarks>
 		Public Function ExifRotate() As Boolean
-			Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
+			Dim orientationTag As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
 
-			If TypeOf tmp Is IFDTag Then
+			If TypeOf orientationTag Is IFDTag Then
 				Dim result As Boolean
-				Select Case CInt(tmp.Value) - 1
+				Select Case CInt(orientationTag.Value) - 1
 					Case 0
 						Return True
 					Case 5
 						result = Rotate(JPEG.RotateDegrees.Rotate_90)
 
 						If result Then
-							tmp.Value = 1
+							orientationTag.Value = 1
 							Return True
 						End If
 					Case 7
 						result = Rotate(JPEG.RotateDegrees.Rotate_270)
 
 						If result Then
-							tmp.Value = 1
+							orientationTag.Value = 1
 
 							Return True
 						End If
@@ -2123,9 +2117,9 @@ make_tiff:
 		''' </summary>
 		''' <returns>Integer. Returns the EXIF Rotation number 1-8</returns>
 		Public Function Orientation() As Integer Implements MetaPicture.Orientation
-			Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
-			If tmp IsNot Nothing Then
-				Return CInt(tmp.Value)
+			Dim orientationTag As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
+			If orientationTag IsNot Nothing Then
+				Return CInt(orientationTag.Value)
 			Else
 				Return 1 ' Then there is no confirmation of orientation given.
 			End If
@@ -2271,8 +2265,7 @@ make_tiff:
 
 			result_ = ReadXMPValue(":DateTimeDigitized", Xmp)
 			Do While String.IsNullOrEmpty(result_) = False
-				Dim tmp As String = result_
-				result_ = (tmp.Replace("T", " ").Replace("Z", "").Replace(",", ";"))
+				result_ = (result_.Replace("T", " ").Replace("Z", "").Replace(",", ";"))
 
 				exif.TagAdd(ExifTag.DateTimeOriginal, result_)
 				exif.TagAdd(ExifTag.DateTimeDigitized, result_)
@@ -2285,26 +2278,26 @@ make_tiff:
 
 		End Sub
 
-		Shared Function ReadXMPValue(ByVal q1 As String, ByRef d1 As String) As String
-			If String.IsNullOrEmpty(q1) Then
+		Shared Function ReadXMPValue(ByVal name As String, ByRef xmp As String) As String
+			If String.IsNullOrEmpty(name) Then
 				Return Nothing
 			End If
 
-			If String.IsNullOrEmpty(d1) Then
+			If String.IsNullOrEmpty(xmp) Then
 				Return Nothing
 			End If
 
-			Dim loc As Integer = InStr(1, d1, "=" & q1 & "?", CompareMethod.Text)
+			Dim loc As Integer = InStr(1, xmp, "=" & name & "?", CompareMethod.Text)
 			If loc = 0 Then
 				Return Nothing
 			End If
 
-			Dim ends As Integer = InStr((loc + q1.Length + 3), d1, ">" & q1 & "?", CompareMethod.Text)
+			Dim ends As Integer = InStr((loc + name.Length + 3), xmp, ">" & name & "?", CompareMethod.Text)
 			If ends = 0 Then
 				Return Nothing
 			End If
 
-			Return (Mid(d1, (loc + q1.Length + 2), (ends - loc - q1.Length - 2)))
+			Return (Mid(xmp, (loc + name.Length + 2), (ends - loc - name.Length - 2)))
 
 		End Function
 
@@ -2350,12 +2343,12 @@ make_tiff:
 		End Function
 
 		Public Shared Function GetEncoderInfo(ByVal mimeType As String) As Imaging.ImageCodecInfo
-			Static tmp As String = ""
+			Static lastMimeType As String = ""
 			Static result As Imaging.ImageCodecInfo = Nothing
 
-			If mimeType = tmp Then Return result
+			If mimeType = lastMimeType Then Return result
 
-			tmp = mimeType
+			lastMimeType = mimeType
 
 			Dim j As Integer
 			Dim encoders As Imaging.ImageCodecInfo()
