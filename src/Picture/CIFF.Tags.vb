@@ -5,13 +5,13 @@ Partial Public Class CIFF
 
     Dim mv_uiSearch As UInteger = 0
 
-    Private Function pOffFunction(value As UInteger) As Boolean
+    Private Function IsSearchValue(value As UInteger) As Boolean
         Return mv_uiSearch = value
     End Function
 
-    Private Sub pAddTag(ByRef ifd0 As IFD, TagNr As UShort, affset As UShort, Optional ByRef Exifstate As Integer = -1)
+    Private Sub pAddTag(ByRef ifd0 As IFD, TagNr As UShort, ciffTag As UShort, Optional ByRef arrayIndex As Integer = -1)
         Dim iType As TIFF_IFDType
-        Dim tmpValue = ds(affset)
+        Dim tmpValue = FindTagValue(ciffTag)
 
         If tmpValue Is Nothing Then Return
         Select Case True
@@ -19,30 +19,30 @@ Partial Public Class CIFF
                 iType = TIFF_IFDType.SHORT
             Case TypeOf tmpValue Is UShort()
                 iType = TIFF_IFDType.SHORT
-                If Exifstate > -1 Then
+                If arrayIndex > -1 Then
                     With CType(tmpValue, UShort())
-                        If Exifstate >= .Length Then Return
-                        tmpValue = .GetValue(Exifstate)
+                        If arrayIndex >= .Length Then Return
+                        tmpValue = .GetValue(arrayIndex)
                     End With
                 End If
             Case TypeOf tmpValue Is UInteger
                 iType = TIFF_IFDType.LONG
             Case TypeOf tmpValue Is UInteger()
                 iType = TIFF_IFDType.LONG
-                If Exifstate > -1 Then
+                If arrayIndex > -1 Then
                     With CType(tmpValue, UInteger())
-                        If Exifstate >= .Length Then Return
-                        tmpValue = .GetValue(Exifstate)
+                        If arrayIndex >= .Length Then Return
+                        tmpValue = .GetValue(arrayIndex)
                     End With
                 End If
             Case TypeOf tmpValue Is Byte
                 iType = TIFF_IFDType.BYTE
             Case TypeOf tmpValue Is Byte()
                 iType = TIFF_IFDType.BYTE
-                If Exifstate > -1 Then
+                If arrayIndex > -1 Then
                     With CType(tmpValue, Byte())
-                        If Exifstate >= .Length Then Return
-                        tmpValue = .GetValue(Exifstate)
+                        If arrayIndex >= .Length Then Return
+                        tmpValue = .GetValue(arrayIndex)
                     End With
                 End If
             Case TypeOf tmpValue Is String
@@ -54,7 +54,7 @@ Partial Public Class CIFF
 
     End Sub
 
-    Private Function ds(TagNr As UShort) As Object
+    Private Function FindTagValue(TagNr As UShort) As Object
         Return getTagVal(mv_ImageProps, TagNr)
     End Function
 
@@ -62,8 +62,8 @@ Partial Public Class CIFF
         For index As Integer = 0 To dir.RecordCount() - 1
             With dir.Record(index)
                 If .IsDirectory() Then
-                    Dim ls = getTagVal(.Directory, TagNr)
-                    If Not ls Is Nothing Then Return ls
+                    Dim found = getTagVal(.Directory, TagNr)
+                    If Not found Is Nothing Then Return found
                     Continue For
                 End If
                 If .TypeCode.TagNr() = TagNr Then Return dir.RecordValue(index)

@@ -72,8 +72,7 @@ Partial Public Class CIFF
             Return (Value And &H3FFFUS)
         End Function
         Function TagName() As String
-            Dim TagNr As Integer = Value And &H3FFF
-            Select Case TagNr
+            Select Case TagNr()
                 Case &H0 : Return NoTrans("<unknown>")
                 Case &H1 : Return NoTrans("Null record")
                 Case &H32 : Return NoTrans("Free")
@@ -491,7 +490,6 @@ Partial Public Class CIFF
     End Property
 
     Private Function GetHeader(ByRef Source As Binary) As Integer
-        Dim ret As Integer
         Dim offset As Integer = 2
 
         mv_ByteOrder = Source.getString(0, 2)
@@ -515,9 +513,7 @@ Partial Public Class CIFF
         End Select
         offset += 12
 
-        ret = offset
-
-        Return ret
+        Return offset
     End Function
 
     Private Function cImageProperties() As CiffDir
@@ -568,14 +564,14 @@ Partial Public Class CIFF
 
     Function Height() As Integer Implements MetaPicture.Height
         If mv_Init Then
-            Dim tmp() As UInteger
+            Dim imageSize() As UInteger
 
             If Not mv_ImageProps Is Nothing Then
                 For i As Integer = 0 To mv_ImageProps.RecordCount() - 1
                     Select Case mv_ImageProps.Record(i).TypeCode.TagNr()
                         Case &H1810
-                            tmp = mv_ImageProps.RecordValue(i)
-                            Return tmp(1)
+                            imageSize = mv_ImageProps.RecordValue(i)
+                            Return imageSize(1)
                     End Select
                 Next
             End If
@@ -597,9 +593,9 @@ Partial Public Class CIFF
     End Property
 
     Function Orientation() As Integer Implements MetaPicture.Orientation
-        Dim ary As Object = ds(&H1810)
-        If Not ary Is Nothing Then
-            Select Case CType(ary, UInteger())(3)
+        Dim imageSize As Object = FindTagValue(&H1810)
+        If Not imageSize Is Nothing Then
+            Select Case CType(imageSize, UInteger())(3)
                 Case 90
                     Return 6
                 Case 270
@@ -611,14 +607,14 @@ Partial Public Class CIFF
 
     Function Width() As Integer Implements MetaPicture.Width
         If mv_Init Then
-            Dim tmp() As UInteger
+            Dim imageSize() As UInteger
 
             If Not mv_ImageProps Is Nothing Then
                 For i As Integer = 0 To mv_ImageProps.RecordCount() - 1
                     Select Case mv_ImageProps.Record(i).TypeCode.TagNr()
                         Case &H1810
-                            tmp = mv_ImageProps.RecordValue(i)
-                            Return tmp(0)
+                            imageSize = mv_ImageProps.RecordValue(i)
+                            Return imageSize(0)
                     End Select
                 Next
             End If
@@ -648,21 +644,21 @@ Partial Public Class CIFF
             mv_Tiff.ExifCreate()
             Dim Ifd0 As IFD = mv_Tiff.Page(0)
             'Make IFD0
-            pAddTag(Ifd0, 271, &H80A)
+            pAddTag(Ifd0, ExifTag.Make, &H80A)
             Ifd0.TagAdd(ExifTag.XResolution, New Bruch_UINT(180UI, 1UI), TIFF_IFDType.RATIONAL)
             Ifd0.TagAdd(ExifTag.YResolution, New Bruch_UINT(180UI, 1UI), TIFF_IFDType.RATIONAL)
 
             Ifd0.TagAdd(ExifTag.ResolutionUnit, 2, TIFF_IFDType.SHORT)
             Ifd0.TagAdd(ExifTag.YCbCrPositioning, 1, TIFF_IFDType.SHORT)
-            Ifd0.TagAdd(ExifTag.Orientation, Orientation(), CType(0, TIFF_IFDType))
-            pAddTag(Ifd0, 305, &H80B)
+            Ifd0.TagAdd(ExifTag.Orientation, Orientation(), TIFF_IFDType.Unknown)
+            pAddTag(Ifd0, ExifTag.Software, &H80B)
 
             Dim ExifIFD As IFD = Ifd0.Tag(ExifTag.ExifIFDPointer).Value
             ' Exif IFD initialisieren
-            Dim ExifIFD_7Index As IFDTag
+            Dim makerNotesTag As IFDTag
             Dim Subifd As New IFD(mv_Tiff, ExifIFD, NoTrans(""))
-            ExifIFD_7Index = ExifIFD.TagAdd(ExifTag.MakerNotes, Nothing, TIFF_IFDType.UNDEFINED)
-            ExifIFD_7Index.InternValue = New MakerNotes(mv_Tiff, ExifIFD,
+            makerNotesTag = ExifIFD.TagAdd(ExifTag.MakerNotes, Nothing, TIFF_IFDType.UNDEFINED)
+            makerNotesTag.InternValue = New MakerNotes(mv_Tiff, ExifIFD,
                                                         Nothing, Nothing, Subifd,
                                                         NoTrans(""), MakerNoteManufaktor.Canon)
 
@@ -706,30 +702,30 @@ Partial Public Class CIFF
             End Try
             ExifIFD.TagAdd(ExifTag.FNumber, New Bruch_UINT(CUInt(2 ^ (CType(Subifd.Tag(4).Value, UShort())(4) / 64) * 10), 10UI), TIFF_IFDType.RATIONAL)
             ExifIFD.TagAdd(ExifTag.ShutterSpeedValue, New Bruch_INT(CInt(CType(Subifd.Tag(4).Value, Short())(5)), 32), TIFF_IFDType.SRATIONAL)
-            pAddTag(ExifIFD, 37380, &H1814, 0)
+            pAddTag(ExifIFD, ExifTag.ExposureBiasValue, &H1814, 0)
 
             If Subifd.TagExists(180) Then
                 Select Case CUShort(Subifd.Tag(180).Value)
                     Case 1
-                        ExifIFD.TagAdd(ExifTag.ColorSpace, 1, CType(0, TIFF_IFDType))
+                        ExifIFD.TagAdd(ExifTag.ColorSpace, 1, TIFF_IFDType.Unknown)
                     Case 2
-                        ExifIFD.TagAdd(ExifTag.ColorSpace, &HFFFF, CType(0, TIFF_IFDType))
+                        ExifIFD.TagAdd(ExifTag.ColorSpace, &HFFFF, TIFF_IFDType.Unknown)
                         CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD).Tag(ExifTag.InterOperabilityIndex).Value = NoTrans("R98")
                 End Select
             Else
-                ExifIFD.TagAdd(ExifTag.ColorSpace, 1, CType(0, TIFF_IFDType))
+                ExifIFD.TagAdd(ExifTag.ColorSpace, 1, TIFF_IFDType.Unknown)
             End If
 
-            ExifIFD.TagAdd(ExifTag.PixelXDimension, Width(), CType(0, TIFF_IFDType))
-            ExifIFD.TagAdd(ExifTag.PixelYDimension, Height(), CType(0, TIFF_IFDType))
+            ExifIFD.TagAdd(ExifTag.PixelXDimension, Width(), TIFF_IFDType.Unknown)
+            ExifIFD.TagAdd(ExifTag.PixelYDimension, Height(), TIFF_IFDType.Unknown)
             ExifIFD.TagAdd(ExifTag.FileSource, CByte(3), TIFF_IFDType.UNDEFINED)
-            pAddTag(ExifIFD, 34855, &H101C, 0)
+            pAddTag(ExifIFD, ExifTag.ISOSpeedRatings, &H101C, 0)
             ExifIFD.TagAdd(ExifTag.SceneCaptureType, 0, TIFF_IFDType.SHORT)
 
             ExifIFD.TagAdd(ExifTag.FocalLength, New Bruch_UINT(CUInt(CType(Subifd.Tag(ExifTag.InterOperabilityVersion).Value, UShort())(1)),
                                                               CUInt(CType(Subifd.Tag(ExifTag.InterOperabilityIndex).Value, UShort())(25))), TIFF_IFDType.RATIONAL)
-            Dim exf1 As IFDTag = Subifd.Tag(16)
-            If exf1 IsNot Nothing Then
+            Dim modelIdTag As IFDTag = Subifd.Tag(16)
+            If modelIdTag IsNot Nothing Then
 
                 Dim lData As UInteger() = {&H1010000UI,
                                            &H1040000UI,
@@ -899,21 +895,21 @@ Partial Public Class CIFF
                                          NoTrans(""),
                                          NoTrans(""),
                                          NoTrans("")}
-                mv_uiSearch = CUInt(exf1.Value)
-                Dim Idx As Integer = Array.FindIndex(lData, AddressOf pOffFunction)
+                mv_uiSearch = CUInt(modelIdTag.Value)
+                Dim Idx As Integer = Array.FindIndex(lData, AddressOf IsSearchValue)
                 If Idx > -1 Then
-                    Ifd0.TagAdd(ExifTag.Model, NoTrans("") & sData(Idx), CType(0, TIFF_IFDType))
+                    Ifd0.TagAdd(ExifTag.Model, NoTrans("") & sData(Idx), TIFF_IFDType.Unknown)
                 End If
             End If
 
 
-            Dim ls As Object = ds(&H180E)
-            If Not ls Is Nothing Then
-                Dim TimeStemp As Date = New Date(1970, 1, 1)
-                TimeStemp = TimeStemp.AddSeconds(CType(ls, UInteger())(0))
-                Ifd0.TagAdd(ExifTag.DateTime, Ifd0.fromDate(TimeStemp), TIFF_IFDType.ASCIIZ)
-                ExifIFD.TagAdd(ExifTag.DateTimeDigitized, Ifd0.fromDate(TimeStemp), TIFF_IFDType.ASCIIZ)
-                ExifIFD.TagAdd(ExifTag.DateTimeOriginal, Ifd0.fromDate(TimeStemp), TIFF_IFDType.ASCIIZ)
+            Dim imageInfo As Object = FindTagValue(&H180E)
+            If Not imageInfo Is Nothing Then
+                Dim TimeStamp As Date = New Date(1970, 1, 1)
+                TimeStamp = TimeStamp.AddSeconds(CType(imageInfo, UInteger())(0))
+                Ifd0.TagAdd(ExifTag.DateTime, Ifd0.fromDate(TimeStamp), TIFF_IFDType.ASCIIZ)
+                ExifIFD.TagAdd(ExifTag.DateTimeDigitized, Ifd0.fromDate(TimeStamp), TIFF_IFDType.ASCIIZ)
+                ExifIFD.TagAdd(ExifTag.DateTimeOriginal, Ifd0.fromDate(TimeStamp), TIFF_IFDType.ASCIIZ)
             End If
 
             Ifd0 = CType(ExifIFD.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
@@ -936,12 +932,11 @@ Partial Public Class CIFF
                 J = New JPEG(Picture())
                 Dim b As System.Drawing.Bitmap = J.GetThumbFromPicture()
                 J = Nothing
-                J = New JPEG(b, 75L, CType(&H22, SubSampling), False)
+                J = New JPEG(b, 75L, SubSampling.Sampling_4_2_0, False)
                 b.Dispose()
             End If
             J.ConvertToThumbnail()
-            Dim Tif As Tiff = ExifObject()
-            CType(CType(Tif.Page(0).Tag(ExifTag.ExifIFDPointer).Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD).Tag(ExifTag.InterOperabilityIndex).Value = NoTrans("")
+            CType(CType(ExifObject().Page(0).Tag(ExifTag.ExifIFDPointer).Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD).Tag(ExifTag.InterOperabilityIndex).Value = NoTrans("")
             J.ExifImport(ExifObject())
             Return J.Data()
         End If

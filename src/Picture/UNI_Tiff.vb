@@ -10,7 +10,7 @@ Public Interface UNI_Tiff
     Function ExifIFD() As UNI_IFD
     Function GPSExists() As Boolean
     Function GPSIFD() As UNI_IFD
-    Function Page(ByVal p0 As Integer) As UNI_IFD
+    Function Page(ByVal index As Integer) As UNI_IFD
     ''' <summary>
     ''' Read-write here, unlike the read-only ByteOrder function on UNI_IFD.
     ''' </summary>
