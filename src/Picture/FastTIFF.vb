@@ -123,40 +123,34 @@ Public Class FastTIFF
     End Function
     Function ExifExists() As Boolean Implements MetaPicture.HasExif, UNI_Tiff.ExifExists
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.ExifIFDPointer)
-        If erg = False Then Return False
+        If mv_Root.TagExists(ExifTag.ExifIFDPointer) = False Then Return False
         Return True
     End Function
     Function HasICC() As Boolean Implements MetaPicture.HasICC
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.ICCProfile)
-        If erg = False Then Return False
+        If mv_Root.TagExists(ExifTag.ICCProfile) = False Then Return False
         Return True
     End Function
     Function IPTCExists() As Boolean Implements MetaPicture.HasIPTC, UNI_Tiff.IPTCExists
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.IPTCNAA)
-        If erg = False Then Return False
+        If mv_Root.TagExists(ExifTag.IPTCNAA) = False Then Return False
         Return True
     End Function
     Function GPSExists() As Boolean Implements UNI_Tiff.GPSExists
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.GPSInfoIFDPointer)
-        If erg = False Then Return False
+        If mv_Root.TagExists(ExifTag.GPSInfoIFDPointer) = False Then Return False
         Return True
     End Function
     Function XMPExists() As Boolean
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.XMP)
-        If erg = False Then Return False
+        If mv_Root.TagExists(ExifTag.XMP) = False Then Return False
         Return True
     End Function
 
     Property ICCData() As Binary Implements MetaPicture.ICCData
         Get
             If Not mv_Init Then Return Nothing
-            Dim erg As Boolean = mv_Root.TagExists(ExifTag.ICCProfile)
-            If erg = False Then Return Nothing
+            If mv_Root.TagExists(ExifTag.ICCProfile) = False Then Return Nothing
             Return New Binary(mv_Root.Value(ExifTag.ICCProfile, TIFF_IFDType.UNDEFINED), ak.gw("OŌ"), ak.gw(""), BinaryCharSet.Default)
         End Get
         Set(ByVal Value As Binary)
@@ -166,8 +160,7 @@ Public Class FastTIFF
     Property IPTCData() As Binary Implements MetaPicture.IPTCData
         Get
             If Not mv_Init Then Return Nothing
-            Dim erg As Boolean = mv_Root.TagExists(ExifTag.IPTCNAA)
-            If erg = False Then Return Nothing
+            If mv_Root.TagExists(ExifTag.IPTCNAA) = False Then Return Nothing
             Return New Binary(mv_Root.Value(ExifTag.IPTCNAA, TIFF_IFDType.UNDEFINED), ak.gw("OŌ"), ak.gw(""), BinaryCharSet.Default)
         End Get
         Set(ByVal Value As Binary)
@@ -175,10 +168,9 @@ Public Class FastTIFF
         End Set
     End Property
     Function Orientation() As Integer Implements MetaPicture.Orientation
-        If Not CType(mv_Root, Object) Is Nothing Then
+        If Not mv_Root Is Nothing Then
             Try
-                Dim erg As Boolean = mv_Root.TagExists(ExifTag.Orientation)
-                If erg = False Then Return 1
+                If mv_Root.TagExists(ExifTag.Orientation) = False Then Return 1
                 Return CType(mv_Root.TagValue(ExifTag.Orientation), Integer)
             Catch
             End Try
@@ -186,7 +178,7 @@ Public Class FastTIFF
         Return 1
     End Function
     Function Width() As Integer Implements MetaPicture.Width
-        If CType(mv_Root, Object) IsNot Nothing Then
+        If mv_Root IsNot Nothing Then
             Try
                 Select Case mv_IDName
                     Case ak.gw("@Őȳ")
@@ -195,11 +187,11 @@ Public Class FastTIFF
                             With CType(UNI_ExifIFD(), FastIFD)
                                 Dim t As FastIFD = .Value(ExifTag.InteroperabilityIFDPointer)(0)
                                 If t.TagExists(ExifTag.RelatedImageWidth) Then
-                                    Return t.TagValue(CType(&H1001, ExifTag))
+                                    Return t.TagValue(ExifTag.RelatedImageWidth)
                                 Else
                                     t = Nothing
-                                    Dim _x As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
-                                    Return CType(_x(2), Integer)
+                                    Dim imageSize As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
+                                    Return CType(imageSize(2), Integer)
                                 End If
                             End With
                         Catch ex As NullReferenceException
@@ -227,14 +219,13 @@ Public Class FastTIFF
                     Case ak.gw("BŐɖ")
                         ' geht bei dppp-Bild nicht, da habe ich SubIFD-Infos, die auch nicht korrekt sind; daher muß ein 2. Lauf her
                         Try
-                            Dim i As FastIFD = mv_Root.Value(ExifTag.SubIFDs)(0)
-                            With i
-                                Dim Cnt1 As Integer = i.Count
-                                Select Case Cnt1
+                            Dim subIfd As FastIFD = mv_Root.Value(ExifTag.SubIFDs)(0)
+                            With subIfd
+                                Select Case .Count
                                     Case 0
                                         ' sonst ist der ErW vorhanden
                                     Case Else  ' selbst DPPP 4.13 macht das nicht mehr; hier liegt die SubIFD-Info wahrscheinlich richtig
-                                        Return CType(i.TagValue(ExifTag.ImageWidth), Integer)
+                                        Return CType(subIfd.TagValue(ExifTag.ImageWidth), Integer)
                                 End Select
                             End With
                         Catch
@@ -289,7 +280,7 @@ Public Class FastTIFF
         Return Nothing
     End Function
     Function Height() As Integer Implements MetaPicture.Height
-        If CType(mv_Root, Object) IsNot Nothing Then
+        If mv_Root IsNot Nothing Then
             Try
                 Select Case mv_IDName
                     Case ak.gw("@Őȳ")
@@ -298,11 +289,11 @@ Public Class FastTIFF
                             With CType(UNI_ExifIFD(), FastIFD)
                                 Dim t As FastIFD = .Value(ExifTag.InteroperabilityIFDPointer)(0)
                                 If t.TagExists(ExifTag.RelatedImageHeight) Then
-                                    Return CType(t.TagValue(CType(&H1002, ExifTag)), Integer)
+                                    Return CType(t.TagValue(ExifTag.RelatedImageHeight), Integer)
                                 Else
                                     t = Nothing
-                                    Dim _x As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
-                                    Return CType(_x(3), Integer)
+                                    Dim imageSize As UInt16() = .Value(ExifTag.MakerNotes, False, 0)(0).TagValue(CType(&H12, ExifTag))
+                                    Return CType(imageSize(3), Integer)
                                 End If
                             End With
                         Catch ex As NullReferenceException
@@ -329,10 +320,9 @@ Public Class FastTIFF
                         End Try
                     Case ak.gw("BŐɖ")
                         Try
-                            Dim i As FastIFD = mv_Root.Value(ExifTag.SubIFDs)(0)
-                            With i
-                                Dim Cnt As Integer = i.Count
-                                Select Case Cnt
+                            Dim subIfd As FastIFD = mv_Root.Value(ExifTag.SubIFDs)(0)
+                            With subIfd
+                                Select Case .Count
                                     Case 0
                                         ' sonst ist der ErW vorhanden
                                     Case Else  ' selbst DPPP 4.13 macht das nicht mehr; hier liegt die SubIFD-Info wahrscheinlich richtig
@@ -393,15 +383,13 @@ Public Class FastTIFF
     End Function
     Function UNI_ExifIFD() As UNI_IFD Implements UNI_Tiff.ExifIFD
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.ExifIFDPointer)
-        If erg = False Then Return Nothing
+        If mv_Root.TagExists(ExifTag.ExifIFDPointer) = False Then Return Nothing
         Return mv_Root.Value(ExifTag.ExifIFDPointer)(0)
     End Function
 
     Function UNI_GPSIFD() As UNI_IFD Implements UNI_Tiff.GPSIFD
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.GPSInfoIFDPointer)
-        If erg = False Then Return Nothing
+        If mv_Root.TagExists(ExifTag.GPSInfoIFDPointer) = False Then Return Nothing
         Return mv_Root.Value(ExifTag.GPSInfoIFDPointer)(0)
     End Function
 
@@ -411,8 +399,7 @@ Public Class FastTIFF
     End Function
     Function UNI_IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
         If Not mv_Init Then Return Nothing
-        Dim erg As Boolean = mv_Root.TagExists(ExifTag.IPTCNAA)
-        If erg = False Then Return Nothing
+        If mv_Root.TagExists(ExifTag.IPTCNAA) = False Then Return Nothing
 
         Return New Binary(mv_Root.Value(ExifTag.IPTCNAA, TIFF_IFDType.UNDEFINED), ak.gw("OŌ"), ak.gw(""), BinaryCharSet.Default)
 
@@ -443,8 +430,7 @@ Public Class FastTIFF
                     mv_IOFile.Dispose()
                 End If
                 [Error] = Nothing
-                Dim _x As FastIFD = mv_Root
-                If Not _x Is Nothing Then
+                If Not mv_Root Is Nothing Then
                     mv_Root.Dispose()
                 End If
                 mv_Root = Nothing
