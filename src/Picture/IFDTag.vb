@@ -227,7 +227,6 @@ Partial Public Class IFDTag
         If Index >= Length() Then Exit Sub
         Dim tmp As Array = TryCast(mv_Value, Array)
         If Not tmp Is Nothing Then
-            tmp = CType(mv_Value, Array)
             Try
                 tmp.SetValue(CastValue(Value), Index)
             Catch
@@ -317,8 +316,8 @@ Partial Public Class IFDTag
         If TypeOf mv_Value Is Binary Then
             Dim tmp As Binary = CType(mv_Value, Binary)
             If tmp.Count <= 4 Then Return 0
-            Dim tmp2 As UInt32 = CUInt(tmp.Count)
-            Return tmp2 + (tmp2 And 1UI)
+            Dim byteCount As UInt32 = CUInt(tmp.Count)
+            Return byteCount + (byteCount And 1UI)
         End If
         If TypeOf mv_Value Is Tiff Then
             Dim v As UInt32 = CUInt(CType(mv_Value, Tiff).DataLength) : v += v And 1UI : Return v
@@ -364,12 +363,12 @@ Partial Public Class IFDTag
                                 Dim Ifd0 As IFD = CType(mv_Value, IFD())(0)
                                 Ifd0.Write(Target, DataOffset) : Ifd0 = Nothing
                             Case Is > -1
-                                Dim PDO As UInt32 = DataOffset
+                                Dim pointerOffset As UInt32 = DataOffset
                                 DataOffset += CUInt((LastIndex + 1) * 4)
                                 For i As Int32 = 0 To Ifds.GetUpperBound(0)
-                                    Target.WriteLONG(PDO, DataOffset) : PDO += 4UI
-                                    Dim di As IFD = CType(mv_Value, IFD())(i)
-                                    di.Write(Target, DataOffset) : DataOffset += di.DataLength : di = Nothing
+                                    Target.WriteLONG(pointerOffset, DataOffset) : pointerOffset += 4UI
+                                    Dim subIfd As IFD = CType(mv_Value, IFD())(i)
+                                    subIfd.Write(Target, DataOffset) : DataOffset += subIfd.DataLength : subIfd = Nothing
                                 Next
                         End Select : Ifds = Nothing
                     ElseIf IsOffset() Then : Target.Write(ValueType, DataOffset, mv_Value, Length())
@@ -418,9 +417,9 @@ Partial Public Class IFDTag
 
     Public Function Write2ByteArray() As Byte()
         Try
-            Dim tmp As New TiffStruct() : tmp.ByteOrder = Root.ByteOrder : Dim dat As TiffStruct = tmp : tmp = Nothing
-            Dim Offset0 As UInt32 = Length()
-            dat.Resize(Offset0 * Width)
+            Dim dat As New TiffStruct() : dat.ByteOrder = Root.ByteOrder
+            Dim valueCount As UInt32 = Length()
+            dat.Resize(valueCount * Width)
             Select Case VarType(mv_Value)
                 Case VariantType.Object
                     If TypeOf mv_Value Is IFD Then
@@ -428,30 +427,29 @@ Partial Public Class IFDTag
                     ElseIf TypeOf mv_Value Is MakerNotes Then
                         Dim Dat2 As MakerNotes = CType(mv_Value, MakerNotes) : dat.Resize(Dat2.DataLength) : Dat2.Write(dat, 0) : Dat2 = Nothing
                     ElseIf TypeOf mv_Value Is Binary Then : Return CType(mv_Value, Binary).getByteArray(0, -1)
-                    Else : dat.Write(ValueType, 0, mv_Value, Offset0)
+                    Else : dat.Write(ValueType, 0, mv_Value, valueCount)
                     End If
                 Case Is > VariantType.Array
                     Select Case True
                         Case CType(mv_Value, Array).Length <= 0
                         Case TypeOf mv_Value Is IFD()
                             Dim Ifds() As IFD = CType(mv_Value, IFD())
-                            Dim Offset1 As Int32 = Ifds.GetUpperBound(0)
-                            Select Case Offset1
+                            Select Case Ifds.GetUpperBound(0)
                                 Case 0 : dat.Resize(4) : Dim Ifd1 As IFD = CType(mv_Value, IFD())(0) : dat.WriteLONG(0, Ifd1.ReadAddress) : Ifd1 = Nothing
                                 Case Is > -1
-                                    Dim PDO As UInt32 = 0
+                                    Dim pointerOffset As UInt32 = 0
                                     dat.Resize(CUInt(Ifds.Length * 4))
                                     For i As Int32 = 0 To Ifds.GetUpperBound(0)
-                                        Dim di As IFD = CType(mv_Value, IFD())(i)
-                                        dat.WriteLONG(PDO, di.ReadAddress) : PDO += 4UI : di = Nothing
+                                        Dim subIfd As IFD = CType(mv_Value, IFD())(i)
+                                        dat.WriteLONG(pointerOffset, subIfd.ReadAddress) : pointerOffset += 4UI : subIfd = Nothing
                                     Next
                             End Select : Ifds = Nothing
-                        Case Else : dat.Write(ValueType, 0, mv_Value, Offset0)
+                        Case Else : dat.Write(ValueType, 0, mv_Value, valueCount)
                     End Select
                 Case VariantType.String
                     dat.Write(ValueType, 0, CStr(mv_Value) & vbNullChar, CUInt(CStr(mv_Value).Length + 1))
                 Case Else
-                    dat.Write(ValueType, 0, mv_Value, Offset0)
+                    dat.Write(ValueType, 0, mv_Value, valueCount)
             End Select : Return dat.Data().getByteArray(0, -1)
         Catch
             Return New Byte() {}
