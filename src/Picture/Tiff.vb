@@ -699,8 +699,8 @@ Namespace Picture
 			' Does this Tiff/Exif correct support thumbnails
 			' - only uncompressed or JPEG compressed images can support thumbnails
 			Dim c As IFDTag = mv_IFD.Tag(ExifTag.Compression)
-			If CUShort(c.Value) <> 1 AndAlso _
-				CUShort(c.Value) <> 6 Then
+			If CUShort(c.Value) <> TIFF_Compression.None AndAlso _
+				CUShort(c.Value) <> TIFF_Compression.OldJpeg Then
 				Return False
 			End If
 
@@ -850,29 +850,29 @@ make_tiff:
 
 		End Function
 
-		Function GetFastResizedImage(ByVal qb As Bitmap, ByVal SpecifiedWidth As Int32) As Bitmap
+		Function GetFastResizedImage(ByVal source As Bitmap, ByVal SpecifiedWidth As Int32) As Bitmap
 
-			If qb Is Nothing Then Return Nothing
+			If source Is Nothing Then Return Nothing
 
-			If (qb.Width > 160 _
-					OrElse qb.Height > 160) Then
+			If (source.Width > 160 _
+					OrElse source.Height > 160) Then
 
-				Dim aspect As Double = (CDbl(qb.Width) / CDbl(qb.Height))
+				Dim aspect As Double = (CDbl(source.Width) / CDbl(source.Height))
 				Dim callb As New Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
 				Dim emptyptr As IntPtr = New IntPtr()
 
-				Dim qb2 As Drawing.Bitmap
+				Dim thumb As Drawing.Bitmap
 				If aspect > 1 Then ' Landscape
-					qb2 = CType(qb.GetThumbnailImage(160, CInt(160 / aspect), callb, emptyptr), Bitmap)
+					thumb = CType(source.GetThumbnailImage(160, CInt(160 / aspect), callb, emptyptr), Bitmap)
 
 				Else ' Portait and Square
-					qb2 = CType(qb.GetThumbnailImage(CInt(160 * aspect), 160, callb, emptyptr), Bitmap)
+					thumb = CType(source.GetThumbnailImage(CInt(160 * aspect), 160, callb, emptyptr), Bitmap)
 
 				End If
-				Return qb2
+				Return thumb
 			Else
 
-				Return CType(qb.Clone(), Bitmap)
+				Return CType(source.Clone(), Bitmap)
 
 			End If
 		End Function

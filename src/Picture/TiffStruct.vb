@@ -187,8 +187,7 @@ Public Class TiffStruct
     Public Property IDName() As String
         Get
             mv_FunctionNr = -1
-            Dim sIDName As String = mv_IDName
-            IDName = sIDName
+            IDName = mv_IDName
         End Get
         Set(ByVal Value As String)
             mv_FunctionNr = -1
@@ -404,7 +403,7 @@ Public Class TiffStruct
         Else
 RangeUeberlauf:
             If Count = 0 Then
-                If IFDType = 0 Then Return Nothing
+                If IFDType = TIFF_IFDType.Unknown Then Return Nothing
                 Me.Error.Raise(ErrCode.ReadMemoryBounds, ErrString(4), Me.GetType.Name & "/" & mv_aFunctions(mv_FunctionNr), "Datentyp: " & ReadIFDType_Ascii(IFDType) & ", Offset: " & Offset.ToString & ", Count: " & Count.ToString & ", Byte: " & (Count * ReadIFDLength(IFDType)).ToString & ", Endadresse: " & CStr(iNEnd) & ", Speichergröße: " & mv_Tiff.Count.ToString & ", Speicherverlust: " & CStr(iNEnd - mv_Tiff.Count))
             Else
                 Try
