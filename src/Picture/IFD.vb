@@ -290,7 +290,7 @@ Namespace Picture
                 Dim stripCount As Integer = CInt(Tag(ExifTag.StripOffsets).Length)
                 ReDim byteCounts(stripCount - 1)
                 Try
-                  If CInt(Tag(ExifTag.Compression).Value) = 1 Then ' Create strip infos
+                  If CInt(Tag(ExifTag.Compression).Value) = TIFF_Compression.None Then ' Create strip infos
                     Dim lineBytes As Integer = BytesPerLine(CInt(Tag(ExifTag.ImageWidth).Value), BitsPerPixel())
                     Dim remaining As UInteger = lineBytes * CLng(Tag(ExifTag.ImageLength).Value)
                     Dim stripSize As UInteger = CUInt((remaining + stripCount - 1) \ stripCount)
@@ -347,7 +347,7 @@ Namespace Picture
             End If
             If TagExists(ExifTag.MSThumbnail) AndAlso TagExists(ExifTag.MSThumbnailCompression) Then
               Try
-                If CInt(Tag(ExifTag.MSThumbnailCompression).Value) = 6 Then
+                If CInt(Tag(ExifTag.MSThumbnailCompression).Value) = TIFF_Compression.ThumbJpeg Then
                   Dim msThumbTag As IFDTag = Tag(ExifTag.MSThumbnail)
                   If msThumbTag.ValueType = TIFF_IFDType.BYTE AndAlso msThumbTag.Length > 100 Then mv_JPEGThumbnail = New Binary(CType(msThumbTag.Value, Byte()), ak.gw("OŌ"), ak.gw(""), BinaryCharSet.Default, -1) : If mv_JPEGThumbnail.getByte(0) <> 255 Then mv_JPEGThumbnail = Nothing
                   If mv_JPEGThumbnail IsNot Nothing AndAlso Not (TagExists(ExifTag.JPEGInterchangeFormat) AndAlso TagExists(ExifTag.JPEGInterchangeFormatLength)) Then TagAdd(ExifTag.JPEGInterchangeFormat, 0) : TagAdd(ExifTag.JPEGInterchangeFormatLength, mv_JPEGThumbnail.Count)
@@ -928,7 +928,7 @@ Namespace Picture
     Public Function GetTileData() As Binary
       If mv_Tiles.Length = 0 Then Return Nothing
       If mv_Tiles.Length = 1 Then Return mv_Tiles(0)
-      If CInt(Tag(ExifTag.Compression).Value) <> 1 Then Return Nothing
+      If CInt(Tag(ExifTag.Compression).Value) <> TIFF_Compression.None Then Return Nothing
       Dim tileLines As Integer, tileIndex As Integer, samples As Integer
       Dim tileWidth As Integer = CInt(Tag(ExifTag.TileWidth).Value) : tileLines = CInt(Tag(ExifTag.TileLength).Value)
       Dim bits As Integer = BitsPerPixel(samples)
