@@ -111,12 +111,12 @@ Public Class FastTIFF
     End Function
     Function Page(ByVal index As Integer) As FastIFD
         Dim i As UInteger = 0
-        Dim _Page As FastIFD = mv_Root
-        While _Page IsNot Nothing
+        Dim candidate As FastIFD = mv_Root
+        While candidate IsNot Nothing
             If i = index Then
-                Return _Page
+                Return candidate
             End If
-            _Page = _Page.Child
+            candidate = candidate.Child
             i += 1
         End While
         Return Nothing
@@ -406,12 +406,12 @@ Public Class FastTIFF
     End Function
     Function UNI_Page(ByVal index As Integer) As UNI_IFD Implements UNI_Tiff.Page
         Dim i As UInteger = 0
-        Dim _Page As FastIFD = mv_Root
-        While _Page IsNot Nothing
+        Dim candidate As FastIFD = mv_Root
+        While candidate IsNot Nothing
             If i = index Then
-                Return _Page
+                Return candidate
             End If
-            _Page = _Page.Child
+            candidate = candidate.Child
             i += 1
         End While
         Return Nothing

@@ -229,22 +229,22 @@ Namespace Picture
 		''' <summary>
 		''' Returns a particular IFDPos in a Tiff Image
 		''' </summary>
-		''' <param name="_Type">The IFDPos type of IFD we are looking for</param>
+		''' <param name="position">The IFDPos type of IFD we are looking for</param>
 		''' <returns>The IFD we are looking for, or Nothing if the IFD type does not exist</returns>
 		''' <remarks>Positive values are page numbers, negative values select the Exif, Interoperability or GPS IFD</remarks>
-		Public Function GetIFDByDef(ByVal _Type As IFDPos) As IFD
+		Public Function GetIFDByDef(ByVal position As IFDPos) As IFD
 			Dim candidate As IFD = mv_IFD
 
 			If candidate Is Nothing Then
 				Return Nothing
 			End If
 
-			If CInt(_Type) > -1 Then
+			If CInt(position) > -1 Then
 				Dim count As UInt32 = 0
 				candidate = mv_IFD
 
 				Do While candidate IsNot Nothing
-					If count <> CInt(_Type) Then
+					If count <> CInt(position) Then
 						candidate = candidate.Child
 						count += 1UI
 					Else
@@ -255,7 +255,7 @@ Namespace Picture
 				Return Nothing
 			End If
 
-			Select Case _Type
+			Select Case position
 				Case IFDPos.Unknown
 					Return Nothing
 				Case IFDPos.ExifIFD
@@ -691,23 +691,23 @@ Namespace Picture
 		''' Create a Thumbnail for this Tiff image
 		''' </summary>
 		''' <param name="kind"></param>
-		''' <param name="_as"></param>
+		''' <param name="mode"></param>
 		''' <returns></returns>
 		''' <remarks>This will always create at least 1 IFD page for the thumbnail, if it is a baseline thumbnail, then it will have either 1, 2 or 3 pages.</remarks>
-		Function ThumbnailCreate(ByVal kind As ThumbType, ByVal _as As JPEG.ThumbCreate) As Boolean
+		Function ThumbnailCreate(ByVal kind As ThumbType, ByVal mode As JPEG.ThumbCreate) As Boolean
 
 			' Does this Tiff/Exif correct support thumbnails
 			' - only uncompressed or JPEG compressed images can support thumbnails
-			Dim c As IFDTag = mv_IFD.Tag(ExifTag.Compression)
-			If CUShort(c.Value) <> TIFF_Compression.None AndAlso _
-				CUShort(c.Value) <> TIFF_Compression.OldJpeg Then
+			Dim compressionTag As IFDTag = mv_IFD.Tag(ExifTag.Compression)
+			If CUShort(compressionTag.Value) <> TIFF_Compression.None AndAlso _
+				CUShort(compressionTag.Value) <> TIFF_Compression.OldJpeg Then
 				Return False
 			End If
 
 			' -- Test whether we can create a thumbnail
 
 			' 1. If the IFD passed in already contains a thumbnail, then do nothing
-			Select Case _as
+			Select Case mode
 				Case JPEG.ThumbCreate.IfNotExist
 					Dim currently As IFD = mv_IFD
 					Do While currently IsNot Nothing
