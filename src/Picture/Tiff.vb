@@ -212,14 +212,14 @@ Namespace Picture
 		''' <summary>
 		''' Returns an IFD page from the Tiff object
 		''' </summary>
-		''' <param name="this"></param>
+		''' <param name="index"></param>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Function Page(ByVal this As UInt32) As IFD
+		Public Function Page(ByVal index As UInt32) As IFD
 			Dim count As UInt32 = 0
 			Dim candidate As IFD = mv_IFD
 
-			Do While candidate IsNot Nothing And count <> this
+			Do While candidate IsNot Nothing And count <> index
 				candidate = candidate.Child
 				count += 1UI
 			Loop
@@ -229,22 +229,22 @@ Namespace Picture
 		''' <summary>
 		''' Returns a particular IFDPos in a Tiff Image
 		''' </summary>
-		''' <param name="_Type">The IFDPos type of IFD we are looking for</param>
+		''' <param name="position">The IFDPos type of IFD we are looking for</param>
 		''' <returns>The IFD we are looking for, or Nothing if the IFD type does not exist</returns>
 		''' <remarks>Positive values are page numbers, negative values select the Exif, Interoperability or GPS IFD</remarks>
-		Public Function GetIFDByDef(ByVal _Type As IFDPos) As IFD
+		Public Function GetIFDByDef(ByVal position As IFDPos) As IFD
 			Dim candidate As IFD = mv_IFD
 
 			If candidate Is Nothing Then
 				Return Nothing
 			End If
 
-			If CInt(_Type) > -1 Then
+			If CInt(position) > -1 Then
 				Dim count As UInt32 = 0
 				candidate = mv_IFD
 
 				Do While candidate IsNot Nothing
-					If count <> CInt(_Type) Then
+					If count <> CInt(position) Then
 						candidate = candidate.Child
 						count += 1UI
 					Else
@@ -255,7 +255,7 @@ Namespace Picture
 				Return Nothing
 			End If
 
-			Select Case _Type
+			Select Case position
 				Case IFDPos.Unknown
 					Return Nothing
 				Case IFDPos.ExifIFD
@@ -270,9 +270,9 @@ Namespace Picture
 					If tmptag Is Nothing Then
 						Return Nothing
 					Else
-						Dim tmptag2 As IFD = TryCast(tmptag.Value, IFD)
-						If tmptag2 IsNot Nothing Then
-							tmptag = tmptag2.Tag(ExifTag.InteroperabilityIFDPointer)
+						Dim exifIfd As IFD = TryCast(tmptag.Value, IFD)
+						If exifIfd IsNot Nothing Then
+							tmptag = exifIfd.Tag(ExifTag.InteroperabilityIFDPointer)
 							If tmptag Is Nothing Then
 								Return Nothing
 							Else
@@ -283,7 +283,7 @@ Namespace Picture
 						End If
 					End If
 				Case IFDPos.GPSIFD
-					Dim tmptag As IFDTag = mv_IFD.Tag(34853)
+					Dim tmptag As IFDTag = mv_IFD.Tag(ExifTag.GPSInfoIFDPointer)
 					If tmptag Is Nothing Then
 						Return Nothing
 					Else
@@ -299,13 +299,13 @@ Namespace Picture
 		''' <summary>
 		''' Rerturns a pages from a TIFF Image
 		''' </summary>
-		''' <param name="this">The page number in the Tiff Image file (starting at page=0)</param>
+		''' <param name="index">The page number in the Tiff Image file (starting at page=0)</param>
 		''' <returns>The IFD that is the page of the file, or nothing if the page does not exist</returns>
-		Private Function InterfacePage(ByVal this As Integer) As UNI_IFD Implements UNI_Tiff.Page
+		Private Function InterfacePage(ByVal index As Integer) As UNI_IFD Implements UNI_Tiff.Page
 			Dim count As Integer = 0
 			Dim candidate As IFD = mv_IFD
 
-			Do While candidate IsNot Nothing And count <> this
+			Do While candidate IsNot Nothing And count <> index
 				candidate = candidate.Child
 				count += 1
 			Loop
@@ -400,12 +400,10 @@ Namespace Picture
 			' If we are dealing with a Tiff that is a part of a JPEG MakerNotes, the data is unknown, so the Tiff page data is left and not automatically updated
 			If IsMakerNotes = False Then
 
-				Dim num_pages As Integer = Pages()
-
 				' Adjust various TAGS for ALL Tiff Pages, NOT if this is part of the MakerNotes TAG in a JPEG file
-				If num_pages > 0 Then
+				If Pages() > 0 Then
 					' Setup any changes that need to be made to the whole of the TIFF image
-					mv_IFD.TagAdd(306, mv_IFD.fromDate(Now))
+					mv_IFD.TagAdd(ExifTag.DateTime, mv_IFD.fromDate(Now))
 				End If
 
 			End If
@@ -504,8 +502,7 @@ Namespace Picture
 		''' <remarks></remarks>
 		Private Function IsFullResolutionPage(ByRef level As IFD) As Boolean
 
-			Dim c As IFD = level
-			If c IsNot Nothing Then
+			If level IsNot Nothing Then
 				Dim tmpTag As IFDTag
 
 				tmpTag = level.Tag(ExifTag.NewSubfileType)
@@ -529,8 +526,7 @@ Namespace Picture
 		''' <remarks></remarks>
 		Private Function IsReducedResolutionPage(ByRef level As IFD) As Boolean
 
-			Dim c As IFD = level
-			If c IsNot Nothing Then
+			If level IsNot Nothing Then
 				Dim tmpTag As IFDTag
 
 				tmpTag = level.Tag(ExifTag.NewSubfileType)
@@ -568,8 +564,7 @@ Namespace Picture
 				' Traverse SubIFD if necessary
 				t = level.Tag(ExifTag.SubIFDS)
 				If t IsNot Nothing Then
-					Dim look As UInt32 = t.Length()
-					Select Case look
+					Select Case t.Length()
 						Case 1
 							If IsFullResolutionPage(CType(t.Value, IFD)) = True Then
 								Return CType(t.Value, IFD)
@@ -614,8 +609,7 @@ Namespace Picture
 				' Traverse SubIFD if necessary
 				t = level.Tag(ExifTag.SubIFDS)
 				If t IsNot Nothing Then
-					Dim look As UInt32 = t.Length()
-					Select Case look
+					Select Case t.Length()
 						Case 1
 							If IsReducedResolutionPage(CType(t.Value, IFD)) = True Then
 								Return CType(t.Value, IFD)
@@ -697,23 +691,23 @@ Namespace Picture
 		''' Create a Thumbnail for this Tiff image
 		''' </summary>
 		''' <param name="kind"></param>
-		''' <param name="_as"></param>
+		''' <param name="mode"></param>
 		''' <returns></returns>
 		''' <remarks>This will always create at least 1 IFD page for the thumbnail, if it is a baseline thumbnail, then it will have either 1, 2 or 3 pages.</remarks>
-		Function ThumbnailCreate(ByVal kind As ThumbType, ByVal _as As JPEG.ThumbCreate) As Boolean
+		Function ThumbnailCreate(ByVal kind As ThumbType, ByVal mode As JPEG.ThumbCreate) As Boolean
 
 			' Does this Tiff/Exif correct support thumbnails
 			' - only uncompressed or JPEG compressed images can support thumbnails
-			Dim c As IFDTag = mv_IFD.Tag(ExifTag.Compression)
-			If CUShort(c.Value) <> 1 AndAlso _
-				CUShort(c.Value) <> 6 Then
+			Dim compressionTag As IFDTag = mv_IFD.Tag(ExifTag.Compression)
+			If CUShort(compressionTag.Value) <> TIFF_Compression.None AndAlso _
+				CUShort(compressionTag.Value) <> TIFF_Compression.OldJpeg Then
 				Return False
 			End If
 
 			' -- Test whether we can create a thumbnail
 
 			' 1. If the IFD passed in already contains a thumbnail, then do nothing
-			Select Case _as
+			Select Case mode
 				Case JPEG.ThumbCreate.IfNotExist
 					Dim currently As IFD = mv_IFD
 					Do While currently IsNot Nothing
@@ -761,8 +755,8 @@ make_thumb:
 				mv_IFD.PageAdd("Tiff")
 			End If
 
-			Dim tmp As IFD = mv_IFD.Child
-			If tmp.ThumbNailExists Or tmp.Count = 0 Then
+			Dim thumbPage As IFD = mv_IFD.Child
+			If thumbPage.ThumbNailExists Or thumbPage.Count = 0 Then
 
 				' Create new Thumbnail
 				Dim big As Drawing.Bitmap = mv_IFD.Picture(New Size(160, 160))
@@ -777,12 +771,12 @@ make_thumb:
 				big.Dispose()
 				j.ConvertToThumbnail()
 
-				tmp.ThumbNail = j.Data
+				thumbPage.ThumbNail = j.Data
 				Dirty = True
 				Return True
 			End If
 
-			tmp = Nothing
+			thumbPage = Nothing
 			Return False
 
 			' We will create a thumb, an RBG/PAL one
@@ -836,7 +830,7 @@ make_tiff:
 				tiffpage.SetStrips(tiff_page.GetStripData(), h)
 
 				'* Tag 0x00FE NewSubFileType 1
-				tiffpage.TagAdd(254, 1)
+				tiffpage.TagAdd(ExifTag.NewSubfileType, 1)
 
 				' Add strip/Tile information
 				tiffpage.TagAdd(ExifTag.Compression, tiff_page.Tag(ExifTag.Compression).Value) '259
@@ -856,29 +850,29 @@ make_tiff:
 
 		End Function
 
-		Function GetFastResizedImage(ByVal qb As Bitmap, ByVal SpecifiedWidth As Int32) As Bitmap
+		Function GetFastResizedImage(ByVal source As Bitmap, ByVal SpecifiedWidth As Int32) As Bitmap
 
-			If qb Is Nothing Then Return Nothing
+			If source Is Nothing Then Return Nothing
 
-			If (qb.Width > 160 _
-					OrElse qb.Height > 160) Then
+			If (source.Width > 160 _
+					OrElse source.Height > 160) Then
 
-				Dim aspect As Double = (CDbl(qb.Width) / CDbl(qb.Height))
+				Dim aspect As Double = (CDbl(source.Width) / CDbl(source.Height))
 				Dim callb As New Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
 				Dim emptyptr As IntPtr = New IntPtr()
 
-				Dim qb2 As Drawing.Bitmap
+				Dim thumb As Drawing.Bitmap
 				If aspect > 1 Then ' Landscape
-					qb2 = CType(qb.GetThumbnailImage(160, CInt(160 / aspect), callb, emptyptr), Bitmap)
+					thumb = CType(source.GetThumbnailImage(160, CInt(160 / aspect), callb, emptyptr), Bitmap)
 
 				Else ' Portait and Square
-					qb2 = CType(qb.GetThumbnailImage(CInt(160 * aspect), 160, callb, emptyptr), Bitmap)
+					thumb = CType(source.GetThumbnailImage(CInt(160 * aspect), 160, callb, emptyptr), Bitmap)
 
 				End If
-				Return qb2
+				Return thumb
 			Else
 
-				Return CType(qb.Clone(), Bitmap)
+				Return CType(source.Clone(), Bitmap)
 
 			End If
 		End Function
@@ -979,7 +973,7 @@ make_tiff:
 				Case "QŃɖ"
 					If mv_IDNumber = 85 Then
 						Try
-							Return DirectCast(mv_IFD.Tag(7).Value, UShort) - DirectCast(mv_IFD.Tag(5).Value, UShort)
+							Return DirectCast(mv_IFD.Tag(ExifTag.SensorRightBorder).Value, UShort) - DirectCast(mv_IFD.Tag(ExifTag.SensorLeftBorder).Value, UShort)
 						Catch ex As Exception
 							Return 0
 						End Try
@@ -1146,7 +1140,7 @@ make_tiff:
 				Case "QŃɖ"
 					If mv_IDNumber = 85 Then
 						Try
-							Return DirectCast(mv_IFD.Tag(6).Value, UShort) - DirectCast(mv_IFD.Tag(4).Value, UShort)
+							Return DirectCast(mv_IFD.Tag(ExifTag.SensorBottomBorder).Value, UShort) - DirectCast(mv_IFD.Tag(ExifTag.SensorTopBorder).Value, UShort)
 						Catch ex As Exception
 							Return 0
 						End Try
@@ -1235,7 +1229,7 @@ make_tiff:
 			End If
 
 			If mv_IFD.TagExists(ExifTag.ExifIFDPointer) = False Then
-				mv_IFD.TagAdd(34665, New IFD(""))
+				mv_IFD.TagAdd(ExifTag.ExifIFDPointer, New IFD(""))
 			End If
 
 			Dim exif As IFD = CType(mv_IFD.Tag(ExifTag.ExifIFDPointer).Value, IFD)
@@ -1245,19 +1239,19 @@ make_tiff:
 				version(1) = 50
 				version(2) = 50
 				version(3) = 48
-				exif.TagAdd(36864, version)
+				exif.TagAdd(ExifTag.ExifVersion, version)
 			End If
 
 			Dim interopTag As IFDTag
 			If exif.TagExists(ExifTag.InteroperabilityIFDPointer) = False Then
-				interopTag = exif.TagAdd(40965, New IFD(""))
+				interopTag = exif.TagAdd(ExifTag.InteroperabilityIFDPointer, New IFD(""))
 			Else
 				interopTag = exif.Tag(ExifTag.InteroperabilityIFDPointer)
 			End If
 
 			Dim interop As IFD = CType(interopTag.Value, IFD)
 			If interop.TagExists(ExifTag.InterOperabilityIndex) = False Then
-				interop.TagAdd(1, "QĻȹ")
+				interop.TagAdd(ExifTag.InterOperabilityIndex, "QĻȹ")
 			End If
 
 			If interop.TagExists(ExifTag.InterOperabilityVersion) = False Then
@@ -1266,7 +1260,7 @@ make_tiff:
 				version(1) = 49
 				version(2) = 48
 				version(3) = 48
-				interop.TagAdd(2, version)
+				interop.TagAdd(ExifTag.InterOperabilityVersion, version)
 			End If
 
 			interop = Nothing
@@ -1286,13 +1280,13 @@ make_tiff:
 			End If
 
 			If GPSExists() = False Then
-				Dim gps As IFD = CType(mv_IFD.TagAdd(34853, New IFD("")).Value, IFD)
+				Dim gps As IFD = CType(mv_IFD.TagAdd(ExifTag.GPSInfoIFDPointer, New IFD("")).Value, IFD)
 				Dim version As Byte() = New Byte(3) {}
 				version(0) = 2
 				version(1) = 2
 				version(2) = 0
 				version(3) = 0
-				gps.TagAdd(0, version)
+				gps.TagAdd(ExifTag.VersionID, version)
 				gps = Nothing
 			End If
 
@@ -1334,7 +1328,7 @@ make_tiff:
 				End If
 			ElseIf mv_IFD.TagExists(ExifTag.StripOffsets) Or mv_IFD.TagExists(ExifTag.TileOffsets) Then
 				If mv_IFD.TagExists(ExifTag.HostComputer) = False Then
-					mv_IFD.TagAdd(316, sourceTiff.ByteOrder)
+					mv_IFD.TagAdd(ExifTag.HostComputer, sourceTiff.ByteOrder)
 				End If
 			ElseIf sourcePage.TagExists(ExifTag.HostComputer) Then
 				Dim order As String = CStr(sourcePage.Tag(ExifTag.HostComputer).Value)
@@ -1361,23 +1355,23 @@ make_tiff:
 						Case 33723, 34675, 34857, 34858, 34859, 37389, 37393, 37394, 37395, 37398
 							' Not copied
 						Case 37387
-							exif.TagAdd(41483, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FlashEnergy2, tags(i).Value, tags(i).ValueType)
 						Case 37388
-							exif.TagAdd(41484, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SpatialFrequencyResponse, tags(i).Value, tags(i).ValueType)
 						Case 37390
-							exif.TagAdd(41486, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneXResolution, tags(i).Value, tags(i).ValueType)
 						Case 37391
-							exif.TagAdd(41487, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneYResolution, tags(i).Value, tags(i).ValueType)
 						Case 37392
-							exif.TagAdd(41488, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.FocalPlaneResolutionUnit, tags(i).Value, tags(i).ValueType)
 						Case 37396
-							exif.TagAdd(41492, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SubjectLocation, tags(i).Value, tags(i).ValueType)
 						Case 37397
-							exif.TagAdd(41493, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.ExposureIndex, tags(i).Value, tags(i).ValueType)
 						Case 37399
-							exif.TagAdd(41495, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.SensingMethod, tags(i).Value, tags(i).ValueType)
 						Case 33422
-							exif.TagAdd(41730, tags(i).Value, tags(i).ValueType)
+							exif.TagAdd(ExifTag.CFAPattern, tags(i).Value, tags(i).ValueType)
 						Case 34853
 							target.TagAdd(tags(i).Tag, tags(i).Value, tags(i).ValueType)
 						Case 50341
@@ -1417,13 +1411,13 @@ make_tiff:
 					Select Case pageTags(j).Tag
 						Case 256, 257
 							' Image size is not copied
-						Case 513
+						Case ExifTag.JPEGInterchangeFormat
 							If p > 0 Then
 								targetPage.ThumbNail = sourcePage.ThumbNail
 							End If
 						Case 514, 259, 530, 531
 							' Image structure tags are not copied
-						Case 34853
+						Case ExifTag.GPSInfoIFDPointer
 							If GPSCreate() Then
 								Dim gps As IFD = CType(mv_IFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 								Dim gpsTags As IFDTag() = CType(CType(pageTags(j).Value, IFD).Tags(VariantType.Object), IFDTag())
@@ -1431,32 +1425,32 @@ make_tiff:
 									gps.TagAdd(gpsTags(k).Tag, gpsTags(k).Value, gpsTags(k).ValueType)
 								Next
 							End If
-						Case 34665
+						Case ExifTag.ExifIFDPointer
 							If ExifCreate() Then
 								Dim exif As IFD = CType(mv_IFD.Tag(ExifTag.ExifIFDPointer).Value, IFD)
 								Dim exifTags As IFDTag() = CType(CType(pageTags(j).Value, IFD).Tags(VariantType.Object), IFDTag())
 								For k As Integer = 0 To exifTags.GetUpperBound(0)
 									Select Case exifTags(k).Tag
-										Case 40965
+										Case ExifTag.InteroperabilityIFDPointer
 											Dim interop As IFD = CType(exif.Tag(ExifTag.InteroperabilityIFDPointer).Value, IFD)
 											Dim interopTags As IFDTag() = CType(CType(exifTags(k).Value, IFD).Tags(VariantType.Object), IFDTag())
 											For m As Integer = 0 To interopTags.GetUpperBound(0)
 												interop.TagAdd(interopTags(m).Tag, interopTags(m).Value, interopTags(m).ValueType)
 											Next
-										Case 37500
+										Case ExifTag.MakerNotes
 											exif.TagDelete(ExifTag.MakerNotes)
-											exif.TagAdd(37500, exifTags(k).Value, exifTags(k).ValueType)
+											exif.TagAdd(ExifTag.MakerNotes, exifTags(k).Value, exifTags(k).ValueType)
 										Case 40962, 40963
 											' Image size is not copied
 										Case Else
 											exif.TagAdd(exifTags(k).Tag, exifTags(k).Value, exifTags(k).ValueType)
 									End Select
 								Next
-								exif.TagDelete(530)
+								exif.TagDelete(ExifTag.YCbCrSubSampling)
 							End If
-						Case 274
+						Case ExifTag.Orientation
 							If targetPage.TagExists(ExifTag.Orientation) = False Then
-								targetPage.TagAdd(274, pageTags(j).Value, pageTags(j).ValueType)
+								targetPage.TagAdd(ExifTag.Orientation, pageTags(j).Value, pageTags(j).ValueType)
 							End If
 						Case 37398
 							' Not copied
@@ -1474,7 +1468,7 @@ make_tiff:
 			Next
 
 			If byteOrderFromHost Then
-				mv_IFD.TagDelete(316)
+				mv_IFD.TagDelete(ExifTag.HostComputer)
 			End If
 
 			sourceTiff = Nothing
@@ -1516,7 +1510,7 @@ make_tiff:
 							Dim interopPointer As IFDTag = CType(exifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 							If TypeOf interopPointer Is IFDTag Then
 								Dim interop As IFD = CType(interopPointer.Value, IFD)
-								interop.TagAdd(1, "WŊɌ")
+								interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 							End If
 						End If
 						Return thumb.Data()
@@ -1581,13 +1575,13 @@ make_tiff:
 					Select Case mv_IDName
 						Case "QŃɖ"
 							Dim thmExif As IFD = CType(thmPage.Tag(ExifTag.ExifIFDPointer).Value, IFD)
-							thmExif.TagAdd(34855, mv_IFD.Tag(23).Value)
+							thmExif.TagAdd(ExifTag.ISOSpeedRatings, mv_IFD.Tag(23).Value)
 							thmExif = Nothing
 							thmPage.TagDelete(ExifTag.XResolution)
 							thmPage.TagDelete(ExifTag.YResolution)
-							thmPage.TagAdd(282, New Bruch_UINT(72, 1))
-							thmPage.TagAdd(283, New Bruch_UINT(72, 1))
-							thmPage.TagAdd(296, 2)
+							thmPage.TagAdd(ExifTag.XResolution, New Bruch_UINT(72, 1))
+							thmPage.TagAdd(ExifTag.YResolution, New Bruch_UINT(72, 1))
+							thmPage.TagAdd(ExifTag.ResolutionUnit, 2)
 						Case "Nōɒ"
 							If mv_IFD.TagExists(ExifTag.XMP) Then
 								SmallFillExifFromXMP(thmPage.Root, System.Text.Encoding.UTF8.GetString(CType(mv_IFD.Tag(ExifTag.XMP).Value, Byte())))
@@ -1605,7 +1599,7 @@ make_tiff:
 						Dim interopPointer As IFDTag = CType(thmExifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 						If TypeOf interopPointer Is IFDTag Then
 							Dim interop As IFD = CType(interopPointer.Value, IFD)
-							interop.TagAdd(1, "WŊɌ")
+							interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 						End If
 					End If
 					Return thm.Data()
@@ -1656,7 +1650,7 @@ make_tiff:
 						Dim interopPointer As IFDTag = CType(epExifPointer.Value, IFD).Tag(ExifTag.InteroperabilityIFDPointer)
 						If TypeOf interopPointer Is IFDTag Then
 							Dim interop As IFD = CType(interopPointer.Value, IFD)
-							interop.TagAdd(1, "WŊɌ")
+							interop.TagAdd(ExifTag.InterOperabilityIndex, "WŊɌ")
 						End If
 					End If
 					Return epThumb.Data()
@@ -1712,16 +1706,16 @@ make_tiff:
 			Get
 				If mv_Init Then
 					If mv_IFD.TagExists(ExifTag.ICCProfile) Then
-						Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.ICCProfile)
-						Select Case tmp.Length()
+						Dim iccTag As IFDTag = mv_IFD.Tag(ExifTag.ICCProfile)
+						Select Case iccTag.Length()
 							Case 0
 								Return Nothing
 							Case 1
 								Dim by(0) As Byte
-								by(0) = DirectCast(tmp.Value, Byte)
+								by(0) = DirectCast(iccTag.Value, Byte)
 								Return New Binary(by, "MM", "")
 							Case Else
-								Return New Binary(CType(tmp.Value, Byte()), "MM", "")
+								Return New Binary(CType(iccTag.Value, Byte()), "MM", "")
 						End Select
 					End If
 				End If
@@ -1733,7 +1727,7 @@ make_tiff:
 				If mv_IFD.TagExists(ExifTag.ICCProfile) Then
 					mv_IFD.Tag(ExifTag.ICCProfile).Value = Value
 				Else
-					Dim tag As IFDTag = mv_IFD.TagAdd(ExifTag.ICCProfile, Value)
+					mv_IFD.TagAdd(ExifTag.ICCProfile, Value)
 				End If
 
 				Dirty = True
@@ -1808,9 +1802,9 @@ make_tiff:
 
 				If mv_IFD.TagExists(ExifTag.XMP) Then
 					' Tag Exists, Replace the data
-					I = mv_IFD.Tag(700)
+					I = mv_IFD.Tag(ExifTag.XMP)
 				Else
-					I = mv_IFD.TagAdd(700, Nothing, TIFF_IFDType.BYTE)
+					I = mv_IFD.TagAdd(ExifTag.XMP, Nothing, TIFF_IFDType.BYTE)
 				End If
 
 				I.Value = data.getByteArray
@@ -1864,7 +1858,7 @@ make_tiff:
 			Get
 				Dim res As New DPI
 				Dim t As IFDTag
-				Dim u2 As Integer
+				Dim unitValue As Integer
 				With mv_IFD
 					t = .Tag(ExifTag.XResolution)
 					Do While t IsNot Nothing
@@ -1921,15 +1915,15 @@ make_tiff:
 						Try
 							Select Case t.ValueType
 								Case TIFF_IFDType.RATIONAL, TIFF_IFDType.SRATIONAL
-									u2 = CInt(CType(t.Value, Bruch).ToDouble)
+									unitValue = CInt(CType(t.Value, Bruch).ToDouble)
 
 								Case TIFF_IFDType.SHORT, TIFF_IFDType.LONG, TIFF_IFDType.SSHORT, TIFF_IFDType.SLONG
-									u2 = CInt(t.Value)
+									unitValue = CInt(t.Value)
 								Case Else
-									u2 = 1
+									unitValue = 1
 							End Select
 
-							Select Case u2
+							Select Case unitValue
 								Case 0, 1
 									res.Unit = DPIUnit.Unit
 								Case 2
@@ -2016,7 +2010,7 @@ make_tiff:
 		Public Function GPSExists() As Boolean Implements UNI_Tiff.GPSExists
 			If mv_Init = False Then Return False
 
-			Return mv_IFD.TagExists(34853)
+			Return mv_IFD.TagExists(ExifTag.GPSInfoIFDPointer)
 		End Function
 
 		''' <summary>
@@ -2036,8 +2030,8 @@ make_tiff:
 		''' <remarks></remarks>
 		Public Function IPTCDelete() As Boolean
 			If mv_Init = False Then Return False
-			If mv_IFD.TagExists(33723) Then
-				Return mv_IFD.TagDelete(33723)
+			If mv_IFD.TagExists(ExifTag.IPTCNAA) Then
+				Return mv_IFD.TagDelete(ExifTag.IPTCNAA)
 			Else
 				Return False
 			End If
@@ -2069,7 +2063,7 @@ make_tiff:
 
 				If exif.TagExists(ExifTag.MakerNotes) Then
 					'  Delete outdated sub-tags
-					Dim result_ As Boolean = exif.TagDelete(ExifTag.MSOffsetMakerNotes)
+					exif.TagDelete(ExifTag.MSOffsetMakerNotes)
 					Return exif.TagDelete(ExifTag.MakerNotes)
 				End If
 			End If
@@ -2090,25 +2084,25 @@ make_tiff:
 		''' table accurately, attending to MakerNotes if neccessary, and at the same time, call each rotation method on each page IFD object.
 		'''</remarks>
 		Public Function ExifRotate() As Boolean
-			Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
+			Dim orientationTag As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
 
-			If TypeOf tmp Is IFDTag Then
+			If TypeOf orientationTag Is IFDTag Then
 				Dim result As Boolean
-				Select Case CInt(tmp.Value) - 1
+				Select Case CInt(orientationTag.Value) - 1
 					Case 0
 						Return True
 					Case 5
 						result = Rotate(JPEG.RotateDegrees.Rotate_90)
 
 						If result Then
-							tmp.Value = 1
+							orientationTag.Value = 1
 							Return True
 						End If
 					Case 7
 						result = Rotate(JPEG.RotateDegrees.Rotate_270)
 
 						If result Then
-							tmp.Value = 1
+							orientationTag.Value = 1
 
 							Return True
 						End If
@@ -2123,9 +2117,9 @@ make_tiff:
 		''' </summary>
 		''' <returns>Integer. Returns the EXIF Rotation number 1-8</returns>
 		Public Function Orientation() As Integer Implements MetaPicture.Orientation
-			Dim tmp As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
-			If tmp IsNot Nothing Then
-				Return CInt(tmp.Value)
+			Dim orientationTag As IFDTag = mv_IFD.Tag(ExifTag.Orientation)
+			If orientationTag IsNot Nothing Then
+				Return CInt(orientationTag.Value)
 			Else
 				Return 1 ' Then there is no confirmation of orientation given.
 			End If
@@ -2187,7 +2181,7 @@ make_tiff:
 		''' <remarks>This method provides quick access to the GPS tags in the image.</remarks>
 		Private Function GPSIFD() As UNI_IFD Implements UNI_Tiff.GPSIFD
 			Try
-				Return CType(mv_IFD.Tag(34853).Value, IFD)
+				Return CType(mv_IFD.Tag(ExifTag.GPSInfoIFDPointer).Value, IFD)
 			Catch ex As NullReferenceException
 				Return Nothing
 			End Try
@@ -2201,7 +2195,7 @@ make_tiff:
 		''' <remarks></remarks>
 		Private Function IPTCObject() As Binary Implements UNI_Tiff.IPTCObject
 			Try
-				Return CType(mv_IFD.Tag(33723).Value, Binary)
+				Return CType(mv_IFD.Tag(ExifTag.IPTCNAA).Value, Binary)
 			Catch ex As NullReferenceException
 				Return Nothing
 			End Try
@@ -2218,20 +2212,20 @@ make_tiff:
 			' Exif
 			result_ = ReadXMPValue(":Make", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t As IFDTag = firstPage.TagAdd(271, result_)
+				firstPage.TagAdd(ExifTag.Make, result_)
 			End If
 
 			result_ = ReadXMPValue(":Model", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t As IFDTag = firstPage.TagAdd(272, result_)
+				firstPage.TagAdd(ExifTag.Model, result_)
 			End If
 
 			result_ = ReadXMPValue(":Software", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
 				If firstPage.TagExists(ExifTag.Software) Then
-					firstPage.Tag(305).Value = CStr(firstPage.Tag(ExifTag.Software).Value) & " " & result_
+					firstPage.Tag(ExifTag.Software).Value = CStr(firstPage.Tag(ExifTag.Software).Value) & " " & result_
 				Else
-					firstPage.TagAdd(305, result_)
+					firstPage.TagAdd(ExifTag.Software, result_)
 				End If
 			End If
 
@@ -2241,41 +2235,40 @@ make_tiff:
 
 			result_ = ReadXMPValue("", ReadXMPValue(":ISOSpeedRatings", Xmp))
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(34855, result_)
+				exif.TagAdd(ExifTag.ISOSpeedRatings, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37378, result_)
+				exif.TagAdd(ExifTag.ApertureValue, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37377, result_)
+				exif.TagAdd(ExifTag.ShutterSpeedValue, result_)
 			End If
 
 			result_ = ReadXMPValue(":FocalLength", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				Dim t2 As IFDTag = exif.TagAdd(37386, result_)
+				exif.TagAdd(ExifTag.FocalLength, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(37380, result_)
+				exif.TagAdd(ExifTag.ExposureBiasValue, result_)
 			End If
 
 			result_ = ReadXMPValue("", Xmp)
 			If String.IsNullOrEmpty(result_) = False Then
-				exif.TagAdd(41986, result_)
+				exif.TagAdd(ExifTag.ExposureMode, result_)
 			End If
 
 			result_ = ReadXMPValue(":DateTimeDigitized", Xmp)
 			Do While String.IsNullOrEmpty(result_) = False
-				Dim tmp As String = result_
-				result_ = (tmp.Replace("T", " ").Replace("Z", "").Replace(",", ";"))
+				result_ = (result_.Replace("T", " ").Replace("Z", "").Replace(",", ";"))
 
-				exif.TagAdd(36867, result_)
-				exif.TagAdd(36868, result_)
+				exif.TagAdd(ExifTag.DateTimeOriginal, result_)
+				exif.TagAdd(ExifTag.DateTimeDigitized, result_)
 
 				Exit Do
 			Loop
@@ -2285,26 +2278,26 @@ make_tiff:
 
 		End Sub
 
-		Shared Function ReadXMPValue(ByVal q1 As String, ByRef d1 As String) As String
-			If String.IsNullOrEmpty(q1) Then
+		Shared Function ReadXMPValue(ByVal name As String, ByRef xmp As String) As String
+			If String.IsNullOrEmpty(name) Then
 				Return Nothing
 			End If
 
-			If String.IsNullOrEmpty(d1) Then
+			If String.IsNullOrEmpty(xmp) Then
 				Return Nothing
 			End If
 
-			Dim loc As Integer = InStr(1, d1, "=" & q1 & "?", CompareMethod.Text)
+			Dim loc As Integer = InStr(1, xmp, "=" & name & "?", CompareMethod.Text)
 			If loc = 0 Then
 				Return Nothing
 			End If
 
-			Dim ends As Integer = InStr((loc + q1.Length + 3), d1, ">" & q1 & "?", CompareMethod.Text)
+			Dim ends As Integer = InStr((loc + name.Length + 3), xmp, ">" & name & "?", CompareMethod.Text)
 			If ends = 0 Then
 				Return Nothing
 			End If
 
-			Return (Mid(d1, (loc + q1.Length + 2), (ends - loc - q1.Length - 2)))
+			Return (Mid(xmp, (loc + name.Length + 2), (ends - loc - name.Length - 2)))
 
 		End Function
 
@@ -2350,12 +2343,12 @@ make_tiff:
 		End Function
 
 		Public Shared Function GetEncoderInfo(ByVal mimeType As String) As Imaging.ImageCodecInfo
-			Static tmp As String = ""
+			Static lastMimeType As String = ""
 			Static result As Imaging.ImageCodecInfo = Nothing
 
-			If mimeType = tmp Then Return result
+			If mimeType = lastMimeType Then Return result
 
-			tmp = mimeType
+			lastMimeType = mimeType
 
 			Dim j As Integer
 			Dim encoders As Imaging.ImageCodecInfo()
