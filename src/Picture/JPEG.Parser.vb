@@ -35,7 +35,7 @@ Namespace Picture
 		''' Bilddaten als DATA (RSTn und FF 00 bleiben darin), EOI. Die Bilder, die die MPF-Einträge
 		''' nennen, werden als _MPOJPEGs gelesen.
 		''' </summary>
-		Private Sub cs(ByVal source As Binary)
+		Private Sub Parse(ByVal source As Binary)
 			Dim p, length, start, mpfStart As Integer
 			Dim count As Integer = source.Count
 			Dim marker As JPEG_Marker

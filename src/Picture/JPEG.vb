@@ -65,7 +65,7 @@ Namespace Picture
 								picture.Save(stream, codec, parameters)
 								buffer = New Binary(stream.ToArray, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
 								stream.Close()
-								cs(buffer)
+								Parse(buffer)
 							End Using
 						End Using
 					End Using
@@ -95,7 +95,7 @@ Namespace Picture
 		''' </summary>
 		''' <remarks></remarks>
 		Public Sub New(ByVal source As Binary)
-			cs(source)
+			Parse(source)
 		End Sub
 
 		Private Class NameFinder
