@@ -9,7 +9,7 @@ Namespace Picture
 		''' <summary>The 8BIM resource id of IPTC (&amp;H0404) as hex text.</summary>
 		Private Const cAdobeID As String = "0404"
 		''' <summary>Byte order of JPEG segment data: big-endian, as the file format writes its numbers.</summary>
-		Private Const cTypeUNSIGNED_INTEL As String = "BigEndian"
+		Private Const cBigEndian As String = "BigEndian"
 		''' <summary>Byte order of new Exif and MPF Tiffs.</summary>
 		Private Const cNewMotorolaTiff As String = "MM"
 		''' <summary>Marker names of the SOFn segments begin so.</summary>
@@ -43,7 +43,7 @@ Namespace Picture
 			Dim entries As Binary
 
 			If count < 4 OrElse source.getByte(0) <> 255 OrElse source.getByte(1) <> JPEG_Marker.SOI Then Return
-			mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.SOI, New Binary(Nothing, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)))
+			mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.SOI, New Binary(Nothing, cBigEndian, "", BinaryCharSet.Default, -1)))
 			p = 2
 			Do While p + 1 < count AndAlso source.getByte(p) = 255
 				marker = CType(source.getByte(p + 1), JPEG_Marker)
@@ -53,7 +53,7 @@ Namespace Picture
 						p -= 1
 						Continue Do
 					Case JPEG_Marker.EOI
-						mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.EOI, New Binary(Nothing, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)))
+						mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.EOI, New Binary(Nothing, cBigEndian, "", BinaryCharSet.Default, -1)))
 						Exit Do
 					Case JPEG_Marker.TEM, JPEG_Marker.RST0 To JPEG_Marker.RST7
 						Continue Do
@@ -61,7 +61,7 @@ Namespace Picture
 				If p + 1 >= count Then Exit Do
 				length = source.getByte(p) * 256 + source.getByte(p + 1)
 				If length < 2 OrElse p + length > count Then Exit Do
-				segment = New JPEGMarker(marker, source.getSubBinary(p + 2, length - 2, cTypeUNSIGNED_INTEL, Nothing))
+				segment = New JPEGMarker(marker, source.getSubBinary(p + 2, length - 2, cBigEndian, Nothing))
 				mv_aMarkers.Add(segment)
 				p += length
 				Select Case marker
@@ -89,7 +89,7 @@ Namespace Picture
 							_MPF.IsMakerNotes = True
 							If _MPF.Init() AndAlso _MPF.Pages() > 0 Then
 								'Data schreibt die MPF-Struktur hinter die Kennung
-								segment.Data = New Binary(cMPOID, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+								segment.Data = New Binary(cMPOID, cBigEndian, "", BinaryCharSet.Default, -1)
 								If _MPF.Page(0).TagExists(ExifTag.MPFEntry) Then
 									entries = New Binary(_MPF.Page(0).Tag(ExifTag.MPFEntry).Value, _MPF.ByteOrder, "", BinaryCharSet.Default, -1)
 									start = 0
@@ -117,7 +117,7 @@ Namespace Picture
 							p += 1
 						Loop
 						If p + 1 >= count Then p = count
-						mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.DATA, source.getSubBinary(start, p - start, cTypeUNSIGNED_INTEL, Nothing)))
+						mv_aMarkers.Add(New JPEGMarker(JPEG_Marker.DATA, source.getSubBinary(start, p - start, cBigEndian, Nothing)))
 				End Select
 			Loop
 
@@ -125,7 +125,7 @@ Namespace Picture
 				_MPOJPEGs.Add(Me)
 				For i As Integer = 1 To _MPEntries.Count - 1
 					With _MPEntries(i)
-						_MPOJPEGs.Add(New JPEG(source.getSubBinary(mpfStart + .ImageOffset, .ImageSize, cTypeUNSIGNED_INTEL, Nothing)))
+						_MPOJPEGs.Add(New JPEG(source.getSubBinary(mpfStart + .ImageOffset, .ImageSize, cBigEndian, Nothing)))
 					End With
 				Next
 			End If

@@ -63,7 +63,7 @@ Namespace Picture
 							Using parameter As New EncoderParameter(Encoder.Quality, jpegQuality)
 								parameters.Param(0) = parameter
 								picture.Save(stream, codec, parameters)
-								buffer = New Binary(stream.ToArray, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+								buffer = New Binary(stream.ToArray, cBigEndian, "", BinaryCharSet.Default, -1)
 								stream.Close()
 								Parse(buffer)
 							End Using
@@ -418,7 +418,7 @@ Namespace Picture
 
 		Public Function CommentAdd(ByVal comment As String) As Boolean
 			Dim segment As JPEGMarker
-			Dim buffer As New Binary(comment, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+			Dim buffer As New Binary(comment, cBigEndian, "", BinaryCharSet.Default, -1)
 
 			segment = New JPEGMarker(JPEG_Marker.COM, buffer)
 			MarkerAdd(segment)
@@ -431,7 +431,7 @@ Namespace Picture
 			Dim mpfOffset As Integer
 			Dim i, length, markerLength As Integer
 			Dim bytes() As Byte
-			Dim result As New Binary(Nothing, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+			Dim result As New Binary(Nothing, cBigEndian, "", BinaryCharSet.Default, -1)
 			Dim source As String = ""
 
 			length = 0
@@ -863,7 +863,7 @@ Namespace Picture
 			parameters.Dispose()
 			parameter.Dispose()
 			If thumbnail IsNot Nothing Then ThumbnailWrite(thumbnail, ThumbnailExists())
-			rotated = New JPEG(New Binary(target.ToArray, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1))
+			rotated = New JPEG(New Binary(target.ToArray, cBigEndian, "", BinaryCharSet.Default, -1))
 			source.Close() : source.Dispose()
 			target.Close() : target.Dispose()
 
@@ -1146,7 +1146,7 @@ Namespace Picture
 					ifd.TagAdd(ExifTag.MPFType, typeCode, TIFF_IFDType.LONG)
 			End Select
 
-			_MPOMarker = New JPEGMarker(JPEG_Marker.APP2, New Binary(cMPOID, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1))
+			_MPOMarker = New JPEGMarker(JPEG_Marker.APP2, New Binary(cMPOID, cBigEndian, "", BinaryCharSet.Default, -1))
 			MarkerAdd(_MPOMarker)
 
 			Return True
@@ -1456,10 +1456,10 @@ Namespace Picture
 								ReDim parts(partCount - 1)
 								totalSize = buffer.getInteger(14)
 							End If
-							buffer.ByteOrder = cTypeUNSIGNED_INTEL
+							buffer.ByteOrder = cBigEndian
 							partIndex = buffer.getByte(12)
 							If partIndex < 1 OrElse partIndex > parts.Length Then Continue For
-							parts(partIndex - 1) = New Binary(buffer.getByteArray(14, -1), cTypeUNSIGNED_INTEL, partIndex.ToString(), BinaryCharSet.Default, -1)
+							parts(partIndex - 1) = New Binary(buffer.getByteArray(14, -1), cBigEndian, partIndex.ToString(), BinaryCharSet.Default, -1)
 						End If
 						buffer = Nothing
 					Next
@@ -1473,7 +1473,7 @@ Namespace Picture
 						End If
 					Next
 
-					result = New Binary(parts(0).getByteArray(-1, -1), cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+					result = New Binary(parts(0).getByteArray(-1, -1), cBigEndian, "", BinaryCharSet.Default, -1)
 					parts(0) = Nothing
 					For i As Integer = 1 To parts.GetUpperBound(0)
 						bytes = parts(i).getByteArray(0, -1)
@@ -1513,7 +1513,7 @@ Namespace Picture
 				For part As Integer = 0 To chunkCount - 1
 					If offset + size > value.Count Then size = value.Count - offset
 					newMarker = New JPEGMarker With {.Marker = JPEG_Marker.APP2}
-					buffer = New Binary("" & Chr(part + 1) & Chr(chunkCount), cTypeUNSIGNED_INTEL, part.ToString(), BinaryCharSet.Default, -1)
+					buffer = New Binary("" & Chr(part + 1) & Chr(chunkCount), cBigEndian, part.ToString(), BinaryCharSet.Default, -1)
 					buffer.Resize(size + 14)
 					buffer.setByteArray(14, value.getByteArray(offset, size), size)
 					offset += size
@@ -1549,7 +1549,7 @@ Namespace Picture
 						If value Is Nothing OrElse value.Count = 0 Then
 							segment.TagDelete(cAdobeID)
 						Else
-							value.ByteOrder = cTypeUNSIGNED_INTEL
+							value.ByteOrder = cBigEndian
 							segment(cAdobeID).Data = value
 							segment.Dirty = True
 						End If
@@ -1558,7 +1558,7 @@ Namespace Picture
 					End If
 					App13Write(segment)
 				ElseIf value IsNot Nothing AndAlso value.Count > 0 Then
-					value.ByteOrder = cTypeUNSIGNED_INTEL
+					value.ByteOrder = cBigEndian
 					segment = New App13()
 					segment.TagAdd(cAdobeID).Data = value
 					segment.Dirty = True
@@ -1825,7 +1825,7 @@ Namespace Picture
 						If ifd IsNot Nothing Then
 							tag = ifd.Tag(ExifTag.InterOperabilityIndex)
 							If tag IsNot Nothing AndAlso CStr(tag.Value) = "" Then
-								ICCData = New Binary(ICCProfile.AdobeRGB.Clone(), cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+								ICCData = New Binary(ICCProfile.AdobeRGB.Clone(), cBigEndian, "", BinaryCharSet.Default, -1)
 								useIcc = True
 							End If
 						End If
