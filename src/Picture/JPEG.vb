@@ -204,10 +204,10 @@ Namespace Picture
 			Return True
 		End Function
 
-		Private Sub ReadExifMarker(ByVal exifMarker As Object)
+		Private Sub ReadExifMarker(ByVal exifMarker As JPEGMarker)
 			Dim buffer As Binary
 
-			buffer = CType(exifMarker, JPEGMarker).Data.getSubBinary(6, -1, cExifEXIF, Nothing)
+			buffer = exifMarker.Data.getSubBinary(6, -1, cExifEXIF, Nothing)
 			mv_Tiff = New Tiff(buffer, 42, cExifEXIF, True, Nothing, Nothing, Nothing)
 			If mv_Tiff.Error.Count() > 0 Then
 				[Error].Add(mv_Tiff.Error)
@@ -1288,14 +1288,14 @@ Namespace Picture
 				End If
 
 				If _StimMarker Is Nothing Then
-					segment = New JPEGMarker(JPEG_Marker.APP3, New Binary("StiM" & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
+					segment = New JPEGMarker(JPEG_Marker.APP3, New Binary(cSsiEXIF & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
 					MarkerAdd(segment)
 					_StimMarker = segment
 				End If
 
 				With _StimMarker.Data
 					.Resize(value.DataLength() + 6)
-					.setString(0, "StiM" & Strings.StrDup(2, vbNullChar), -1)
+					.setString(0, cSsiEXIF & Strings.StrDup(2, vbNullChar), -1)
 					.setByteArray(6, value.Data().toArray(), -1)
 				End With
 
@@ -1312,10 +1312,10 @@ Namespace Picture
 
 			If _StimMarker IsNot Nothing Then MarkerDelete(_StimMarker)
 
-			_StimMarker = New JPEGMarker(JPEG_Marker.APP3, New Binary("StiM" & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
+			_StimMarker = New JPEGMarker(JPEG_Marker.APP3, New Binary(cSsiEXIF & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
 			MarkerAdd(_StimMarker)
 
-			CreateStimStructure = New Tiff(cNewMotorolaTiff, 42, "StiM")
+			CreateStimStructure = New Tiff(cNewMotorolaTiff, 42, cSsiEXIF)
 			CreateStimStructure.IsMakerNotes = True
 
 			With CreateStimStructure.Page(0)
@@ -2001,11 +2001,11 @@ Namespace Picture
 				segment = App0Read()
 				If segment IsNot Nothing Then
 					Select Case segment.Units
-						Case 0
+						Case App0_DensityUnits.Neu1
 							result.Unit = DPIUnit.Unit
-						Case 1
+						Case App0_DensityUnits.DPI
 							result.Unit = DPIUnit.DPI
-						Case 2
+						Case App0_DensityUnits.DPCM
 							result.Unit = DPIUnit.DPCM
 						Case Else
 							result.Unit = DPIUnit.Unknown
@@ -2028,11 +2028,11 @@ Namespace Picture
 				If segment Is Nothing Then segment = New App0(Nothing)
 				Select Case value.Unit
 					Case DPIUnit.DPI
-						segment.Units = 1
+						segment.Units = App0_DensityUnits.DPI
 					Case DPIUnit.DPCM
-						segment.Units = 2
+						segment.Units = App0_DensityUnits.DPCM
 					Case Else
-						segment.Units = 0
+						segment.Units = App0_DensityUnits.Neu1
 				End Select
 				segment.XResolution = CUShort(value.XResolution.ToDouble())
 				segment.YResolution = CUShort(value.YResolution.ToDouble())
