@@ -482,7 +482,7 @@ Namespace Picture.Encoding
 
                 ' EOI marker.
                 binWriter.Write(CByte(&HFF))
-                binWriter.Write(CByte(&HD9))
+                binWriter.Write(CByte(JPEG_Marker.EOI))
 
             End Sub
 
@@ -616,8 +616,7 @@ Namespace Picture.Encoding
                 Dim BitLength As Int32 = Code.length - 1
 
                 Do While (BitLength >= 0)
-                    Dim anIsSet As Boolean = ((Value And BitMask(BitLength)) <> 0)
-                    If (anIsSet) Then
+                    If (Value And BitMask(BitLength)) <> 0 Then
                         HuffByteNew = HuffByteNew Or BitMask(HuffBytePos)
                     End If
                     BitLength -= 1
@@ -732,7 +731,7 @@ Namespace Picture.Encoding
             ''' </summary>
             Public Shared Sub WriteJpegHeader(ByVal binWriter As BinaryWriter, ByVal jpg As JPEGCodingData, Optional ByVal IsThumbnail As Boolean = False)
                 binWriter.Write(CByte(&HFF))
-                binWriter.Write(CByte(&HD8))
+                binWriter.Write(CByte(JPEG_Marker.SOI))
 
                 If Not IsThumbnail Then
                     Dim app0info As New APP0infotype()
@@ -793,7 +792,7 @@ Namespace Picture.Encoding
 
                 Public Sub write_APP0info(ByVal binWriter As BinaryWriter)
                     binWriter.Write(CByte(&HFF))
-                    binWriter.Write(CByte(&HE0))
+                    binWriter.Write(CByte(JPEG_Marker.APP0))
                     WriteUShort(binWriter, length)
                     ' Each character is below 0x80, so a writer with the default UTF-8 encoding
                     ' writes one byte per character. Another encoding would change the segment
@@ -849,7 +848,7 @@ Namespace Picture.Encoding
 
                 Public Sub write_S0FInfo(ByVal binWriter As BinaryWriter, ByVal Width As Integer, ByVal Height As Integer)
                     binWriter.Write(CByte(&HFF))
-                    binWriter.Write(CByte(&HC0))                'Writing of the FFC0 marker.
+                    binWriter.Write(CByte(JPEG_Marker.SOF0))                'Writing of the FFC0 marker.
                     WriteUShort(binWriter, length)
                     binWriter.Write(precision)
                     ' Height is written before Width in the frame header.
@@ -886,7 +885,7 @@ Namespace Picture.Encoding
                 'Writing Of The Quantization Tables (DQT markers)
                 Public Sub write_DQT(ByVal binWriter As BinaryWriter, ByVal jpg As JPEGCodingData)
                     binWriter.Write(CByte(&HFF))
-                    binWriter.Write(CByte(&HDB))                    'Writing of the FFDB marker
+                    binWriter.Write(CByte(JPEG_Marker.DQT))                    'Writing of the FFDB marker
                     WriteUShort(binWriter, length)
                     binWriter.Write(QTYinfo)                        'Writing The Luminance Table.
                     binWriter.Write(jpg.Y_Table)
@@ -937,7 +936,7 @@ Namespace Picture.Encoding
 
                 Public Sub write_DHT(ByVal binWriter As BinaryWriter)
                     binWriter.Write(CByte(&HFF))
-                    binWriter.Write(CByte(&HC4))                'Writing of the FFC4 marker
+                    binWriter.Write(CByte(JPEG_Marker.DHT))                'Writing of the FFC4 marker
                     WriteUShort(binWriter, length)
 
                     binWriter.Write(HTYDCinfo)                  'Writing the DC luminance huffman table information.
@@ -998,7 +997,7 @@ Namespace Picture.Encoding
 
                 Public Sub write_S0S(ByVal binWriter As BinaryWriter)
                     binWriter.Write(CByte(&HFF))
-                    binWriter.Write(CByte(&HDA))                'Writing of the FFDA marker for scan head with ColorSpaceInfo
+                    binWriter.Write(CByte(JPEG_Marker.SOS))                'Writing of the FFDA marker for scan head with ColorSpaceInfo
                     WriteUShort(binWriter, length)              'Length of scanhead with colorspaceinfo
                     binWriter.Write(nrofcomponents)             'Nr of Components =3, Y, Cb & Cr
 
