@@ -29,9 +29,9 @@ Public Class JPEGMarker
     Get
       Select Case Marker
         Case JPEG_Marker.DATA : Return mv_oData.Count
-        Case Global.RenraRia.Picture.JPEG_Marker.SOI
+        Case JPEG_Marker.SOI
           Return 0
-        Case Global.RenraRia.Picture.JPEG_Marker.EOI
+        Case JPEG_Marker.EOI
           Return 0
       End Select
       Length = mv_oData.Count + 2
@@ -42,9 +42,9 @@ Public Class JPEGMarker
     Get
       Select Case Marker
         Case JPEG_Marker.DATA : Return mv_oData.Count
-        Case Global.RenraRia.Picture.JPEG_Marker.SOI
+        Case JPEG_Marker.SOI
           Return 2
-        Case Global.RenraRia.Picture.JPEG_Marker.EOI
+        Case JPEG_Marker.EOI
           Return 2
       End Select
       Return mv_oData.Count + 4
