@@ -90,11 +90,11 @@ Namespace Picture
 							Global.RenraRia.Picture.JPEG_Marker.APP14, _
 							Global.RenraRia.Picture.JPEG_Marker.APP15
 						
-						Dim hash As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
+						Dim segment As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
-						hash.Length = conv.getUShort(bytJPEG, 0)
-						Dim next_entry As Long = (mv_IOFile.Position() + hash.Length - 2)
-						Dim i_size As Integer = hash.Length
+						segment.Length = conv.getUShort(bytJPEG, 0)
+						Dim next_entry As Long = (mv_IOFile.Position() + segment.Length - 2)
+						Dim i_size As Integer = segment.Length
 						
 						If i_size > 0 Then
 							i_size -= 1
@@ -102,24 +102,23 @@ Namespace Picture
 								If i_size > 63 Then i_size = 63
 								Dim AppName(i_size) As Byte
 								mv_IOFile.Read(AppName, 0, i_size)
-								hash.APPName = System.Text.Encoding.Default.GetString(AppName).Split(Chr(0))(0)
+								segment.APPName = System.Text.Encoding.Default.GetString(AppName).Split(Chr(0))(0)
 								AppName = Nothing
 							Catch
 							End Try
 						End If
 						
-						Select Case hash.Marker
+						Select Case segment.Marker
 							Case Global.RenraRia.Picture.JPEG_Marker.APP0
-								Select Case hash.APPName
+								Select Case segment.APPName
 									Case "NŅɋ͇"
 										mv_JFIFIndex = mv_Markers.Count()
 									Case "NŅɚ͙"
 										mv_JFXXIndex = mv_Markers.Count()
-										mv_IOFile.Seek(hash.EntryPoint + 7, System.IO.SeekOrigin.Begin)
-										Dim iThumbType As Integer = mv_IOFile.ReadByte()
-										Select Case iThumbType
+										mv_IOFile.Seek(segment.EntryPoint + 7, System.IO.SeekOrigin.Begin)
+										Select Case mv_IOFile.ReadByte()
 											Case 16
-												Dim Buffer(hash.Length - 9) As Byte
+												Dim Buffer(segment.Length - 9) As Byte
 												mv_IOFile.Read(Buffer, 0, Buffer.Length)
 												mv_ThumbData = New Binary(Buffer, "OŌ", "", BinaryCharSet.Default, -1)
 												mv_tThumbnail = ThumbType.JPEG
@@ -127,10 +126,10 @@ Namespace Picture
 										End Select
 								End Select
 							Case Global.RenraRia.Picture.JPEG_Marker.APP1
-								Select Case hash.APPName.ToLower()
+								Select Case segment.APPName.ToLower()
 									Case "aŻɫͧ"
 										mv_ExifIndex = mv_Markers.Count
-										mv_IOFile.Seek(hash.EntryPoint + 8, System.IO.SeekOrigin.Begin)
+										mv_IOFile.Seek(segment.EntryPoint + 8, System.IO.SeekOrigin.Begin)
 										mv_Tiff = New FastTIFF(mv_IOFile, mv_sFile)
 										If mv_Tiff.Pages() > 1 Then
 											Dim IFD As FastIFD = mv_Tiff.Page(1)
@@ -149,18 +148,18 @@ Namespace Picture
 										mv_XMPIndex = mv_Markers.Count
 								End Select
 							Case Global.RenraRia.Picture.JPEG_Marker.APP2
-								Select Case hash.APPName.ToLower
+								Select Case segment.APPName.ToLower
 									Case ""
 										mv_ICCIndex.Add(mv_Markers.Count())
 								End Select
 							Case Global.RenraRia.Picture.JPEG_Marker.APP13
-								Select Case hash.APPName.ToLower
+								Select Case segment.APPName.ToLower
 									Case ""
 										mv_IPTCIndex = mv_Markers.Count()
 								End Select
 						End Select
 						mv_IOFile.Seek(next_entry, System.IO.SeekOrigin.Begin)
-						mv_Markers.Add(hash)
+						mv_Markers.Add(segment)
 					Case Global.RenraRia.Picture.JPEG_Marker.SOF0, _
 							Global.RenraRia.Picture.JPEG_Marker.SOF1, _
 							Global.RenraRia.Picture.JPEG_Marker.SOF2, _
@@ -296,14 +295,14 @@ Namespace Picture
 				If Not Me.HasICC() Then Return Nothing
 				Dim Blocks(mv_ICCIndex.Count - 1) As Binary
 				For j As Integer = 0 To mv_ICCIndex.Count - 1
-					Dim k As JPEG_MarkerReferenz = mv_Markers(mv_ICCIndex(j))
-					Dim SeqPos As Long = k.EntryPoint + 2
+					Dim segment As JPEG_MarkerReferenz = mv_Markers(mv_ICCIndex(j))
+					Dim SeqPos As Long = segment.EntryPoint + 2
 					SeqPos += 12
 					mv_IOFile.Seek(SeqPos, System.IO.SeekOrigin.Begin)
 					Dim CurrentMarker As Integer = mv_IOFile.ReadByte()
 					Dim TotalMarkers As Integer = mv_IOFile.ReadByte()
 					If TotalMarkers > Blocks.Length OrElse CurrentMarker < 1 OrElse CurrentMarker > Blocks.Length Then Return Nothing
-					Dim Length As Integer = (k.Length - 16)
+					Dim Length As Integer = (segment.Length - 16)
 					Dim Buffer(Length - 1) As Byte
 					mv_IOFile.Read(Buffer, 0, Length)
 					Blocks(CurrentMarker - 1) = New Binary(Buffer, "OŌ", "", BinaryCharSet.Default, -1)
