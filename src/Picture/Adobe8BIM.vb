@@ -57,11 +57,9 @@ Namespace Picture
         Return Right("000" & Hex(mv_TagNr), 4)
       End Get
       Set(ByVal Value As String)
-        Dim i As Integer = Len(Value)
-        Select Case i
+        Select Case Len(Value)
           Case 4
-            Dim str As String = "&H" & Value
-            If IsNumeric(str) Then
+            If IsNumeric("&H" & Value) Then
               mv_Major = CByte("&H" & Value.Substring(0, 2))
               mv_Minor = CByte("&H" & Value.Substring(2, 2))
               mv_TagNr = (CInt(mv_Major) << 8) + mv_Minor
@@ -100,14 +98,12 @@ Namespace Picture
 
     Public Function Length() As Integer
       Dim i As Integer
-      Dim ii As Integer
       '   4Bytes +2Bytes +1Byte +Name Length, padded to 2 Bytes
       i = 4 + 2 + 1 + Name.Length
       If (i And 1) = 1 Then i = i + 1
       '   +4 Bytes +Data.Count
       i = i + 4 + Me.Data.Count
-      ii = i And 1
-      If ii = 1 Then Return i + 1 Else Return i
+      If (i And 1) = 1 Then Return i + 1 Else Return i
     End Function
     Public Function Data8BIM() As Binary
       Dim bin As New Binary(Nothing, "Motorola", "", BinaryCharSet.Default, -1)
@@ -122,9 +118,8 @@ Namespace Picture
       bin.setByte(6, CByte(NameLength))
       'Name, Package to 2 Bytes
       bin.setString(7, Left$(Name, NameLength), -1)
-      Dim ii As Integer = NameLength And 1
       Dim i As Integer
-      Select Case ii
+      Select Case NameLength And 1
         Case 1 : i = 7 + NameLength
         Case Else : i = 8 + NameLength
       End Select
