@@ -45,14 +45,14 @@ Public Class App0
               ThumbWidth = Data.getByte(6)
               ThumbHeight = Data.getByte(7)
               ThumbData = Data.getSubBinary(8)
-              Dim length As Integer = 256 * 3 + CUShort(ThumbWidth * ThumbHeight)
+              Dim length As Integer = 256 * 3 + ThumbWidth * ThumbHeight
               If ThumbData.Count = length Then Exit Sub
               ThumbData.Resize(length - 1)
             Case 19 '0x13 Thumbnail coded using 3 bytes/pixel (24-bit direct colour)
               ThumbWidth = Data.getByte(6)
               ThumbHeight = Data.getByte(7)
               ThumbData = Data.getSubBinary(8)
-              Dim length As Integer = CUShort(ThumbWidth * ThumbHeight) * 3
+              Dim length As Integer = ThumbWidth * ThumbHeight * 3
               If ThumbData.Count = length Then Exit Sub
               ThumbData.Resize(length - 1)
           End Select
@@ -105,10 +105,10 @@ Public Class App0
 
   Public Function Length() As Integer
     Select Case ExtensionCode
-      Case Is = 0 : Return 14 + CUShort(ThumbWidth * ThumbHeight) * 3
+      Case Is = 0 : Return 14 + ThumbWidth * ThumbHeight * 3
       Case Is = 16 : Return 6 + ThumbData.Count
       Case Is = 17 ' Das ist noch unsicher, da mir kein Bild vorliegt!
-        Return 8 + 256 * 3 + CUShort(ThumbWidth * ThumbHeight)
+        Return 8 + 256 * 3 + ThumbWidth * ThumbHeight
       Case Is = 19 ' Das ist noch unsicher, da mir kein Bild vorliegt!
         Return 8 + 3 * ThumbWidth * ThumbHeight
     End Select
