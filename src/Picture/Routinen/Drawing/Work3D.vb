@@ -433,10 +433,10 @@ Public Class Work3D
             Case outputAspectRatio
                 sourceBounds = New Rectangle(0, 0, leftImage.Width, leftImage.Height)
             Case Is > outputAspectRatio
-                Dim sourceWidth_Conv As Integer = CInt((outputAspectRatio * CType(leftImage.Height, Double)))
+                Dim sourceWidth_Conv As Integer = CInt((outputAspectRatio * leftImage.Height))
                 sourceBounds = New Rectangle(((leftImage.Width - sourceWidth_Conv) \ 2), 0, sourceWidth_Conv, leftImage.Height)
             Case Is < outputAspectRatio
-                Dim sourceHeight_Conv As Integer = CInt((CType(leftImage.Width, Double) / outputAspectRatio))
+                Dim sourceHeight_Conv As Integer = CInt((leftImage.Width / outputAspectRatio))
                 sourceBounds = New Rectangle(0, ((leftImage.Height - sourceHeight_Conv) \ 2), leftImage.Width, sourceHeight_Conv)
         End Select
 
