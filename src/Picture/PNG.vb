@@ -115,8 +115,8 @@ Namespace Picture
       Dim X As Integer = ChunkName.Length
       Do While X <> 0
         Dim Result As List(Of Chunk)
-        Dim aCmp As New ChunkNameFilter(ChunkName)
-        Result = Me._Chunks.FindAll(AddressOf aCmp.Compare)
+        Dim filter As New ChunkNameFilter(ChunkName)
+        Result = Me._Chunks.FindAll(AddressOf filter.Compare)
         If ReturnTyp Is GetType(String()) Then
           Dim Names() As String
           ReDim Names(Result.Count - 1)
