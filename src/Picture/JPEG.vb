@@ -63,9 +63,9 @@ Namespace Picture
 							Using parameter As New EncoderParameter(Encoder.Quality, jpegQuality)
 								parameters.Param(0) = parameter
 								picture.Save(stream, codec, parameters)
-								buffer = New Binary(stream.ToArray, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+								buffer = New Binary(stream.ToArray, cBigEndian, "", BinaryCharSet.Default, -1)
 								stream.Close()
-								cs(buffer)
+								Parse(buffer)
 							End Using
 						End Using
 					End Using
@@ -95,7 +95,7 @@ Namespace Picture
 		''' </summary>
 		''' <remarks></remarks>
 		Public Sub New(ByVal source As Binary)
-			cs(source)
+			Parse(source)
 		End Sub
 
 		Private Class NameFinder
@@ -204,10 +204,10 @@ Namespace Picture
 			Return True
 		End Function
 
-		Private Sub ReadExifMarker(ByVal exifMarker As Object)
+		Private Sub ReadExifMarker(ByVal exifMarker As JPEGMarker)
 			Dim buffer As Binary
 
-			buffer = CType(exifMarker, JPEGMarker).Data.getSubBinary(6, -1, cExifEXIF, Nothing)
+			buffer = exifMarker.Data.getSubBinary(6, -1, cExifEXIF, Nothing)
 			mv_Tiff = New Tiff(buffer, 42, cExifEXIF, True, Nothing, Nothing, Nothing)
 			If mv_Tiff.Error.Count() > 0 Then
 				[Error].Add(mv_Tiff.Error)
@@ -418,7 +418,7 @@ Namespace Picture
 
 		Public Function CommentAdd(ByVal comment As String) As Boolean
 			Dim segment As JPEGMarker
-			Dim buffer As New Binary(comment, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+			Dim buffer As New Binary(comment, cBigEndian, "", BinaryCharSet.Default, -1)
 
 			segment = New JPEGMarker(JPEG_Marker.COM, buffer)
 			MarkerAdd(segment)
@@ -431,7 +431,7 @@ Namespace Picture
 			Dim mpfOffset As Integer
 			Dim i, length, markerLength As Integer
 			Dim bytes() As Byte
-			Dim result As New Binary(Nothing, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+			Dim result As New Binary(Nothing, cBigEndian, "", BinaryCharSet.Default, -1)
 			Dim source As String = ""
 
 			length = 0
@@ -863,7 +863,7 @@ Namespace Picture
 			parameters.Dispose()
 			parameter.Dispose()
 			If thumbnail IsNot Nothing Then ThumbnailWrite(thumbnail, ThumbnailExists())
-			rotated = New JPEG(New Binary(target.ToArray, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1))
+			rotated = New JPEG(New Binary(target.ToArray, cBigEndian, "", BinaryCharSet.Default, -1))
 			source.Close() : source.Dispose()
 			target.Close() : target.Dispose()
 
@@ -1146,7 +1146,7 @@ Namespace Picture
 					ifd.TagAdd(ExifTag.MPFType, typeCode, TIFF_IFDType.LONG)
 			End Select
 
-			_MPOMarker = New JPEGMarker(JPEG_Marker.APP2, New Binary(cMPOID, cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1))
+			_MPOMarker = New JPEGMarker(JPEG_Marker.APP2, New Binary(cMPOID, cBigEndian, "", BinaryCharSet.Default, -1))
 			MarkerAdd(_MPOMarker)
 
 			Return True
@@ -1288,14 +1288,14 @@ Namespace Picture
 				End If
 
 				If _StimMarker Is Nothing Then
-					segment = New JPEGMarker(JPEG_Marker.APP3, New Binary("StiM" & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
+					segment = New JPEGMarker(JPEG_Marker.APP3, New Binary(cSsiEXIF & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
 					MarkerAdd(segment)
 					_StimMarker = segment
 				End If
 
 				With _StimMarker.Data
 					.Resize(value.DataLength() + 6)
-					.setString(0, "StiM" & Strings.StrDup(2, vbNullChar), -1)
+					.setString(0, cSsiEXIF & Strings.StrDup(2, vbNullChar), -1)
 					.setByteArray(6, value.Data().toArray(), -1)
 				End With
 
@@ -1312,10 +1312,10 @@ Namespace Picture
 
 			If _StimMarker IsNot Nothing Then MarkerDelete(_StimMarker)
 
-			_StimMarker = New JPEGMarker(JPEG_Marker.APP3, New Binary("StiM" & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
+			_StimMarker = New JPEGMarker(JPEG_Marker.APP3, New Binary(cSsiEXIF & Strings.StrDup(2, vbNullChar), Nothing, "", BinaryCharSet.Default, -1))
 			MarkerAdd(_StimMarker)
 
-			CreateStimStructure = New Tiff(cNewMotorolaTiff, 42, "StiM")
+			CreateStimStructure = New Tiff(cNewMotorolaTiff, 42, cSsiEXIF)
 			CreateStimStructure.IsMakerNotes = True
 
 			With CreateStimStructure.Page(0)
@@ -1456,10 +1456,10 @@ Namespace Picture
 								ReDim parts(partCount - 1)
 								totalSize = buffer.getInteger(14)
 							End If
-							buffer.ByteOrder = cTypeUNSIGNED_INTEL
+							buffer.ByteOrder = cBigEndian
 							partIndex = buffer.getByte(12)
 							If partIndex < 1 OrElse partIndex > parts.Length Then Continue For
-							parts(partIndex - 1) = New Binary(buffer.getByteArray(14, -1), cTypeUNSIGNED_INTEL, partIndex.ToString(), BinaryCharSet.Default, -1)
+							parts(partIndex - 1) = New Binary(buffer.getByteArray(14, -1), cBigEndian, partIndex.ToString(), BinaryCharSet.Default, -1)
 						End If
 						buffer = Nothing
 					Next
@@ -1473,7 +1473,7 @@ Namespace Picture
 						End If
 					Next
 
-					result = New Binary(parts(0).getByteArray(-1, -1), cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+					result = New Binary(parts(0).getByteArray(-1, -1), cBigEndian, "", BinaryCharSet.Default, -1)
 					parts(0) = Nothing
 					For i As Integer = 1 To parts.GetUpperBound(0)
 						bytes = parts(i).getByteArray(0, -1)
@@ -1513,7 +1513,7 @@ Namespace Picture
 				For part As Integer = 0 To chunkCount - 1
 					If offset + size > value.Count Then size = value.Count - offset
 					newMarker = New JPEGMarker With {.Marker = JPEG_Marker.APP2}
-					buffer = New Binary("" & Chr(part + 1) & Chr(chunkCount), cTypeUNSIGNED_INTEL, part.ToString(), BinaryCharSet.Default, -1)
+					buffer = New Binary("" & Chr(part + 1) & Chr(chunkCount), cBigEndian, part.ToString(), BinaryCharSet.Default, -1)
 					buffer.Resize(size + 14)
 					buffer.setByteArray(14, value.getByteArray(offset, size), size)
 					offset += size
@@ -1549,7 +1549,7 @@ Namespace Picture
 						If value Is Nothing OrElse value.Count = 0 Then
 							segment.TagDelete(cAdobeID)
 						Else
-							value.ByteOrder = cTypeUNSIGNED_INTEL
+							value.ByteOrder = cBigEndian
 							segment(cAdobeID).Data = value
 							segment.Dirty = True
 						End If
@@ -1558,7 +1558,7 @@ Namespace Picture
 					End If
 					App13Write(segment)
 				ElseIf value IsNot Nothing AndAlso value.Count > 0 Then
-					value.ByteOrder = cTypeUNSIGNED_INTEL
+					value.ByteOrder = cBigEndian
 					segment = New App13()
 					segment.TagAdd(cAdobeID).Data = value
 					segment.Dirty = True
@@ -1825,7 +1825,7 @@ Namespace Picture
 						If ifd IsNot Nothing Then
 							tag = ifd.Tag(ExifTag.InterOperabilityIndex)
 							If tag IsNot Nothing AndAlso CStr(tag.Value) = "" Then
-								ICCData = New Binary(ICCProfile.AdobeRGB.Clone(), cTypeUNSIGNED_INTEL, "", BinaryCharSet.Default, -1)
+								ICCData = New Binary(ICCProfile.AdobeRGB.Clone(), cBigEndian, "", BinaryCharSet.Default, -1)
 								useIcc = True
 							End If
 						End If
@@ -2001,11 +2001,11 @@ Namespace Picture
 				segment = App0Read()
 				If segment IsNot Nothing Then
 					Select Case segment.Units
-						Case 0
+						Case App0_DensityUnits.Neu1
 							result.Unit = DPIUnit.Unit
-						Case 1
+						Case App0_DensityUnits.DPI
 							result.Unit = DPIUnit.DPI
-						Case 2
+						Case App0_DensityUnits.DPCM
 							result.Unit = DPIUnit.DPCM
 						Case Else
 							result.Unit = DPIUnit.Unknown
@@ -2028,11 +2028,11 @@ Namespace Picture
 				If segment Is Nothing Then segment = New App0(Nothing)
 				Select Case value.Unit
 					Case DPIUnit.DPI
-						segment.Units = 1
+						segment.Units = App0_DensityUnits.DPI
 					Case DPIUnit.DPCM
-						segment.Units = 2
+						segment.Units = App0_DensityUnits.DPCM
 					Case Else
-						segment.Units = 0
+						segment.Units = App0_DensityUnits.Neu1
 				End Select
 				segment.XResolution = CUShort(value.XResolution.ToDouble())
 				segment.YResolution = CUShort(value.YResolution.ToDouble())
