@@ -345,14 +345,14 @@ tryArg:
         Using objBild As New RenraRia.Picture.Picture(Bild, False)
           Select Case objBild.ImageType
             Case RenraRia.Picture.Type.IOError
-              oDebug.Add(3, ErrText(3), S, Bild)
+              oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
               Exit Sub
             Case RenraRia.Picture.Type.Nothing
-              oDebug.Add(1, ErrText(1), S, Bild)
+              oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
               Exit Sub
           End Select
           If objBild.IsReadOnly = True Then
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
             Exit Sub
           End If
           If objBild.HasExif(False) = True Then
@@ -367,19 +367,19 @@ tryArg:
             Try
               My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
             Catch ex As Exception
-              oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+              oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
             End Try
             If objBild.Save("") = True Then
               Try
                 My.Computer.FileSystem.DeleteFile(strTemp)
               Catch ex As Exception
-                oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+                oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
               End Try
             Else
               Try
                 My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
               Catch ex As Exception
-                oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+                oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
               End Try
             End If
           End If
@@ -432,7 +432,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
 
         bin = obj.Data()
@@ -441,13 +441,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -483,7 +483,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
 
         bin = obj.Data()
@@ -491,13 +491,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -510,17 +510,17 @@ tryArg:
       Using obj As New RenraRia.Picture.Picture(Bild, False)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
             Exit Sub
         End Select
         ExportMETAErfassung(obj.ExifObject)
-        If obj.ExportExifToFile = False Then oDebug.Add(4, ErrText(4), S, Bild)
+        If obj.ExportExifToFile = False Then oDebug.Add(ErrCode.ExportBinFailure, ErrText(ErrCode.ExportBinFailure), S, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
     End If
   End Sub
   '-------------------------------
@@ -531,16 +531,16 @@ tryArg:
         ExportMETAErfassung(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
             Exit Sub
         End Select
-        If obj.ExportTHM() = False Then oDebug.Add(5, ErrText(5), S, Bild)
+        If obj.ExportTHM() = False Then oDebug.Add(ErrCode.ExportTHMFailure, ErrText(ErrCode.ExportTHMFailure), S, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
     End If
   End Sub
   Private Sub ExportMeta(ByVal Bild As String)
@@ -550,16 +550,16 @@ tryArg:
         ExportMETAErfassung(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
             Exit Sub
         End Select
-        If obj.ExportMetaToFile = False Then oDebug.Add(6, ErrText(6), S, Bild)
+        If obj.ExportMetaToFile = False Then oDebug.Add(ErrCode.ExportMetaFailure, ErrText(ErrCode.ExportMetaFailure), S, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
     End If
   End Sub
   Private Sub ExportMETAErfassung(ByVal obj As RenraRia.Picture.Tiff)
@@ -785,7 +785,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
         bin = obj.Data()
 
@@ -793,13 +793,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -820,7 +820,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
         bin = obj.Data()
 
@@ -828,13 +828,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -850,7 +850,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
         obj.IDNumber = 42
         bin = obj.Data()
@@ -860,13 +860,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -913,7 +913,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
         bin = obj.Data()
 
@@ -921,13 +921,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
@@ -966,7 +966,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
         End Try
         bin = obj.Data()
 
@@ -974,13 +974,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
           End Try
         End If
         bin = Nothing
