@@ -339,20 +339,20 @@ tryArg:
   'en:Delete MakerNotes from EXIF
   ''-------------------------------
   Private Sub DeleteMakerNotes(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ŷɪͬ", ".tif", "*Ůɲͮ", "*ũɲͲ", ".jpeg"
         Using objBild As New RenraRia.Picture.Picture(Bild, False)
           Select Case objBild.ImageType
             Case RenraRia.Picture.Type.IOError
-              oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
+              oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
               Exit Sub
             Case RenraRia.Picture.Type.Nothing
-              oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
+              oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
               Exit Sub
           End Select
           If objBild.IsReadOnly = True Then
-            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
           End If
           If objBild.HasExif(False) = True Then
@@ -367,19 +367,19 @@ tryArg:
             Try
               My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
             Catch ex As Exception
-              oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+              oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
             End Try
             If objBild.Save("") = True Then
               Try
                 My.Computer.FileSystem.DeleteFile(strTemp)
               Catch ex As Exception
-                oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+                oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
               End Try
             Else
               Try
                 My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
               Catch ex As Exception
-                oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+                oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
               End Try
             End If
           End If
@@ -387,7 +387,7 @@ tryArg:
     End Select
   End Sub
   Private Sub DeleteES(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ũɲͲ", "*Ůɲͮ", ".jpeg"
         Dim bin As Binary
@@ -432,7 +432,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
 
         bin = obj.Data()
@@ -441,13 +441,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -483,7 +483,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
 
         bin = obj.Data()
@@ -491,13 +491,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -505,61 +505,61 @@ tryArg:
     End Select
   End Sub
   Private Sub ExportBin(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) = True Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
         ExportMETAErfassung(obj.ExifObject)
-        If obj.ExportExifToFile = False Then oDebug.Add(ErrCode.ExportBinFailure, ErrText(ErrCode.ExportBinFailure), S, Bild)
+        If obj.ExportExifToFile = False Then oDebug.Add(ErrCode.ExportBinFailure, ErrText(ErrCode.ExportBinFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
   '-------------------------------
   Private Sub ExportTHM(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
         ExportMETAErfassung(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        If obj.ExportTHM() = False Then oDebug.Add(ErrCode.ExportTHMFailure, ErrText(ErrCode.ExportTHMFailure), S, Bild)
+        If obj.ExportTHM() = False Then oDebug.Add(ErrCode.ExportTHMFailure, ErrText(ErrCode.ExportTHMFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
   Private Sub ExportMeta(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) = True Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
         ExportMETAErfassung(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        If obj.ExportMetaToFile = False Then oDebug.Add(ErrCode.ExportMetaFailure, ErrText(ErrCode.ExportMetaFailure), S, Bild)
+        If obj.ExportMetaToFile = False Then oDebug.Add(ErrCode.ExportMetaFailure, ErrText(ErrCode.ExportMetaFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
   Private Sub ExportMETAErfassung(ByVal obj As RenraRia.Picture.Tiff)
@@ -729,7 +729,7 @@ tryArg:
   End Function
   '-------------------------------
   Private Sub BildDatenExtrahieren(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", ".jpeg", "*ũɲͲ", "nŲɮ"
         Dim bin As Binary
@@ -785,7 +785,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -793,13 +793,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -820,7 +820,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -828,13 +828,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -850,7 +850,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         obj.IDNumber = 42
         bin = obj.Data()
@@ -860,13 +860,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -874,7 +874,7 @@ tryArg:
     End Select
   End Sub
   Private Sub ImportMeta(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Dim Datei, ext As String
     ext = IO.Path.GetExtension(Bild)
     Datei = Left(Bild, Bild.Length - ext.Length)
@@ -913,7 +913,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -921,13 +921,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -966,7 +966,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -974,13 +974,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
