@@ -175,7 +175,7 @@ tryArg:
           Case pAction.ExportBin
             ExportBin(aFiles(lCount))
           Case pAction.Repair, pAction.Rotate
-            BildDatenExtrahieren(aFiles(lCount))
+            Repair(aFiles(lCount))
           Case pAction.ExportTHM
             Rem de:EXIF-Vorschaubild extrahieren
             Rem en:Export EXIF thumbnail
@@ -189,7 +189,7 @@ tryArg:
             Rem de:EXIF-Daten aus Bilddatei löschen
             Rem en:Delete EXIF metadata from picture files
             '--------------------
-            DeleteES(aFiles(lCount))
+            DeleteMeta(aFiles(lCount))
           Case pAction.DeleteMakerNotes
             Rem de:MakerNotes aus dem EXIF-Header löschen
             Rem en:Delete MakerNotes from EXIF
@@ -204,7 +204,7 @@ tryArg:
         _Fortschritt.staPosition.Text = (lCount - lStart + 1).ToString() + "; " + CStr(_Fortschritt.ProgressBar.Maximum) + ")" + Math.Round((lCount - lStart + 1) / _Fortschritt.ProgressBar.Maximum * 100, 0).ToString + "% ("
         _Fortschritt.staTime.Text = Math.Round(dEnd - dStart, 4).ToString + " Sec."
         _Fortschritt.Status.Refresh()
-        FehlerMerden()
+        FehlerMelden()
         'de:Kann ein Verzeichnis sein.
         'en:Might be a directory
         '---------------------
@@ -246,7 +246,7 @@ tryArg:
             Case pAction.ExportBin
               ExportBin(strName)
             Case pAction.Repair, pAction.Rotate
-              BildDatenExtrahieren(strName)
+              Repair(strName)
             Case pAction.ExportTHM
               Rem de:EXIF-Vorschaubild extrahieren
               Rem en:Export EXIF thumbnail
@@ -260,7 +260,7 @@ tryArg:
               Rem de:EXIF-Daten aus Bilddatei löschen
               Rem en:Delete EXIF metadata from picture files
               '--------------------
-              DeleteES(strName)
+              DeleteMeta(strName)
             Case pAction.DeleteMakerNotes
               Rem de:MakerNotes aus dem EXIF-Header löschen
               Rem en:Delete MakerNotes from EXIF
@@ -275,7 +275,7 @@ tryArg:
           _Fortschritt.staPosition.Text = lIndex.ToString() + "; " + CStr(_Fortschritt.ProgressBar.Maximum) + ")" + Math.Round(lIndex / _Fortschritt.ProgressBar.Maximum * 100, 0).ToString + "% ("
           _Fortschritt.staTime.Text = Math.Round(dEnd - dStart, 4).ToString + " Sec."
           _Fortschritt.Status.Update()
-          FehlerMerden()
+          FehlerMelden()
         Next
         lStart = -1
         _Fortschritt.ProgressBar.Value = 0
@@ -304,7 +304,7 @@ tryArg:
   'de:Die <Error>-Structure abarbeiten/auswerten/anzeigen
   'en:Work off/out/out the <Error>-Structure 
   '-----------------------------------------
-  Private Sub FehlerMerden()
+  Private Sub FehlerMelden()
     Dim lCount As Integer
     If oDebug.Count() > 0 Then
       If oDebug.Count() > 0 Then
@@ -386,7 +386,7 @@ tryArg:
         End Using
     End Select
   End Sub
-  Private Sub DeleteES(ByVal Bild As String)
+  Private Sub DeleteMeta(ByVal Bild As String)
     Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ũɲͲ", "*Ůɲͮ", ".jpeg"
@@ -516,7 +516,7 @@ tryArg:
             oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        ExportMETAErfassung(obj.ExifObject)
+        NormalizeGPS(obj.ExifObject)
         If obj.ExportExifToFile = False Then oDebug.Add(ErrCode.ExportBinFailure, ErrText(ErrCode.ExportBinFailure), sCreator, Bild)
       End Using
     Else
@@ -528,7 +528,7 @@ tryArg:
     Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
-        ExportMETAErfassung(obj.ExifObject)
+        NormalizeGPS(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
             oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
@@ -547,7 +547,7 @@ tryArg:
     Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) = True Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
-        ExportMETAErfassung(obj.ExifObject)
+        NormalizeGPS(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
             oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
@@ -562,14 +562,14 @@ tryArg:
       oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
-  Private Sub ExportMETAErfassung(ByVal obj As RenraRia.Picture.Tiff)
+  Private Sub NormalizeGPS(ByVal obj As RenraRia.Picture.Tiff)
     If obj Is Nothing Then Exit Sub
     Dim dir As RenraRia.Picture.IFD = obj.GetIFDByDef(RenraRia.Picture.IFDPos.GPSIFD)
     If dir Is Nothing Then Exit Sub
     Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(RenraRia.Picture.ExifTag.InterOperabilityVersion)
     Dim lng As Double
     Try
-      lng = _TagRational(tmp)
+      lng = TagToDegrees(tmp)
       If lng > 360 Then
         Dim big As Long = Math.Truncate(lng)
         Dim small As Long = big Mod 360
@@ -579,14 +579,14 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(RenraRia.Picture.ExifTag.InterOperabilityVersion, _ParamRational(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(RenraRia.Picture.ExifTag.InterOperabilityVersion, DegreesToRationals(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
       dir.TagAdd(tmp)
     Catch
       dir.TagDelete(RenraRia.Picture.ExifTag.InterOperabilityVersion)
     End Try
     tmp = dir.Tag(CType(4, RenraRia.Picture.ExifTag))
     Try
-      lng = _TagRational(tmp)
+      lng = TagToDegrees(tmp)
       If lng > 360 Then
         Dim big As Long = Math.Truncate(lng)
         Dim small As Long = big Mod 360
@@ -596,13 +596,13 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(CType(4, RenraRia.Picture.ExifTag), _ParamRational(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(CType(4, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
       dir.TagAdd(tmp)
     Catch
       dir.TagDelete(CType(4, RenraRia.Picture.ExifTag))
     End Try
   End Sub
-  Private Function _TagRational(ByVal tmp As RenraRia.Picture.IFDTag) As Double
+  Private Function TagToDegrees(ByVal tmp As RenraRia.Picture.IFDTag) As Double
     Dim lng As Double = 0
     Dim mult As Integer = 1
     Dim x As Integer
@@ -714,7 +714,7 @@ tryArg:
     End If
     Return lng
   End Function
-  Private Function _ParamRational(ByVal lng As Double) As RenraRia.Types.Bruch_UINT()
+  Private Function DegreesToRationals(ByVal lng As Double) As RenraRia.Types.Bruch_UINT()
     Dim val(2) As RenraRia.Types.Bruch_UINT
     Dim x As Integer
     For x = 0 To 1
@@ -728,7 +728,7 @@ tryArg:
     Return val
   End Function
   '-------------------------------
-  Private Sub BildDatenExtrahieren(ByVal Bild As String)
+  Private Sub Repair(ByVal Bild As String)
     Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", ".jpeg", "*ũɲͲ", "nŲɮ"
@@ -739,7 +739,7 @@ tryArg:
         If obj.Init = False Then Exit Sub
 
         bin = Nothing
-        ExportMETAErfassung(obj.ExifObject())
+        NormalizeGPS(obj.ExifObject())
         Dim oApp13 As RenraRia.Picture.App13 = obj.App13Read()
 
         If TypeOf (oApp13) Is RenraRia.Picture.App13 Then
@@ -811,7 +811,7 @@ tryArg:
         Dim obj As New RenraRia.Picture.Tiff(bin, 42, "PŪɤͧ", True, Nothing, Nothing, Nothing)
         If obj.Init = False Then Exit Sub
         bin = Nothing
-        ExportMETAErfassung(obj)
+        NormalizeGPS(obj)
         Select Case gAction
           Case pAction.Rotate
             obj.ExifRotate()
@@ -905,7 +905,7 @@ tryArg:
           If bin.ReadFile(Datei + ".exif", -1) = True Then
             obj.ExifDelete()
             obj.ExifImport(New RenraRia.Picture.Tiff(bin.getSubBinary(6, -1, "AŻɫͧ", Nothing), 42, "AŻɫͧ", True, Nothing, Nothing, Nothing))
-            ExportMETAErfassung(obj.ExifObject())
+            NormalizeGPS(obj.ExifObject())
           End If
           bin = Nothing
         End If
@@ -958,7 +958,7 @@ tryArg:
           If bin.ReadFile(Datei + ".exif", -1) = True Then
             obj.ExifDelete()
             obj.ExifImport(New RenraRia.Picture.Tiff(bin.getSubBinary(6, -1, "AŻɫͧ", Nothing), 42, "AŻɫͧ", True, Nothing, Nothing, Nothing), 42, "PŪɤͧ", True)
-            ExportMETAErfassung(obj.ExifObject())
+            NormalizeGPS(obj.ExifObject())
           End If
           bin = Nothing
         End If

@@ -79,7 +79,7 @@ Public Class ActionTests
         For Each marker In {JPEG_Marker.APP1, JPEG_Marker.APP2, JPEG_Marker.APP13, JPEG_Marker.APP14, JPEG_Marker.COM}
             Assert.False(jpeg.MarkerExists(marker))
         Next
-        ' JFIF APP0s only: App0Read's JFIF test is emptied, so DeleteES and Data each add one beside the file's own
+        ' JFIF APP0s only: App0Read's JFIF test is emptied, so DeleteMeta and Data each add one beside the file's own
         Assert.All(jpeg.Markers(JPEG_Marker.APP0), Sub(m) Assert.Equal("JFIF", m.Data.getASCIIZ(0, 0)))
         Dim page As IFD = New Tiff(New Binary(IO.File.ReadAllBytes(tif), "II")).Page(0)
         Assert.False(page.TagExists(ExifTag.Artist) Or page.TagExists(ExifTag.Copyright))
