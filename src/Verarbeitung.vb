@@ -411,7 +411,7 @@ tryArg:
         End If
 
         obj.MergeDHTDQT()
-        obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, CType(0, RenraRia.Picture.JPEG_Marker), -1)
+        obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, RenraRia.Picture.JPEG_Marker.DATA, -1)
         obj.ExifDelete()
         obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP1, RenraRia.Picture.JPEG_Marker.APP1, -1)
         Dim oApp2() As RenraRia.Picture.JPEGMarker = obj.Markers(RenraRia.Picture.JPEG_Marker.APP2)
@@ -566,7 +566,7 @@ tryArg:
     If obj Is Nothing Then Exit Sub
     Dim dir As RenraRia.Picture.IFD = obj.GetIFDByDef(RenraRia.Picture.IFDPos.GPSIFD)
     If dir Is Nothing Then Exit Sub
-    Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(RenraRia.Picture.ExifTag.InterOperabilityVersion)
+    Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
     Dim lng As Double
     Try
       lng = TagToDegrees(tmp)
@@ -579,12 +579,12 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(RenraRia.Picture.ExifTag.InterOperabilityVersion, DegreesToRationals(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
       dir.TagAdd(tmp)
     Catch
-      dir.TagDelete(RenraRia.Picture.ExifTag.InterOperabilityVersion)
+      dir.TagDelete(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
     End Try
-    tmp = dir.Tag(CType(4, RenraRia.Picture.ExifTag))
+    tmp = dir.Tag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     Try
       lng = TagToDegrees(tmp)
       If lng > 360 Then
@@ -596,10 +596,10 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(CType(4, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
       dir.TagAdd(tmp)
     Catch
-      dir.TagDelete(CType(4, RenraRia.Picture.ExifTag))
+      dir.TagDelete(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     End Try
   End Sub
   Private Function TagToDegrees(ByVal tmp As RenraRia.Picture.IFDTag) As Double
@@ -770,9 +770,9 @@ tryArg:
             obj.App0Write(oApp0)
           End If
         End If
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP12) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP12, CType(0, RenraRia.Picture.JPEG_Marker), -1)
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP14) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP14, CType(0, RenraRia.Picture.JPEG_Marker), -1)
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.COM) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, CType(0, RenraRia.Picture.JPEG_Marker), -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP12) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP12, RenraRia.Picture.JPEG_Marker.DATA, -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP14) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP14, RenraRia.Picture.JPEG_Marker.DATA, -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.COM) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, RenraRia.Picture.JPEG_Marker.DATA, -1)
         If obj.Markers(RenraRia.Picture.JPEG_Marker.DHT).Length > 1 Then obj.MergeDHTDQT()
         If obj.Markers(RenraRia.Picture.JPEG_Marker.DQT).Length > 1 Then obj.MergeDHTDQT()
         If obj.HasIPTC And bExif = False Then obj.Dirty = True
