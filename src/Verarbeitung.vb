@@ -51,7 +51,7 @@ Module Verarbeitung
     Dim lClip As Integer
     Dim dStart As Double
     Dim dEnd As Double
-    Dim strings As String
+    Dim strClip As String
     If aFiles.Length <> 0 Then GoTo Start
     MsgBox("" & Chr(160) & "" & Chr(160) & "" & Chr(160) & "", vbInformation, _Fortschritt.Text + Chr(160) + "! " + Application.ProductVersion + Chr(160) + Chr(169) + " 2009 " + Now.Year.ToString + " Jan Beispiel")
     Fortschritt.Close()
@@ -119,9 +119,9 @@ tryArg:
             _Fortschritt.Text += " - EXIF-Orientation, Drehungen durchführen"
           Case "-clip"
             '-clip
-            strings = My.Computer.Clipboard.GetText
-            If strings.Length > 0 Then
-              aFiles = Split(strings, Chr(160))
+            strClip = My.Computer.Clipboard.GetText
+            If strClip.Length > 0 Then
+              aFiles = Split(strClip, Chr(160))
               GoTo tryArg
             Else
               With My.Computer.Clipboard.GetFileDropList
@@ -211,8 +211,8 @@ tryArg:
       ElseIf My.Computer.FileSystem.DirectoryExists(aFiles(lCount)) Then
         Dim strName As String
         Dim lIndex As Integer = 0
-        Dim oDir As ReadOnlyCollection(Of String)
-        oDir = My.Computer.FileSystem.GetFiles(aFiles(lCount), FileIO.SearchOption.SearchTopLevelOnly, "*.jpg",
+        Dim oFiles As ReadOnlyCollection(Of String)
+        oFiles = My.Computer.FileSystem.GetFiles(aFiles(lCount), FileIO.SearchOption.SearchTopLevelOnly, "*.jpg",
                                                                "*.jpe",
                                                                "*.jpeg",
                                                                "*.png",
@@ -231,10 +231,10 @@ tryArg:
                                                                         "*.bmp")
         If bStatus Then
           lStart = 0
-          _Fortschritt.ProgressBar.Maximum = oDir.Count
+          _Fortschritt.ProgressBar.Maximum = oFiles.Count
           _Fortschritt.ProgressBar.Value = 0
         End If
-        For Each strName In oDir
+        For Each strName In oFiles
           lIndex += 1
           Application.DoEvents()
           _Fortschritt.txtStatus.AppendText(My.Computer.FileSystem.GetName(strName))
@@ -326,12 +326,12 @@ tryArg:
   End Sub
   Private Function commandfiles() As String()
     Dim command() As String
-    Dim start As ReadOnlyCollection(Of String)
-    start = My.Application.CommandLineArgs
-    ReDim command(start.Count - 1)
+    Dim args As ReadOnlyCollection(Of String)
+    args = My.Application.CommandLineArgs
+    ReDim command(args.Count - 1)
     Dim count As Integer
-    For count = 0 To start.Count - 1
-      command(count) = start.Item(count)
+    For count = 0 To args.Count - 1
+      command(count) = args.Item(count)
     Next
     Return command
   End Function
