@@ -51,7 +51,7 @@ Module Verarbeitung
     Dim lClip As Integer
     Dim dStart As Double
     Dim dEnd As Double
-    Dim strings As String
+    Dim strClip As String
     If aFiles.Length <> 0 Then GoTo Start
     MsgBox("" & Chr(160) & "" & Chr(160) & "" & Chr(160) & "", vbInformation, _Fortschritt.Text + Chr(160) + "! " + Application.ProductVersion + Chr(160) + Chr(169) + " 2009 " + Now.Year.ToString + " Jan Beispiel")
     Fortschritt.Close()
@@ -119,9 +119,9 @@ tryArg:
             _Fortschritt.Text += " - EXIF-Orientation, Drehungen durchführen"
           Case "-clip"
             '-clip
-            strings = My.Computer.Clipboard.GetText
-            If strings.Length > 0 Then
-              aFiles = Split(strings, Chr(160))
+            strClip = My.Computer.Clipboard.GetText
+            If strClip.Length > 0 Then
+              aFiles = Split(strClip, Chr(160))
               GoTo tryArg
             Else
               With My.Computer.Clipboard.GetFileDropList
@@ -175,7 +175,7 @@ tryArg:
           Case pAction.ExportBin
             ExportBin(aFiles(lCount))
           Case pAction.Repair, pAction.Rotate
-            BildDatenExtrahieren(aFiles(lCount))
+            Repair(aFiles(lCount))
           Case pAction.ExportTHM
             Rem de:EXIF-Vorschaubild extrahieren
             Rem en:Export EXIF thumbnail
@@ -189,7 +189,7 @@ tryArg:
             Rem de:EXIF-Daten aus Bilddatei löschen
             Rem en:Delete EXIF metadata from picture files
             '--------------------
-            DeleteES(aFiles(lCount))
+            DeleteMeta(aFiles(lCount))
           Case pAction.DeleteMakerNotes
             Rem de:MakerNotes aus dem EXIF-Header löschen
             Rem en:Delete MakerNotes from EXIF
@@ -204,15 +204,15 @@ tryArg:
         _Fortschritt.staPosition.Text = (lCount - lStart + 1).ToString() + "; " + CStr(_Fortschritt.ProgressBar.Maximum) + ")" + Math.Round((lCount - lStart + 1) / _Fortschritt.ProgressBar.Maximum * 100, 0).ToString + "% ("
         _Fortschritt.staTime.Text = Math.Round(dEnd - dStart, 4).ToString + " Sec."
         _Fortschritt.Status.Refresh()
-        FehlerMerden()
+        FehlerMelden()
         'de:Kann ein Verzeichnis sein.
         'en:Might be a directory
         '---------------------
       ElseIf My.Computer.FileSystem.DirectoryExists(aFiles(lCount)) Then
         Dim strName As String
         Dim lIndex As Integer = 0
-        Dim oDir As ReadOnlyCollection(Of String)
-        oDir = My.Computer.FileSystem.GetFiles(aFiles(lCount), FileIO.SearchOption.SearchTopLevelOnly, "*.jpg",
+        Dim oFiles As ReadOnlyCollection(Of String)
+        oFiles = My.Computer.FileSystem.GetFiles(aFiles(lCount), FileIO.SearchOption.SearchTopLevelOnly, "*.jpg",
                                                                "*.jpe",
                                                                "*.jpeg",
                                                                "*.png",
@@ -231,10 +231,10 @@ tryArg:
                                                                         "*.bmp")
         If bStatus Then
           lStart = 0
-          _Fortschritt.ProgressBar.Maximum = oDir.Count
+          _Fortschritt.ProgressBar.Maximum = oFiles.Count
           _Fortschritt.ProgressBar.Value = 0
         End If
-        For Each strName In oDir
+        For Each strName In oFiles
           lIndex += 1
           Application.DoEvents()
           _Fortschritt.txtStatus.AppendText(My.Computer.FileSystem.GetName(strName))
@@ -246,7 +246,7 @@ tryArg:
             Case pAction.ExportBin
               ExportBin(strName)
             Case pAction.Repair, pAction.Rotate
-              BildDatenExtrahieren(strName)
+              Repair(strName)
             Case pAction.ExportTHM
               Rem de:EXIF-Vorschaubild extrahieren
               Rem en:Export EXIF thumbnail
@@ -260,7 +260,7 @@ tryArg:
               Rem de:EXIF-Daten aus Bilddatei löschen
               Rem en:Delete EXIF metadata from picture files
               '--------------------
-              DeleteES(strName)
+              DeleteMeta(strName)
             Case pAction.DeleteMakerNotes
               Rem de:MakerNotes aus dem EXIF-Header löschen
               Rem en:Delete MakerNotes from EXIF
@@ -275,7 +275,7 @@ tryArg:
           _Fortschritt.staPosition.Text = lIndex.ToString() + "; " + CStr(_Fortschritt.ProgressBar.Maximum) + ")" + Math.Round(lIndex / _Fortschritt.ProgressBar.Maximum * 100, 0).ToString + "% ("
           _Fortschritt.staTime.Text = Math.Round(dEnd - dStart, 4).ToString + " Sec."
           _Fortschritt.Status.Update()
-          FehlerMerden()
+          FehlerMelden()
         Next
         lStart = -1
         _Fortschritt.ProgressBar.Value = 0
@@ -304,7 +304,7 @@ tryArg:
   'de:Die <Error>-Structure abarbeiten/auswerten/anzeigen
   'en:Work off/out/out the <Error>-Structure 
   '-----------------------------------------
-  Private Sub FehlerMerden()
+  Private Sub FehlerMelden()
     Dim lCount As Integer
     If oDebug.Count() > 0 Then
       If oDebug.Count() > 0 Then
@@ -326,12 +326,12 @@ tryArg:
   End Sub
   Private Function commandfiles() As String()
     Dim command() As String
-    Dim start As ReadOnlyCollection(Of String)
-    start = My.Application.CommandLineArgs
-    ReDim command(start.Count - 1)
+    Dim args As ReadOnlyCollection(Of String)
+    args = My.Application.CommandLineArgs
+    ReDim command(args.Count - 1)
     Dim count As Integer
-    For count = 0 To start.Count - 1
-      command(count) = start.Item(count)
+    For count = 0 To args.Count - 1
+      command(count) = args.Item(count)
     Next
     Return command
   End Function
@@ -339,20 +339,20 @@ tryArg:
   'en:Delete MakerNotes from EXIF
   ''-------------------------------
   Private Sub DeleteMakerNotes(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ŷɪͬ", ".tif", "*Ůɲͮ", "*ũɲͲ", ".jpeg"
         Using objBild As New RenraRia.Picture.Picture(Bild, False)
           Select Case objBild.ImageType
             Case RenraRia.Picture.Type.IOError
-              oDebug.Add(3, ErrText(3), S, Bild)
+              oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
               Exit Sub
             Case RenraRia.Picture.Type.Nothing
-              oDebug.Add(1, ErrText(1), S, Bild)
+              oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
               Exit Sub
           End Select
           If objBild.IsReadOnly = True Then
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
           End If
           If objBild.HasExif(False) = True Then
@@ -367,27 +367,27 @@ tryArg:
             Try
               My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
             Catch ex As Exception
-              oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+              oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
             End Try
             If objBild.Save("") = True Then
               Try
                 My.Computer.FileSystem.DeleteFile(strTemp)
               Catch ex As Exception
-                oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+                oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
               End Try
             Else
               Try
                 My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
               Catch ex As Exception
-                oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+                oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
               End Try
             End If
           End If
         End Using
     End Select
   End Sub
-  Private Sub DeleteES(ByVal Bild As String)
-    Static S As String = ""
+  Private Sub DeleteMeta(ByVal Bild As String)
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", "*ũɲͲ", "*Ůɲͮ", ".jpeg"
         Dim bin As Binary
@@ -411,7 +411,7 @@ tryArg:
         End If
 
         obj.MergeDHTDQT()
-        obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, CType(0, RenraRia.Picture.JPEG_Marker), -1)
+        obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, RenraRia.Picture.JPEG_Marker.DATA, -1)
         obj.ExifDelete()
         obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP1, RenraRia.Picture.JPEG_Marker.APP1, -1)
         Dim oApp2() As RenraRia.Picture.JPEGMarker = obj.Markers(RenraRia.Picture.JPEG_Marker.APP2)
@@ -432,7 +432,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
 
         bin = obj.Data()
@@ -441,13 +441,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -483,7 +483,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
 
         bin = obj.Data()
@@ -491,13 +491,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -505,71 +505,71 @@ tryArg:
     End Select
   End Sub
   Private Sub ExportBin(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) = True Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        ExportMETAErfassung(obj.ExifObject)
-        If obj.ExportExifToFile = False Then oDebug.Add(4, ErrText(4), S, Bild)
+        NormalizeGPS(obj.ExifObject)
+        If obj.ExportExifToFile = False Then oDebug.Add(ErrCode.ExportBinFailure, ErrText(ErrCode.ExportBinFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
   '-------------------------------
   Private Sub ExportTHM(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
-        ExportMETAErfassung(obj.ExifObject)
+        NormalizeGPS(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        If obj.ExportTHM() = False Then oDebug.Add(5, ErrText(5), S, Bild)
+        If obj.ExportTHM() = False Then oDebug.Add(ErrCode.ExportTHMFailure, ErrText(ErrCode.ExportTHMFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
   Private Sub ExportMeta(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     If RenraRia.Picture.Picture.TestFileType(Bild) = True Then
       Using obj As New RenraRia.Picture.Picture(Bild, False)
-        ExportMETAErfassung(obj.ExifObject)
+        NormalizeGPS(obj.ExifObject)
         Select Case obj.ImageType
           Case RenraRia.Picture.Type.IOError
-            oDebug.Add(3, ErrText(3), S, Bild)
+            oDebug.Add(ErrCode.IOError, ErrText(ErrCode.IOError), sCreator, Bild)
             Exit Sub
           Case RenraRia.Picture.Type.Nothing
-            oDebug.Add(1, ErrText(1), S, Bild)
+            oDebug.Add(ErrCode.UnknownError, ErrText(ErrCode.UnknownError), sCreator, Bild)
             Exit Sub
         End Select
-        If obj.ExportMetaToFile = False Then oDebug.Add(6, ErrText(6), S, Bild)
+        If obj.ExportMetaToFile = False Then oDebug.Add(ErrCode.ExportMetaFailure, ErrText(ErrCode.ExportMetaFailure), sCreator, Bild)
       End Using
     Else
-      oDebug.Add(2, ErrText(2), S, Bild)
+      oDebug.Add(ErrCode.FileFormatUnknown, ErrText(ErrCode.FileFormatUnknown), sCreator, Bild)
     End If
   End Sub
-  Private Sub ExportMETAErfassung(ByVal obj As RenraRia.Picture.Tiff)
+  Private Sub NormalizeGPS(ByVal obj As RenraRia.Picture.Tiff)
     If obj Is Nothing Then Exit Sub
     Dim dir As RenraRia.Picture.IFD = obj.GetIFDByDef(RenraRia.Picture.IFDPos.GPSIFD)
     If dir Is Nothing Then Exit Sub
-    Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(RenraRia.Picture.ExifTag.InterOperabilityVersion)
+    Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
     Dim lng As Double
     Try
-      lng = _TagRational(tmp)
+      lng = TagToDegrees(tmp)
       If lng > 360 Then
         Dim big As Long = Math.Truncate(lng)
         Dim small As Long = big Mod 360
@@ -579,14 +579,14 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(RenraRia.Picture.ExifTag.InterOperabilityVersion, _ParamRational(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
       dir.TagAdd(tmp)
     Catch
-      dir.TagDelete(RenraRia.Picture.ExifTag.InterOperabilityVersion)
+      dir.TagDelete(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
     End Try
-    tmp = dir.Tag(CType(4, RenraRia.Picture.ExifTag))
+    tmp = dir.Tag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     Try
-      lng = _TagRational(tmp)
+      lng = TagToDegrees(tmp)
       If lng > 360 Then
         Dim big As Long = Math.Truncate(lng)
         Dim small As Long = big Mod 360
@@ -596,13 +596,13 @@ tryArg:
         Dim small As Long = big Mod 360
         lng = lng + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(CType(4, RenraRia.Picture.ExifTag), _ParamRational(lng), Nothing, Nothing, CType(5, RenraRia.Picture.TIFF_IFDType))
+      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
       dir.TagAdd(tmp)
     Catch
-      dir.TagDelete(CType(4, RenraRia.Picture.ExifTag))
+      dir.TagDelete(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     End Try
   End Sub
-  Private Function _TagRational(ByVal tmp As RenraRia.Picture.IFDTag) As Double
+  Private Function TagToDegrees(ByVal tmp As RenraRia.Picture.IFDTag) As Double
     Dim lng As Double = 0
     Dim mult As Integer = 1
     Dim x As Integer
@@ -714,7 +714,7 @@ tryArg:
     End If
     Return lng
   End Function
-  Private Function _ParamRational(ByVal lng As Double) As RenraRia.Types.Bruch_UINT()
+  Private Function DegreesToRationals(ByVal lng As Double) As RenraRia.Types.Bruch_UINT()
     Dim val(2) As RenraRia.Types.Bruch_UINT
     Dim x As Integer
     For x = 0 To 1
@@ -728,8 +728,8 @@ tryArg:
     Return val
   End Function
   '-------------------------------
-  Private Sub BildDatenExtrahieren(ByVal Bild As String)
-    Static S As String = ""
+  Private Sub Repair(ByVal Bild As String)
+    Static sCreator As String = ""
     Select Case (IO.Path.GetExtension(Bild)).ToLower
       Case ".jpg", ".jpeg", "*ũɲͲ", "nŲɮ"
         Dim bin As Binary
@@ -739,7 +739,7 @@ tryArg:
         If obj.Init = False Then Exit Sub
 
         bin = Nothing
-        ExportMETAErfassung(obj.ExifObject())
+        NormalizeGPS(obj.ExifObject())
         Dim oApp13 As RenraRia.Picture.App13 = obj.App13Read()
 
         If TypeOf (oApp13) Is RenraRia.Picture.App13 Then
@@ -770,9 +770,9 @@ tryArg:
             obj.App0Write(oApp0)
           End If
         End If
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP12) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP12, CType(0, RenraRia.Picture.JPEG_Marker), -1)
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP14) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP14, CType(0, RenraRia.Picture.JPEG_Marker), -1)
-        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.COM) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, CType(0, RenraRia.Picture.JPEG_Marker), -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP12) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP12, RenraRia.Picture.JPEG_Marker.DATA, -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.APP14) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.APP14, RenraRia.Picture.JPEG_Marker.DATA, -1)
+        If obj.MarkerExists(RenraRia.Picture.JPEG_Marker.COM) = True Then obj.MarkerDelete(RenraRia.Picture.JPEG_Marker.COM, RenraRia.Picture.JPEG_Marker.DATA, -1)
         If obj.Markers(RenraRia.Picture.JPEG_Marker.DHT).Length > 1 Then obj.MergeDHTDQT()
         If obj.Markers(RenraRia.Picture.JPEG_Marker.DQT).Length > 1 Then obj.MergeDHTDQT()
         If obj.HasIPTC And bExif = False Then obj.Dirty = True
@@ -785,7 +785,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -793,13 +793,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -811,7 +811,7 @@ tryArg:
         Dim obj As New RenraRia.Picture.Tiff(bin, 42, "PŪɤͧ", True, Nothing, Nothing, Nothing)
         If obj.Init = False Then Exit Sub
         bin = Nothing
-        ExportMETAErfassung(obj)
+        NormalizeGPS(obj)
         Select Case gAction
           Case pAction.Rotate
             obj.ExifRotate()
@@ -820,7 +820,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -828,13 +828,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -850,7 +850,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         obj.IDNumber = 42
         bin = obj.Data()
@@ -860,13 +860,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -874,7 +874,7 @@ tryArg:
     End Select
   End Sub
   Private Sub ImportMeta(ByVal Bild As String)
-    Static S As String = ""
+    Static sCreator As String = ""
     Dim Datei, ext As String
     ext = IO.Path.GetExtension(Bild)
     Datei = Left(Bild, Bild.Length - ext.Length)
@@ -905,7 +905,7 @@ tryArg:
           If bin.ReadFile(Datei + ".exif", -1) = True Then
             obj.ExifDelete()
             obj.ExifImport(New RenraRia.Picture.Tiff(bin.getSubBinary(6, -1, "AŻɫͧ", Nothing), 42, "AŻɫͧ", True, Nothing, Nothing, Nothing))
-            ExportMETAErfassung(obj.ExifObject())
+            NormalizeGPS(obj.ExifObject())
           End If
           bin = Nothing
         End If
@@ -913,7 +913,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -921,13 +921,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
@@ -958,7 +958,7 @@ tryArg:
           If bin.ReadFile(Datei + ".exif", -1) = True Then
             obj.ExifDelete()
             obj.ExifImport(New RenraRia.Picture.Tiff(bin.getSubBinary(6, -1, "AŻɫͧ", Nothing), 42, "AŻɫͧ", True, Nothing, Nothing, Nothing), 42, "PŪɤͧ", True)
-            ExportMETAErfassung(obj.ExifObject())
+            NormalizeGPS(obj.ExifObject())
           End If
           bin = Nothing
         End If
@@ -966,7 +966,7 @@ tryArg:
         Try
           My.Computer.FileSystem.MoveFile(Bild, strTemp, True)
         Catch ex As Exception
-          oDebug.Add(7, ErrText(7) & Chr(160) & "! " & ex.Message, S, strTemp)
+          oDebug.Add(ErrCode.BackupCreateFailure, ErrText(ErrCode.BackupCreateFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
         End Try
         bin = obj.Data()
 
@@ -974,13 +974,13 @@ tryArg:
           Try
             My.Computer.FileSystem.DeleteFile(strTemp)
           Catch ex As Exception
-            oDebug.Add(8, ErrText(8) & Chr(160) & "! " & ex.Message, S, strTemp)
+            oDebug.Add(ErrCode.BackupDeleteFailure, ErrText(ErrCode.BackupDeleteFailure) & Chr(160) & "! " & ex.Message, sCreator, strTemp)
           End Try
         Else
           Try
             My.Computer.FileSystem.MoveFile(strTemp, Bild, True)
           Catch ex As Exception
-            oDebug.Add(9, ErrText(9) & Chr(160) & "! " & ex.Message, S, Bild)
+            oDebug.Add(ErrCode.BackupRestoreFailure, ErrText(ErrCode.BackupRestoreFailure) & Chr(160) & "! " & ex.Message, sCreator, Bild)
           End Try
         End If
         bin = Nothing
