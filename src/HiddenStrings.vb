@@ -1,36 +1,36 @@
-' Helpers that receive the program's hidden strings (ak.gw, StringCipher.Decode,
-' TextResources.GetText, Localizer.Translate, NoTrans, DecodeText). Each hands its argument back
-' unchanged; they decode nothing.
+' Stand-ins for the helpers that receive the program's hidden strings (ak.gw, StringCipher.Decode,
+' TextResources.GetText, Localizer.Translate, NoTrans, DecodeText). The helpers themselves are not
+' part of the project's files; each stand-in hands its argument back unchanged. They decode nothing.
 
-''' <summary>Hands the string back unchanged.</summary>
+''' <summary>Stand-in: hands the string back unchanged.</summary>
 Public Class ak
     Public Shared Function gw(ByVal s As String) As String
         Return s
     End Function
 End Class
 
-''' <summary>Hands the string back unchanged.</summary>
+''' <summary>Stand-in: hands the string back unchanged.</summary>
 Public Class StringCipher
     Public Shared Function Decode(ByVal s As String) As String
         Return s
     End Function
 End Class
 
-''' <summary>Hands the string back unchanged.</summary>
+''' <summary>Stand-in: hands the string back unchanged.</summary>
 Public Class TextResources
     Public Shared Function GetText(ByVal s As String) As String
         Return s
     End Function
 End Class
 
-''' <summary>Hands the string back unchanged.</summary>
+''' <summary>Stand-in: hands the string back unchanged.</summary>
 Public Class Localizer
     Public Shared Function Translate(ByVal s As String) As String
         Return s
     End Function
 End Class
 
-''' <summary>Hand the string back unchanged.</summary>
+''' <summary>Stand-ins: hand the string back unchanged.</summary>
 Public Module HiddenStrings
     Public Function NoTrans(ByVal s As String) As String
         Return s
