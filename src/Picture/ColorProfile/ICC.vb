@@ -55,58 +55,58 @@ Namespace Picture.ColorProfile
 
         Public Sub InterpretICCTagData(ByVal Tag As TagStructure, ByVal Data As Binary)
             Tag.Type = New ICCTagType(Data.getASCIIZ(Tag.DataOffset, 4))
-            Dim ColonArray As List(Of ICCData) = Tag.Value
+            Dim TagValues As List(Of ICCData) = Tag.Value
 
             Select Case Tag.Type.Name
 
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H32C)
 
                     Dim NumOfInputEntries As Integer = Data.getUShort(Tag.DataOffset + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
                     Dim SegmentTypes() As String = {"", "", "", "", "Sİȳ"}
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H398), .Value = SegmentTypes(Data.getUShort(Tag.DataOffset + 10))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H398), .Value = SegmentTypes(Data.getUShort(Tag.DataOffset + 10))})
                     Dim Offset As Integer = Tag.DataOffset + 12
 
                     For a As Integer = 0 To NumOfInputEntries - 1
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = String.Format(ChrW(&H2F5) & ChrW(&H3B2), Getu16Fixed16Number(Data, Offset), Getu16Fixed16Number(Data, Offset + 4))})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = String.Format(ChrW(&H2F5) & ChrW(&H3B2), Getu16Fixed16Number(Data, Offset), Getu16Fixed16Number(Data, Offset + 4))})
                         Offset += 8
                     Next
 
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H32E)
 
                     Dim NumOfInputEntries As Integer = Data.getUShort(Tag.DataOffset + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
                     Dim Offset As Integer = Tag.DataOffset + 12
 
                     For a As Integer = 0 To NumOfInputEntries - 1
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = Data.getByte(Offset)})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = Data.getByte(Offset)})
                         Offset += 1
                     Next
 
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H32F)
                     Dim NumOfInputEntries As Integer = Data.getUShort(Tag.DataOffset + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H39A), .Value = NumOfInputEntries})
                     Dim Offset As Integer = Tag.DataOffset + 12
 
                     For a As Integer = 0 To NumOfInputEntries - 1
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = Data.getASCIIZ(Offset, 32)})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = Data.getASCIIZ(Offset, 32)})
                         Offset += 32
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Data.getUShort(Offset), Data.getUShort(Offset + 2), Data.getUShort(Offset + 4))})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), a + 1), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Data.getUShort(Offset), Data.getUShort(Offset + 2), Data.getUShort(Offset + 4))})
                         Offset += 6
                     Next
 
                 Case Is = ChrW(&H67) & ChrW(&HF5) & ChrW(&H27A) & ChrW(&H337)
 
                     Dim NumOfOutputEntries As Integer = Data.getInteger(Tag.DataOffset + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H3A0), .Value = NumOfOutputEntries.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H3A0), .Value = NumOfOutputEntries.ToString})
                     Dim Offset As Integer = Tag.DataOffset + 12
                     NumOfOutputEntries = FitCount(NumOfOutputEntries, Data, Offset, 2)
 
                     Select Case NumOfOutputEntries
                         Case 0
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = ChrW(&H3A2)})
+                            TagValues.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = ChrW(&H3A2)})
                         Case 1
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = Getu8Fixed8Number(Data, Offset).ToString})
+                            TagValues.Add(New ICCData With {.Description = ChrW(&H3A1), .Value = Getu8Fixed8Number(Data, Offset).ToString})
                         Case Else
                             Dim Curve(NumOfOutputEntries - 1) As Single
 
@@ -140,7 +140,7 @@ Namespace Picture.ColorProfile
                                 Next
                                 Graph.DrawRectangle(Pens.Black, New Rectangle(1, 1, 99, 99))
                             End Using
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H3A3), .Image = Img})
+                            TagValues.Add(New ICCData With {.Description = ChrW(&H3A3), .Image = Img})
 
                     End Select
 
@@ -150,7 +150,7 @@ Namespace Picture.ColorProfile
 
                     Select Case Encode
                         Case 0
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H2E8) & ChrW(&H2FF) & ChrW(&H2FE) & ChrW(&H2E9) & ChrW(&H37D) & ChrW(&H2FA) & ChrW(&H2FC), .Value = Data.getASCIIZ(Tag.DataOffset + 12, Tag.DataLength - 12)})
+                            TagValues.Add(New ICCData With {.Description = ChrW(&H2E8) & ChrW(&H2FF) & ChrW(&H2FE) & ChrW(&H2E9) & ChrW(&H37D) & ChrW(&H2FA) & ChrW(&H2FC), .Value = Data.getASCIIZ(Tag.DataOffset + 12, Tag.DataLength - 12)})
                         Case 1
                             Dim ascii As New System.Text.StringBuilder
                             Dim hexText As New System.Text.StringBuilder
@@ -183,106 +183,106 @@ Namespace Picture.ColorProfile
                                 utf.Length = 0
                             End If
 
-                            ColonArray.Add(New ICCData With {.Description = "ASCII", .Value = ascii.ToString})
+                            TagValues.Add(New ICCData With {.Description = "ASCII", .Value = ascii.ToString})
                     End Select
 
                 Case Is = ChrW(&H64) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H36B)
 
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H397) & ChrW(&H3A2) & ChrW(&H3A3) & ChrW(&H3A0) & ChrW(&H3A4) & ChrW(&H3A5), .Value = GetDateTimeFromICCDate(Data, Tag.DataOffset + 8).ToString()})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H397) & ChrW(&H3A2) & ChrW(&H3A3) & ChrW(&H3A0) & ChrW(&H3A4) & ChrW(&H3A5), .Value = GetDateTimeFromICCDate(Data, Tag.DataOffset + 8).ToString()})
 
                 Case Is = ChrW(&H69) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H333)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim Red As Byte = Data.getByte(TempOff + 8)
                     Dim Green As Byte = Data.getByte(TempOff + 9)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
                     Dim Blue As Byte = Data.getByte(TempOff + 10)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Blue.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Blue.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
                     Dim Segmentation As UShort = Data.getUShort(TempOff + 48)
                     Dim Embedded As UShort = Data.getUShort(TempOff + 50)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Segmentation.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Embedded.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Segmentation.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = Embedded.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
 
                 Case Is = ChrW(&H69) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H330)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim Primary1 As Byte = Data.getByte(TempOff + 8)
                     Dim Primary2 As Byte = Data.getByte(TempOff + 9)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Primary1.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Primary2.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Primary1.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Primary2.ToString})
                     Dim Secondary As Byte = Data.getByte(TempOff + 10)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Secondary.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2F0), .Value = Secondary.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H36D) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &HC), Gets15Fixed16Number(Data, TempOff + &H10), Gets15Fixed16Number(Data, TempOff + &H14))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2F2) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H18), Gets15Fixed16Number(Data, TempOff + &H1C), Gets15Fixed16Number(Data, TempOff + &H20))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F8) & ChrW(&H2F7) & ChrW(&H39E) & ChrW(&H3A8), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Gets15Fixed16Number(Data, TempOff + &H24), Gets15Fixed16Number(Data, TempOff + &H28), Gets15Fixed16Number(Data, TempOff + &H2C))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F0)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H300), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = ChrW(&H2EA) & ChrW(&H2EF) & ChrW(&H2F3)})
 
                 Case Is = ChrW(&H69) & ChrW(&H141) & ChrW(&H27B) & ChrW(&H320)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim Red As Byte = Data.getByte(TempOff + 8)
                     Dim Green As Byte = Data.getByte(TempOff + 9)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H2F0), .Value = Data.getUInteger(TempOff + &HC).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H365), .Value = Data.getUInteger(TempOff + &H10).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H366), .Value = Data.getUInteger(TempOff + &H14).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H367), .Value = Data.getUInteger(TempOff + &H18).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H368), .Value = Data.getUInteger(TempOff + &H1C).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H2F0), .Value = Data.getUInteger(TempOff + &HC).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H365), .Value = Data.getUInteger(TempOff + &H10).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H366), .Value = Data.getUInteger(TempOff + &H14).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H367), .Value = Data.getUInteger(TempOff + &H18).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H368), .Value = Data.getUInteger(TempOff + &H1C).ToString})
 
                 Case Is = ChrW(&H69) & ChrW(&H141) & ChrW(&H27B) & ChrW(&H321)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim Red As Byte = Data.getByte(TempOff + 8)
                     Dim Green As Byte = Data.getByte(TempOff + 9)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H2F0), .Value = Data.getUInteger(TempOff + &HC).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H365), .Value = Data.getUInteger(TempOff + &H10).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H366), .Value = Data.getUInteger(TempOff + &H14).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H367), .Value = Data.getUInteger(TempOff + &H18).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H368), .Value = Data.getUInteger(TempOff + &H1C).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H2F0), .Value = Data.getUInteger(TempOff + &HC).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H365), .Value = Data.getUInteger(TempOff + &H10).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H366), .Value = Data.getUInteger(TempOff + &H14).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H367), .Value = Data.getUInteger(TempOff + &H18).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FA) & ChrW(&H370) & ChrW(&H368), .Value = Data.getUInteger(TempOff + &H1C).ToString})
 
                 Case Is = ChrW(&H69) & ChrW(&H16A) & ChrW(&H27F) & ChrW(&H32B)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim Red As Byte = Data.getByte(TempOff + 8)
                     Dim Green As Byte = Data.getByte(TempOff + 9)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EE), .Value = Red.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E) & ChrW(&H2EF), .Value = Green.ToString})
 
                     Dim RenderingIntent() As String = {ChrW(&H39A) & ChrW(&H397) & ChrW(&H3A5) & ChrW(&H3A4), ChrW(&H39D) & ChrW(&H37B) & ChrW(&H397) & ChrW(&H3A3) & ChrW(&H3A0) & ChrW(&H3A5), ChrW(&H392) & ChrW(&H3A0) & ChrW(&H37B) & ChrW(&H3A5) & ChrW(&H2EF)}
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H39D) & ChrW(&H37B) & ChrW(&H397) & ChrW(&H3A3) & ChrW(&H3A0) & ChrW(&H3A5), .Value = RenderingIntent(Data.getInteger(TempOff + 8))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H39D) & ChrW(&H37B) & ChrW(&H397) & ChrW(&H3A3) & ChrW(&H3A0) & ChrW(&H3A5), .Value = RenderingIntent(Data.getInteger(TempOff + 8))})
                     Dim Data_XYZ() As Double = GetXYZNumber(Data, TempOff + 12)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39B) & ChrW(&H2FE), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39B) & ChrW(&H2FE), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5) & ChrW(&H2F5), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2))})
                     Dim Illum() As String = {ChrW(&H2EE) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), ChrW(&H2EF) & ChrW(&H3A0) & ChrW(&H2F4), ChrW(&H2F0) & ChrW(&H2E9) & ChrW(&H393) & ChrW(&H39C) & ChrW(&H3A8)}
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), .Value = Illum(Data.getInteger(TempOff + 24))})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5), Getu16Fixed16Number(Data, TempOff + 28))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), .Value = Illum(Data.getInteger(TempOff + 24))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F5) & ChrW(&H2FD) & ChrW(&H36D) & ChrW(&H32E), .Value = String.Format(ChrW(&H2F5) & ChrW(&H2F5), Getu16Fixed16Number(Data, TempOff + 28))})
                     Dim Cusp() As String = {ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2F8), ChrW(&H2F2) & ChrW(&H36D) & ChrW(&H2F6), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F0), ChrW(&H2F2) & ChrW(&H2FE) & ChrW(&H2EF), ChrW(&H2F5) & ChrW(&H3A5), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F7), ChrW(&H2F5) & ChrW(&H39A), ChrW(&H42F) & ChrW(&H2EE), ChrW(&H2F4) & ChrW(&H3A5)}
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H36D), .Value = Cusp(Data.getInteger(TempOff + 32))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H36D), .Value = Cusp(Data.getInteger(TempOff + 32))})
 
                 Case Is = ChrW(&H69) & ChrW(&H16F) & ChrW(&H27E) & ChrW(&H337)
 
                     Dim TempOff As Integer = Tag.DataOffset
                     Dim RecordCount As Integer = Data.getInteger(TempOff + &H8)
                     Dim RecordSize As Integer = Data.getInteger(TempOff + &HC)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordCount.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordSize.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2FD) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordCount.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H358) & ChrW(&H37A) & ChrW(&H3A9), .Value = RecordSize.ToString})
                     TempOff += 16
                     RecordCount = FitCount(RecordCount, Data, TempOff, 12)
 
                     For a As Integer = 0 To RecordCount - 1
                         Dim o As New MultiLocalizedUnicodeEntry(Data, TempOff, Tag.DataOffset)
-                        ColonArray.Add(New ICCData With {.Description = o.Language & ChrW(&H2EC) & o.Country, .Value = o.Value})
+                        TagValues.Add(New ICCData With {.Description = o.Language & ChrW(&H2EC) & o.Country, .Value = o.Value})
                         TempOff += 12
                     Next
 
@@ -292,9 +292,9 @@ Namespace Picture.ColorProfile
                     Dim NumOfOutChannels As Integer = Data.getUShort(TempOff + 8)
                     Dim NumOfInChannels As Integer = Data.getUShort(TempOff + 10)
                     Dim NumOfFunctions As Integer = Data.getInteger(TempOff + 12)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = NumOfOutChannels.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H3A5), .Value = NumOfInChannels.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A1) & ChrW(&H368), .Value = NumOfFunctions.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H37F) & ChrW(&H3A4) & ChrW(&H3A5), .Value = NumOfOutChannels.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H3A5), .Value = NumOfInChannels.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A1) & ChrW(&H368), .Value = NumOfFunctions.ToString})
                     NumOfFunctions = FitCount(NumOfFunctions, Data, TempOff + 16, 8)
                     Dim ProcElePosition(NumOfFunctions) As PositionNumber
                     TempOff += 16
@@ -303,7 +303,7 @@ Namespace Picture.ColorProfile
                         ProcElePosition(a).Position = Data.getInteger(TempOff) : TempOff += 4
                         ProcElePosition(a).Length = Data.getInteger(TempOff) : TempOff += 4
                         Dim Brand As String = Data.getASCIIZ(Tag.DataOffset + ProcElePosition(a).Position, 4)
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC), .Value = Brand & ChrW(&H29) & GetMultiProcessElementName(Brand) & ChrW(&H28)})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H2EC), .Value = Brand & ChrW(&H29) & GetMultiProcessElementName(Brand) & ChrW(&H28)})
                     Next
 
                 Case Is = ChrW(&H6A) & ChrW(&H167) & ChrW(&H27C) & ChrW(&H333)
@@ -311,13 +311,13 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset
                     Dim ColorCount As Integer = Data.getInteger(Off + &HC)
                     Dim VendorFlags As UInteger = Data.getUInteger(Off + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And 65535).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And &HFFFF0000UI).ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = ColorCount.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And 65535).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F8), .Value = (VendorFlags And &HFFFF0000UI).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = ColorCount.ToString})
                     Dim DeviceCoordCount As Integer = Data.getInteger(Off + &H10)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = DeviceCoordCount.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FC), .Value = Data.getASCIIZ(Off + &H14, 32)})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39B) & ChrW(&H2FD), .Value = Data.getASCIIZ(Off + &H34, 32)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H1D5) & ChrW(&H2ED) & ChrW(&H2ED) & ChrW(&H2F7), .Value = DeviceCoordCount.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H2FC), .Value = Data.getASCIIZ(Off + &H14, 32)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39B) & ChrW(&H2FD), .Value = Data.getASCIIZ(Off + &H34, 32)})
                     Off = Tag.DataOffset + &H54
                     DeviceCoordCount = FitCount(DeviceCoordCount, Data, Off, 2)
                     ColorCount = FitCount(ColorCount, Data, Off, 38 + 2 * Math.Max(DeviceCoordCount, 0))
@@ -336,7 +336,7 @@ Namespace Picture.ColorProfile
                         For a As Integer = 0 To DeviceCoordCount - 1
                             DeviceCoords(a) = Data.getUShort(Off).ToString : Off += 2
                         Next
-                        ColonArray.Add(New ICCData With {.Description = ColorName, .Value = String.Format(ChrW(&H39F) & ChrW(&H2F5) & ChrW(&H390) & ChrW(&H2EA), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2)) & String.Join(ChrW(&H2EB) & ChrW(&H120) & ChrW(&H2FC), DeviceCoords)})
+                        TagValues.Add(New ICCData With {.Description = ColorName, .Value = String.Format(ChrW(&H39F) & ChrW(&H2F5) & ChrW(&H390) & ChrW(&H2EA), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2)) & String.Join(ChrW(&H2EB) & ChrW(&H120) & ChrW(&H2FC), DeviceCoords)})
                     Next
 
                 Case Is = ChrW(&H74) & ChrW(&H162) & ChrW(&H27C) & ChrW(&H330)
@@ -372,10 +372,10 @@ Namespace Picture.ColorProfile
                             Names = ""
                     End Select
                     Off += 12
-                    ColonArray.Add(New ICCData With {.Description = "", .Value = Names})
+                    TagValues.Add(New ICCData With {.Description = "", .Value = Names})
 
                     For a As Integer = 0 To vec.GetUpperBound(0)
-                        ColonArray.Add(New ICCData With {.Description = String.Format("", ParamNames(a)), .Value = Gets15Fixed16Number(Data, Off).ToString})
+                        TagValues.Add(New ICCData With {.Description = String.Format("", ParamNames(a)), .Value = Gets15Fixed16Number(Data, Off).ToString})
                         Off += 4
                     Next
 
@@ -384,8 +384,8 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset
                     Dim InChannels As UInteger = Data.getUShort(Off + 8)
                     Dim OutChannels As UInteger = Data.getUShort(Off + 10)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H3A5), .Value = InChannels.ToString})
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A1) & ChrW(&H368), .Value = OutChannels.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H43B) & ChrW(&H3A4) & ChrW(&H3A5), .Value = InChannels.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A1) & ChrW(&H368), .Value = OutChannels.ToString})
 
                 Case Is = ChrW(&H77) & ChrW(&H16A) & ChrW(&H27D) & ChrW(&H33D)
 
@@ -393,21 +393,21 @@ Namespace Picture.ColorProfile
                     Dim pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 4
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Gets15Fixed16Number(Data, q).ToString})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Gets15Fixed16Number(Data, q).ToString})
                         pos += 1
                     Next
 
                 Case Is = ChrW(&H77) & ChrW(&HED) & ChrW(&H27A) & ChrW(&H34B)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A5), .Value = TechSignature(Data.getASCIIZ(Tag.DataOffset + 8, 4))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3A5), .Value = TechSignature(Data.getASCIIZ(Tag.DataOffset + 8, 4))})
 
                 Case Is = ChrW(&H70) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333)
 
                     Dim Sep As String() = {ChrW(&H2ED), ChrW(&HB), ChrW(&HC)}
                     Dim Parts() As String = Data.getASCIIZ(Tag.DataOffset + 8, Tag.DataLength - 8).TrimEnd({ChrW(&HD), ChrW(&HA)}).Split(Sep, StringSplitOptions.None)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333), .Value = Parts(0)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H333), .Value = Parts(0)})
 
                     For a As Integer = 1 To Parts.GetUpperBound(0)
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2EF) & ChrW(&H2F0), .Value = Parts(a)})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H2EF) & ChrW(&H2F0), .Value = Parts(a)})
                     Next
 
                 Case Is = ChrW(&H71) & ChrW(&H165) & ChrW(&H27C) & ChrW(&H331)
@@ -415,7 +415,7 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset + 8, pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 4
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Getu16Fixed16Number(Data, q).ToString})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Getu16Fixed16Number(Data, q).ToString})
                         pos += 1
                     Next
 
@@ -424,7 +424,7 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset + 8, pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 2
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Data.getUShort(q).ToString})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Data.getUShort(q).ToString})
                         pos += 1
                     Next
 
@@ -433,7 +433,7 @@ Namespace Picture.ColorProfile
                     Dim Off As Integer = Tag.DataOffset + 8, pos As Integer = 0
 
                     For q As Integer = Off To TagEnd(Tag, Data) - 1 Step 4
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Data.getUInteger(q).ToString})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = Data.getUInteger(q).ToString})
                         pos += 1
                     Next
 
@@ -451,24 +451,24 @@ Namespace Picture.ColorProfile
 
                         If appends = 8 Then
                             appends = 0
-                            ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H36D) & ChrW(&H391), .Value = S.ToString(2, S.Length - 2)})
+                            TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H36D) & ChrW(&H391), .Value = S.ToString(2, S.Length - 2)})
                             S.Length = 0
                         End If
                     Next
 
                     If appends > 0 Then
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H36D) & ChrW(&H391), .Value = S.ToString(2, S.Length - 2)})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H36D) & ChrW(&H391), .Value = S.ToString(2, S.Length - 2)})
                     End If
 
                 Case Is = ChrW(&H72) & ChrW(&H16A) & ChrW(&H27D) & ChrW(&H336)
 
                     Dim Off As Integer = Tag.DataOffset + 8
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39C) & ChrW(&H36D) & ChrW(&H37A) & ChrW(&H3A3) & ChrW(&H3A3) & ChrW(&H37C) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H39C) & ChrW(&H36D) & ChrW(&H37A) & ChrW(&H3A3) & ChrW(&H3A3) & ChrW(&H37C) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
                     Off += 12
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B7) & ChrW(&H37B) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B7) & ChrW(&H37B) & ChrW(&H39B), .Value = GetXYZNumber(Data, Off)(1).ToString & ChrW(&H26) & ChrW(&H3B1) & ChrW(&H3A5) & ChrW(&H3A5) & ChrW(&H3A9) & ChrW(&H37E) & ChrW(&H390)})
                     Off += 12
                     Dim Illum() As String = {ChrW(&H42F) & ChrW(&H2ED) & ChrW(&H2F8), ChrW(&H2F2) & ChrW(&H36D) & ChrW(&H2F6), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F0), ChrW(&H2F2) & ChrW(&H2FE) & ChrW(&H2EF), ChrW(&H2F5) & ChrW(&H3A5), ChrW(&H2F2) & ChrW(&H2FD) & ChrW(&H2F7), ChrW(&H2F5) & ChrW(&H39A), ChrW(&H42F) & ChrW(&H2EE), ChrW(&H2F4) & ChrW(&H3A5)}
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), .Value = Illum(Data.getInteger(Off))})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H37B) & ChrW(&H3A9) & ChrW(&H3A1) & ChrW(&H3A8), .Value = Illum(Data.getInteger(Off))})
 
                 Case Is = ChrW(&H74) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H321)
 
@@ -477,7 +477,7 @@ Namespace Picture.ColorProfile
 
                     For a As Integer = Off To TagEnd(Tag, Data) - 1 Step 12
                         Dim Data_XYZ() As Double = GetXYZNumber(Data, a)
-                        ColonArray.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = String.Format(ChrW(&H2F5) & ChrW(&H3B2), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2))})
+                        TagValues.Add(New ICCData With {.Description = ChrW(&H30D) & ChrW(&H39C) & ChrW(&H3A0) & ChrW(&H37C) & ChrW(&H3A8) & pos.ToString, .Value = String.Format(ChrW(&H2F5) & ChrW(&H3B2), Data_XYZ(0), Data_XYZ(1), Data_XYZ(2))})
                         pos += 1
                     Next
 
@@ -485,7 +485,7 @@ Namespace Picture.ColorProfile
 
                     Dim Off As Integer = Tag.DataOffset
                     Dim Count As Integer = Data.getInteger(Off + 8)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H3A1) & ChrW(&H368) & ChrW(&H368) & ChrW(&H384) & ChrW(&H3A1), .Value = Count.ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2F5) & ChrW(&H3A1) & ChrW(&H368) & ChrW(&H368) & ChrW(&H384) & ChrW(&H3A1), .Value = Count.ToString})
                     Off += 12
                     Count = FitCount(Count, Data, Off, 20)
 
@@ -501,21 +501,21 @@ Namespace Picture.ColorProfile
                         Off += 4
                         Dim ProfClass As New ProfileClass(Data.getASCIIZ(Off, 4))
                         Off += 4
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceManufacturer.Description})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F5), a + 1), .Value = ModelName})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceAttrib.Description})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = VendorAttributes.ToString})
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F3) & ChrW(&H2EE) & ChrW(&H391) & ChrW(&H2F5), a + 1), .Value = ProfClass.Description})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceManufacturer.Description})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F1) & ChrW(&H36D) & ChrW(&H2F5), a + 1), .Value = ModelName})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2FC) & ChrW(&H385) & ChrW(&H36D) & ChrW(&H2F8), a + 1), .Value = DeviceAttrib.Description})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2ED) & ChrW(&H37E) & ChrW(&H36C) & ChrW(&H36D) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A4) & ChrW(&H39B) & ChrW(&H3A9) & ChrW(&H2F5), a + 1), .Value = VendorAttributes.ToString})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H2EC) & ChrW(&H2F3) & ChrW(&H2EE) & ChrW(&H391) & ChrW(&H2F5), a + 1), .Value = ProfClass.Description})
                         Dim LocalizedText As New MultiLocalizedUnicodeType
                         Off = LocalizedText.ReadEntries(Data, Off)
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H386) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H386) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
                         LocalizedText = New MultiLocalizedUnicodeType
                         Off = LocalizedText.ReadEntries(Data, Off)
-                        ColonArray.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A6) & ChrW(&H3A5) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
+                        TagValues.Add(New ICCData With {.Description = String.Format(ChrW(&H36C) & ChrW(&H391) & ChrW(&H2F2) & ChrW(&H3A5) & ChrW(&H2EC) & ChrW(&H31A) & ChrW(&H3A6) & ChrW(&H3A5) & ChrW(&H2F5), a + 1), .Value = LocalizedText.DefaultDescription()})
                     Next
 
                 Case Is = ChrW(&H75) & ChrW(&H165) & ChrW(&H27D) & ChrW(&H325)
-                    ColonArray.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B4) & ChrW(&H370) & ChrW(&H2F8), .Value = Data.getInteger(Tag.DataOffset + 8).ToString})
+                    TagValues.Add(New ICCData With {.Description = ChrW(&H2EC) & ChrW(&H3B4) & ChrW(&H370) & ChrW(&H2F8), .Value = Data.getInteger(Tag.DataOffset + 8).ToString})
 
                 Case Is = ChrW(&H77) & ChrW(&H162) & ChrW(&H27B) & ChrW(&H321)
 
@@ -536,15 +536,15 @@ Namespace Picture.ColorProfile
                                 Case 16
                                     Dim BeginCeil As String = ChrW(&H2F7)
                                     EndCeil = ChrW(&H2F7)
-                                    ColonArray.Add(New ICCData With {.Description = MainCeil, .Value = TempStr})
+                                    TagValues.Add(New ICCData With {.Description = MainCeil, .Value = TempStr})
                                 Case 24
                                     Dim BeginCeil As String = Data.getASCIIZ(Base + Data.getInteger(Off + 16), Data.getInteger(Off + 20))
                                     EndCeil = ChrW(&H2F7)
-                                    ColonArray.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = TempStr})
+                                    TagValues.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = TempStr})
                                 Case 32
                                     Dim BeginCeil As String = Data.getASCIIZ(Base + Data.getInteger(Off + 16), Data.getInteger(Off + 20))
                                     EndCeil = Data.getASCIIZ(Base + Data.getInteger(Off + 24), Data.getInteger(Off + 28))
-                                    ColonArray.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = EndCeil & ChrW(&H29) & TempStr & ChrW(&H28)})
+                                    TagValues.Add(New ICCData With {.Description = BeginCeil & ChrW(&H29) & MainCeil & ChrW(&H28), .Value = EndCeil & ChrW(&H29) & TempStr & ChrW(&H28)})
                             End Select
                         Catch
 
@@ -566,7 +566,7 @@ Namespace Picture.ColorProfile
                                 Exit Do
                             Case Else
                                 Offset += 4
-                                ColonArray.Add(New ICCData With {.Value = Data.getASCIIZ(Offset, Length).Replace(ChrW(0), "°"c)})
+                                TagValues.Add(New ICCData With {.Value = Data.getASCIIZ(Offset, Length).Replace(ChrW(0), "°"c)})
                                 Offset += Length + 7
                         End Select
                     Loop
