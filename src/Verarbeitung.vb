@@ -566,38 +566,38 @@ tryArg:
     If obj Is Nothing Then Exit Sub
     Dim dir As RenraRia.Picture.IFD = obj.GetIFDByDef(RenraRia.Picture.IFDPos.GPSIFD)
     If dir Is Nothing Then Exit Sub
-    Dim tmp As RenraRia.Picture.IFDTag = dir.Tag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
-    Dim lng As Double
+    Dim positionTag As RenraRia.Picture.IFDTag = dir.Tag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
+    Dim degrees As Double
     Try
-      lng = TagToDegrees(tmp)
-      If lng > 360 Then
-        Dim big As Long = Math.Truncate(lng)
+      degrees = TagToDegrees(positionTag)
+      If degrees > 360 Then
+        Dim big As Long = Math.Truncate(degrees)
         Dim small As Long = big Mod 360
-        lng = lng - big + small
-      ElseIf lng < 360 Then
-        Dim big As Long = Math.Truncate(lng)
+        degrees = degrees - big + small
+      ElseIf degrees < 360 Then
+        Dim big As Long = Math.Truncate(degrees)
         Dim small As Long = big Mod 360
-        lng = lng + big - small
+        degrees = degrees + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
-      dir.TagAdd(tmp)
+      positionTag = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag), DegreesToRationals(degrees), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
+      dir.TagAdd(positionTag)
     Catch
       dir.TagDelete(CType(RenraRia.Picture.GPSTag.Latitude, RenraRia.Picture.ExifTag))
     End Try
-    tmp = dir.Tag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
+    positionTag = dir.Tag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     Try
-      lng = TagToDegrees(tmp)
-      If lng > 360 Then
-        Dim big As Long = Math.Truncate(lng)
+      degrees = TagToDegrees(positionTag)
+      If degrees > 360 Then
+        Dim big As Long = Math.Truncate(degrees)
         Dim small As Long = big Mod 360
-        lng = lng - big + small
-      ElseIf lng < 360 Then
-        Dim big As Long = Math.Truncate(lng)
+        degrees = degrees - big + small
+      ElseIf degrees < 360 Then
+        Dim big As Long = Math.Truncate(degrees)
         Dim small As Long = big Mod 360
-        lng = lng + big - small
+        degrees = degrees + big - small
       End If
-      tmp = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag), DegreesToRationals(lng), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
-      dir.TagAdd(tmp)
+      positionTag = New RenraRia.Picture.IFDTag(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag), DegreesToRationals(degrees), Nothing, Nothing, RenraRia.Picture.TIFF_IFDType.RATIONAL)
+      dir.TagAdd(positionTag)
     Catch
       dir.TagDelete(CType(RenraRia.Picture.GPSTag.Longitude, RenraRia.Picture.ExifTag))
     End Try
