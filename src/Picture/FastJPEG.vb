@@ -175,10 +175,10 @@ Namespace Picture
 							Global.RenraRia.Picture.JPEG_Marker.SOF14, _
 							Global.RenraRia.Picture.JPEG_Marker.SOF15
 						
-						Dim h As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
+						Dim segment As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
-						h.Length = conv.getUShort(bytJPEG, 0)
-						Dim next_entry As Long = (mv_IOFile.Position() + h.Length - 2)
+						segment.Length = conv.getUShort(bytJPEG, 0)
+						Dim next_entry As Long = (mv_IOFile.Position() + segment.Length - 2)
 						
 						SOF.Compression = marker
 						SOF.DataPrecision = CByte(mv_IOFile.ReadByte())
@@ -191,20 +191,20 @@ Namespace Picture
 						SOF.YSampling = mv_IOFile.ReadByte()
 						
 						mv_IOFile.Seek(next_entry, System.IO.SeekOrigin.Begin)
-						mv_Markers.Add(h)
+						mv_Markers.Add(segment)
 					Case Global.RenraRia.Picture.JPEG_Marker.SOS
-						Dim h As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
+						Dim segment As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
-						h.Length = conv.getUShort(bytJPEG, 0)
-						mv_IOFile.Seek((mv_IOFile.Position() + h.Length - 2), System.IO.SeekOrigin.Begin)
-						mv_Markers.Add(h)
+						segment.Length = conv.getUShort(bytJPEG, 0)
+						mv_IOFile.Seek((mv_IOFile.Position() + segment.Length - 2), System.IO.SeekOrigin.Begin)
+						mv_Markers.Add(segment)
 						bSOS = True
 					Case Else
-						Dim h As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
+						Dim segment As New JPEG_MarkerReferenz With {.Marker = marker, .EntryPoint = mv_IOFile.Position()}
 						mv_IOFile.Read(bytJPEG, 0, 2)
-						h.Length = conv.getUShort(bytJPEG, 0)
-						mv_IOFile.Seek((mv_IOFile.Position() + h.Length - 2), System.IO.SeekOrigin.Begin)
-						mv_Markers.Add(h)
+						segment.Length = conv.getUShort(bytJPEG, 0)
+						mv_IOFile.Seek((mv_IOFile.Position() + segment.Length - 2), System.IO.SeekOrigin.Begin)
+						mv_Markers.Add(segment)
 				End Select
 			Loop
 			mv_Init = True
